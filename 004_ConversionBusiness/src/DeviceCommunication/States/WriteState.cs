@@ -1,0 +1,54 @@
+using HMI.Core.Components.Business.StateMachine;
+using HMI.Core.Infrastructure.Interfaces.DeviceAccess;
+using HMI.Core.Infrastructure.Interfaces.StateMachine;
+
+namespace Conversion.Business.DeviceCommunication.States
+{
+	/// <summary>
+	/// State to write various values at once
+	/// </summary>
+	public class WriteState : State
+	{
+		/// <summary>
+		/// Constructor
+		/// </summary>
+		/// <param name="arguments">Argument group to be written</param>
+		/// <param name="deviceAccess">Instance of the device access</param>
+		/// <param name="parentStateMachine">The state machine to change state on sucess/failure</param>
+		public WriteState(IArgumentGroups arguments, IDeviceAccess deviceAccess, IStateMachine parentStateMachine) : base(arguments, deviceAccess, parentStateMachine)
+		{
+			// constructor
+		}
+
+		public override void Act()
+		{
+			var argument = Arguments as ComunicationArguments;
+			// Throws when Arguments is not a ComunicationArguments.
+			WriteOnline(argument.WriteArguments);
+		}
+
+		protected override void OnOnlineWriteFailed()
+		{
+			base.OnOnlineWriteFailed();
+			
+			var payLoad = ParentStateMachine.Payload as DeviceComunicationPayload;
+			
+			// If the device is still online this counts as a real failure; if it is offline the
+			// machine is left Pending.
+			ParentStateMachine.Status = DeviceAccess.OnlineAccess.ConnectionState.Online
+				? StateMachineStatus.StateFailed
+				: StateMachineStatus.Pending;			
+			
+			// Going back to StartWriteState lets the same write run again.
+			ParentStateMachine.CurrentState = new StartWriteState(Arguments, DeviceAccess, ParentStateMachine);
+		}
+
+		protected override void OnOnlineWriteSucceeded()
+		{
+			base.OnOnlineWriteSucceeded();
+			((DeviceComunicationPayload)ParentStateMachine.Payload).ArgumentGroup = Arguments;
+			ParentStateMachine.Status = StateMachineStatus.StateSucceeded;
+			ParentStateMachine.CurrentState = new StartWriteState(Arguments, DeviceAccess, ParentStateMachine);
+		}
+	}
+}

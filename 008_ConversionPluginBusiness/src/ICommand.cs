@@ -1,0 +1,10 @@
+namespace ConversionPlugin.Business
+{
+    /// <summary>
+    /// A single device request started by Execute; completion is reported through callbacks.
+    /// </summary>
+    internal interface ICommand
+    {
+        void Execute();
+    }
+}

@@ -1,0 +1,11 @@
+namespace ConversionPlugin.Business
+{
+    public interface ITableEntry
+    {
+        /// <summary>
+        /// The pair maps one sensor value to one output value.
+        /// </summary>
+        double SensorValue { get; }
+        double OutputValue { get; }
+    }
+}

@@ -1,0 +1,28 @@
+Partial Class CDtmGUIControl
+    Inherits DtmMainLib.GUI.CJaldetoActiveXInterface
+
+    'Form overrides dispose to clean up the component list.
+    Protected Overloads Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing Then
+            If Not (components Is Nothing) Then
+                components.Dispose()
+            End If
+        End If
+        MyBase.Dispose(disposing)
+    End Sub
+
+    'Required by the Windows Form Designer
+    Private components As System.ComponentModel.IContainer
+
+    'NOTE: The following procedure is required by the Windows Form Designer
+
+    'You can modify it using the Windows Form Designer.  Do not modify it
+    'using the code editor.
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        components = New System.ComponentModel.Container
+        Me.Name = "CDtmGUIControl"
+        Me.Size = New System.Drawing.Size(776, 640)
+
+    End Sub
+End Class
