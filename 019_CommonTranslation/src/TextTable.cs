@@ -120,6 +120,10 @@ namespace Common.Translation
 
         public virtual void LoadFromResources(Stream[] streams)
         {
+            foreach (Stream textResource in streams)
+            {
+                CreateDictionary(textResource);
+            }
         }
 
         private IDictionary<string, string> GetDictionary(string language)

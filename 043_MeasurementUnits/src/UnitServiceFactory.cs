@@ -26,7 +26,7 @@ namespace MeasurementUnits
             IUnitService unitService = null;
             switch(busType)
             {
-                case BusType.Hart:
+                case BusType.HART:
                     unitService = new UnitService(new HartUnitTable());
                     break;
             }

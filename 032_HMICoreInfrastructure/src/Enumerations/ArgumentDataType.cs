@@ -26,6 +26,11 @@ namespace HMI.Core.Infrastructure.Enumerations
         /// <summary> 
         /// Represents the array type argument data type. 
         /// </summary>
-        Array
+        Array,
+
+        /// <summary>
+        /// Represents a group (record) argument data type whose members are numbered from 1.
+        /// </summary>
+        object2
     }
 }

@@ -27,5 +27,10 @@ namespace HMI.Core.Infrastructure.Enumerations
         /// Mobile.
         /// </summary>
         Mobile,
+
+        /// <summary>
+        /// A host process of its own, apart from the device tool.
+        /// </summary>
+        Process,
     }
 }

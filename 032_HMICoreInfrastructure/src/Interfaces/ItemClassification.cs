@@ -32,6 +32,11 @@ namespace HMI.Core.Infrastructure.Interfaces
         UI_PLUGIN                     = 0x8,
 
         /// <summary>
+        /// Read only.
+        /// </summary>
+        Cannot_Write                  = 0x10,
+
+        /// <summary>
         /// NE107.
         /// </summary>
         NE107                         = 0x100,

@@ -13,7 +13,7 @@ namespace Communication.Extensions
         /// Values are written into the caller's arguments, and the task finishes only after that,
         /// so awaiting it is enough to see the new values.
         /// </summary>
-        public static Task<RequestStatus> ReadAsync (this IDeviceCommunication devCom, IArgument[] arguments, int maxAge, string pluginId)
+        public static Task<RequestStatus> ReadAsync (this IDeviceCommunication devCom, IArgument[] arguments, int maxAge = -1, string pluginId = null)
         {
             var tcs = new TaskCompletionSource<RequestStatus> ();
             devCom.ReadAsync (arguments, delegate (System.Collections.Generic.IEnumerable<ArgumentResult> results, RequestStatus status) 
@@ -47,7 +47,7 @@ namespace Communication.Extensions
                                     {
                                         tcs.SetResult (status);
                                     }
-                              }, 1, pluginId);
+                              }, maxAge, pluginId);
             return tcs.Task;
         }
 

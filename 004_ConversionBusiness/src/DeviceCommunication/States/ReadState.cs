@@ -34,10 +34,10 @@ namespace Conversion.Business.DeviceCommunication.States
 			var payLoad = ParentStateMachine.Payload as DeviceComunicationPayload;
 
 			// If the device is still online this counts as a real failure; if it is offline the
-			// machine is left Pending.
+			// machine is left Offline.
 			ParentStateMachine.Status = DeviceAccess.OnlineAccess.ConnectionState.Online
-				? StateMachineStatus.StateFailed
-				: StateMachineStatus.Pending; 
+				? StateMachineStatus.Failure
+				: StateMachineStatus.Offline; 
 
 			// Going back to StartReadState lets the same read run again.
 			ParentStateMachine.CurrentState = new StartReadState(Arguments, DeviceAccess, ParentStateMachine);
@@ -47,7 +47,7 @@ namespace Conversion.Business.DeviceCommunication.States
 		{
 			base.OnOnlineReadSucceeded();
 			((DeviceComunicationPayload)ParentStateMachine.Payload).ArgumentGroup = Arguments;
-			ParentStateMachine.Status = StateMachineStatus.StateSucceeded;
+			ParentStateMachine.Status = StateMachineStatus.Success;
 			ParentStateMachine.CurrentState = new StartReadState(Arguments, DeviceAccess, ParentStateMachine);
 		}
 	}

@@ -23,7 +23,7 @@ namespace Conversion.Business.DeviceCommunication.States
 		public override void Act()
 		{
 			// Marks the machine Running before the actual read state takes over.
-			ParentStateMachine.Status = StateMachineStatus.Running;
+			ParentStateMachine.Status = StateMachineStatus.Active;
 			ParentStateMachine.CurrentState = new ReadState(Arguments, DeviceAccess, ParentStateMachine);
 		}		
 	}

@@ -34,10 +34,10 @@ namespace Conversion.Business.DeviceCommunication.States
 			var payLoad = ParentStateMachine.Payload as DeviceComunicationPayload;
 			
 			// If the device is still online this counts as a real failure; if it is offline the
-			// machine is left Pending.
+			// machine is left Offline.
 			ParentStateMachine.Status = DeviceAccess.OnlineAccess.ConnectionState.Online
-				? StateMachineStatus.StateFailed
-				: StateMachineStatus.Pending;			
+				? StateMachineStatus.Failure
+				: StateMachineStatus.Offline;			
 			
 			// Going back to StartWriteState lets the same write run again.
 			ParentStateMachine.CurrentState = new StartWriteState(Arguments, DeviceAccess, ParentStateMachine);
@@ -47,7 +47,7 @@ namespace Conversion.Business.DeviceCommunication.States
 		{
 			base.OnOnlineWriteSucceeded();
 			((DeviceComunicationPayload)ParentStateMachine.Payload).ArgumentGroup = Arguments;
-			ParentStateMachine.Status = StateMachineStatus.StateSucceeded;
+			ParentStateMachine.Status = StateMachineStatus.Success;
 			ParentStateMachine.CurrentState = new StartWriteState(Arguments, DeviceAccess, ParentStateMachine);
 		}
 	}

@@ -20,21 +20,21 @@ namespace Conversion.Business.LevelDevice.FF
 			LevelFFConversionType convType = (LevelFFConversionType)int.Parse(convInfo.Value);
 
 			// Any other conversion type returns null.
-			if (convType == LevelFFConversionType.LevelInt)
+			if (convType == LevelFFConversionType.Liniarization)
 			{
 				// Returns the entry in the unit list whose Value equals the device's current unit,
 				// or null if none does.
 				outputUnit = contract.LengthsUnits.FirstOrDefault(u => u.Value == contract.LengthUnit.Value);
 			}
-			else if (convType == LevelFFConversionType.VolumeInt)
+			else if (convType == LevelFFConversionType.Volume)
 			{
 				outputUnit = contract.VolumeUnits.FirstOrDefault(u => u.Value == contract.VolumeUnit.Value);
 			}
-			else if (convType == LevelFFConversionType.MassInt)
+			else if (convType == LevelFFConversionType.Mass)
 			{
 				outputUnit = contract.MassUnits.FirstOrDefault(u => u.Value == contract.MassUnit.Value);
 			}
-			else if (convType == LevelFFConversionType.VolumetricFlowInt)
+			else if (convType == LevelFFConversionType.VolumeFlow)
 			{
 				outputUnit = contract.VolumeFlowUnits.FirstOrDefault(u => u.Value == contract.VolumeFlowUnit.Value);
 			}

@@ -48,18 +48,18 @@ namespace Utils.Communication.Read
             return true;
         }
         /// <summary>
-        /// Only FailEnd and SuccessfullEnd notify; any other status, such as ErrorEnd or Busy, is
-        /// acknowledged silently.
+        /// Only Offline and Success notify; any other status is acknowledged silently (a failure
+        /// comes to NotifyFailure).
         /// </summary>
         public bool NotifySuccess (IPayload payload)
         {
             // Assumes the payload implements IPayloadUtils; otherwise the success branch throws.
             var payloadUtile = payload as IPayloadUtils;
-            if (StateMachine.Status == StateMachineStatus.FailEnd)
+            if (StateMachine.Status == StateMachineStatus.Offline)
             {
                 DataReadFailed?.Invoke ();
             }
-            else if (StateMachine.Status == StateMachineStatus.SuccessfullEnd)
+            else if (StateMachine.Status == StateMachineStatus.Success)
             {
                 DataReadSuccessfull?.Invoke (payloadUtile.DataBlock);
             }

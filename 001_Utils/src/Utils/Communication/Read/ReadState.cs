@@ -13,7 +13,7 @@ namespace Utils.Communication.Read
         {
         }
         /// <summary>
-        /// Going offline is reported as FailEnd without trying a read.
+        /// Going offline is reported as Offline without trying a read.
         /// </summary>
         public override void Act ()
         {
@@ -26,7 +26,7 @@ namespace Utils.Communication.Read
             }
             else
             {
-                ParentStateMachine.Status = StateMachineStatus.FailEnd;
+                ParentStateMachine.Status = StateMachineStatus.Offline;
                 ParentStateMachine.CurrentState = new StartReadState (Arguments as IServiceArguments, DeviceAccess, ParentStateMachine);
             }
         }
@@ -34,20 +34,19 @@ namespace Utils.Communication.Read
         {
             Logger.Error ("ReadState -> OnOnlineReadFailed");
             base.OnOnlineReadFailed ();
-            // A failure while still online counts as ErrorEnd, which ReadBusiness does not report;
-            // only an offline failure becomes FailEnd.
-            ParentStateMachine.Status = DeviceAccess.OnlineAccess.ConnectionState.Online ? StateMachineStatus.ErrorEnd : StateMachineStatus.FailEnd;
+            // A failure while still online counts as Failure; an offline failure becomes Offline.
+            ParentStateMachine.Status = DeviceAccess.OnlineAccess.ConnectionState.Online ? StateMachineStatus.Failure : StateMachineStatus.Offline;
             ParentStateMachine.CurrentState = new StartReadState (Arguments as IServiceArguments, DeviceAccess, ParentStateMachine);
         }
         protected override void OnOnlineReadSucceeded ()
         {
             Logger.Info ("ReadState -> OnOnlineReadSucceeded");
             base.OnOnlineReadSucceeded ();
-            // Data is copied into the payload before the status turns to SuccessfullEnd, so a
+            // Data is copied into the payload before the status turns to Success, so a
             // listener reading the data on success sees it updated.
             var payload = (ParentStateMachine.Payload as IPayloadUtils);
             payload.UpdateData (Arguments as IServiceArguments);
-            ParentStateMachine.Status = StateMachineStatus.SuccessfullEnd;
+            ParentStateMachine.Status = StateMachineStatus.Success;
             // Every outcome returns to a new StartReadState so the machine is ready for the next
             // Read.
             ParentStateMachine.CurrentState = new StartReadState (Arguments as IServiceArguments, DeviceAccess, ParentStateMachine);

@@ -14,12 +14,12 @@ namespace Utils.Communication.Read
             Logger.Info("StartReadState DeviceAccess online: " + DeviceAccess.OnlineAccess.ConnectionState.Online);
         }
         /// <summary>
-        /// Marks the machine Busy and hands over to ReadState, which does the actual device access.
+        /// Marks the machine Active and hands over to ReadState, which does the actual device access.
         /// </summary>
         public override void Act ()
         {
             Logger.Info ("StartReadState -> Act");
-            ParentStateMachine.Status = StateMachineStatus.Busy;
+            ParentStateMachine.Status = StateMachineStatus.Active;
             ParentStateMachine.CurrentState = new ReadState (Arguments as IServiceArguments, DeviceAccess, ParentStateMachine);
         }
     }

@@ -52,16 +52,16 @@ namespace HMI.Runtime.Utils.Infrastructure
         {
             switch (logLevel)
             {
-                case LogLevel.Debug:
+                case LogLevel.DEBUG:
                     log.Debug(MakeLogLine(timeStamp, text, e));
                     break;
-                case LogLevel.Info:
+                case LogLevel.INFO:
                     log.Info(MakeLogLine(timeStamp, text, e));
                     break;
-                case LogLevel.Warning:
+                case LogLevel.WARN:
                     log.Warn(MakeLogLine(timeStamp, text, e));
                     break;
-                case LogLevel.Error:
+                case LogLevel.ERROR:
                 // Unknown levels are logged as errors.
                 default:
                     log.Error(MakeLogLine(timeStamp, text, e));
