@@ -16,7 +16,23 @@ namespace Common.Translation
         private const string LanguageXMLTextNameTag = "Name";
         private const string LanguageXMLTag = "_LANGUAGE";
         private IDictionary<string, IDictionary<string, string>> dictionaries;
-        public string CurrentLanguage { get; set; }
+        private string currentLanguage;
+
+        /// <summary>
+        /// Setting another language raises LanguageChanged.
+        /// </summary>
+        public string CurrentLanguage
+        {
+            get { return currentLanguage; }
+            set
+            {
+                if (currentLanguage != value)
+                {
+                    currentLanguage = value;
+                    InvokeLanguageChanged();
+                }
+            }
+        }
         public TextTable(string currentLanguage, IEnumerable<Stream> textResources)
         {
             this.CurrentLanguage = currentLanguage;
