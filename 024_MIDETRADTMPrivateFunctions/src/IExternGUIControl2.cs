@@ -1,11 +1,11 @@
 namespace MIDETRA.DTM.PrivateFunctions
 {
     /// <summary>
-    /// Implementers must also satisfy every member of Interfaces.IExternGUIControl.
+    /// Implementers must also satisfy every member of IExternGUIControl.
     /// </summary>
-    public interface IExternGUIControl2:Interfaces.IExternGUIControl
+    public interface IExternGUIControl2:IExternGUIControl
     {
-        event OpenDTMFunctionNodeRequestedEventHandler OpenDTMFunctionNodeRequestedEvent;
-        event ReadWriteRequestedEventHandler ReadWriteRequestedEvent;
+        new event OpenDTMFunctionNodeRequestedEventHandler OpenDTMFunctionNodeRequestedEvent;
+        new event ReadWriteRequestedEventHandler ReadWriteRequestedEvent;
     }
 }
