@@ -2,6 +2,8 @@ Option Strict On
 
 Imports System.Xml
 
+Namespace Global.MIDETRA.DTM.Global.Tracing
+
 ''' <summary>
 ''' Klasse zum Kapseln eines XML-Konfigurationsdokumentes.
 ''' </summary>
@@ -148,3 +150,4 @@ Public Class CConfigFile
     End Property
 
 End Class 'CConfigFile
+End Namespace

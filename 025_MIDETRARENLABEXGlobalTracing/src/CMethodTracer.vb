@@ -2,6 +2,8 @@ Imports System.Runtime.InteropServices
 Imports System.Reflection
 Imports System.Threading
 
+Namespace Global.MIDETRA.DTM.Global.Tracing
+
 ''' <summary>
 ''' Hilfsklasse zur vereinfachten Verfolgung von Methodenaufrufen, die 
 ''' selbst - durch Verwendung des Attribut-Mechanismus - eine (semi-)
@@ -45,10 +47,24 @@ Public Class CMethodTracer
 
     ''' <summary>
     ''' This is the native Windows thread id, not the managed thread id. It keys the per-thread
-    ''' stacks and appears in every output line.
+    ''' stacks and appears in every output line. Where KERNEL32 is not at hand, CurrentThreadId
+    ''' gives the managed thread id instead.
     ''' </summary>
     <DllImport("KERNEL32.DLL")> _
     Private Shared Function GetCurrentThreadId() As Integer
+    End Function
+
+    Private Shared m_bNativeThreadId As Boolean = True
+
+    Private Shared Function CurrentThreadId() As Integer
+        If m_bNativeThreadId Then
+            Try
+                Return GetCurrentThreadId()
+            Catch ex As Exception When TypeOf ex Is DllNotFoundException OrElse TypeOf ex Is EntryPointNotFoundException
+                m_bNativeThreadId = False
+            End Try
+        End If
+        Return Thread.CurrentThread.ManagedThreadId
     End Function
 
     ''' <summary>
@@ -70,7 +86,7 @@ Public Class CMethodTracer
     ''' </summary>
     Private Function GetMethods() As Stack
         ' Die unterschiedlichen Threads erkennen
-        Dim aThreadID = GetCurrentThreadId()
+        Dim aThreadID = CurrentThreadId()
         ' One stack is created lazily per thread id, so nesting on one thread never mixes with
         ' another. Stacks stay in the table for the life of the instance.
         GetMethods = CType(m_ThreadMethods(aThreadID), Stack)
@@ -162,7 +178,7 @@ Public Class CMethodTracer
                 Dim sThreadName As String = Thread.CurrentThread.Name
                 If sThreadName Is Nothing Then sThreadName = "(unnamed)" 'NON-NLS
                 ' The source reads like "Title (Thread 1234, 'Main')".
-                .TraceMessage(aMessage, aSeverity, String.Format("{2} (Thread {0}, '{1}')", GetCurrentThreadId.ToString, sThreadName, aSource), preserveNewLines) 'NON-NLS
+                .TraceMessage(aMessage, aSeverity, String.Format("{2} (Thread {0}, '{1}')", CurrentThreadId.ToString, sThreadName, aSource), preserveNewLines) 'NON-NLS
                 If aIndents > 0 Then .IndentLevel += aIndents
             End With
         End If
@@ -446,3 +462,4 @@ Public Class CMethodTracer
     Public Delegate Sub DEnterLeaveMethod(ByVal aMethod As MethodBase, ByVal aCallDepth As Integer)
 
 End Class 'CMethodTracer
+End Namespace
