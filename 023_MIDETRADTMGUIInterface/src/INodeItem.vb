@@ -14,10 +14,22 @@ End Enum
 
 Namespace Remoting
 ''' <summary>
+''' The members that the GUI shows for every element of the parameter tree.
+''' </summary>
+Public Interface IGUIElement
+    ReadOnly Property ToolTipText(ByVal aNode As IGUINavigationNode) As String
+    ReadOnly Property State() As ParameterState
+    ReadOnly Property StateErrorText() As String
+    ReadOnly Property ValueIconIndex() As Integer
+    ReadOnly Property ParameterIconIndex() As Integer
+End Interface
+
+''' <summary>
 ''' Beschreibung der NodeItem-Schnittstelle,
 ''' d.h. aller Parameter und Separatoren im Baum der IODD-Geräteparameter
 ''' </summary>
 Public Interface IGUIParameter
+    Inherits IGUIElement
     ReadOnly Property Name() As String
     ReadOnly Property Value() As String
     ReadOnly Property TimeStamp() As Date
@@ -43,7 +55,6 @@ Public Interface IGUIParameter
     ReadOnly Property UiLabel(ByVal aNode As IGUINavigationNode) As String
     ReadOnly Property ShortName() As String
     ReadOnly Property Help() As String
-    ReadOnly Property ToolTipText(ByVal aNode As IGUINavigationNode) As String
 
     ReadOnly Property Unit() As String
     ReadOnly Property Style() As ParameterStyle
@@ -67,8 +78,6 @@ Public Interface IGUIParameter
     #End Region
 
     #Region "Parameter States"
-    ReadOnly Property State() As ParameterState
-    ReadOnly Property StateErrorText() As String
     ReadOnly Property Source() As ParameterSource
     ''' <summary>
     ''' The edit hooks come as a named pair, both keyed by the client string. IGUINavigationNode
@@ -81,9 +90,7 @@ Public Interface IGUIParameter
 
     #Region "Control Related"
     Function GetExternalControl() As IGUIExternalControl
-    ReadOnly Property ValueIconIndex() As Integer
     ReadOnly Property IsInvalidModified() As Boolean
-    ReadOnly Property ParameterIconIndex() As Integer
     ReadOnly Property IsUpperCase() As Boolean
 
     ''' <summary>

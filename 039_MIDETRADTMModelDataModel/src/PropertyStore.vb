@@ -445,7 +445,7 @@ Public MustInherit Class CAppEnvironment
 
 #Region "Methods"
 
-  Public Overridable Function GetRawTable(ByVal a_strTableName As String) As String(,)
+  Public Overridable Function GetRawTable(ByVal a_strTableName As String) As String(,) Implements MIDETRA.DTM.PrivateFunctions.IAppEnvironment.GetRawTable
     If m_DatabaseProvider Is Nothing Then Return Nothing
     Dim lTable As LANTAVIA.Libraries.VirtDatabase.CDatabaseTable
     lTable = m_DatabaseProvider.GetTable(a_strTableName)
