@@ -181,36 +181,44 @@ namespace HMI.Core.Components.Business.StateMachine
                 this.waiting = null;
             }
 
-            answerHandler();
-            this.Execute(false);
+            this.Execute(false, answerHandler);
         }
 
-        private void Execute(bool firstState)
+        /// <summary>
+        /// Runs the device's answer (if any) and the states that follow, until a state waits for the
+        /// device or the run ends; a state that throws ends the run as a Failure.
+        /// </summary>
+        private void Execute(bool firstState, Action answerHandler = null)
         {
-            while (true)
+            IState state = null;
+            try
             {
-                IState state;
-                lock (this.sync)
+                while (true)
                 {
-                    if (this.IsStopped)
+                    if (answerHandler != null)
                     {
-                        return;
+                        answerHandler();
+                        firstState = false;
                     }
 
-                    state = this.CurrentState;
-                    if (state == null || (!firstState && state.IsSimilar(this.initialState)))
+                    lock (this.sync)
                     {
-                        this.running = false;
-                        break;
+                        if (this.IsStopped)
+                        {
+                            return;
+                        }
+
+                        state = this.CurrentState;
+                        if (state == null || (!firstState && state.IsSimilar(this.initialState)))
+                        {
+                            this.running = false;
+                            break;
+                        }
+
+                        this.acting = state;
+                        this.answerWhileActing = null;
                     }
 
-                    this.acting = state;
-                    this.answerWhileActing = null;
-                }
-
-                Action answerHandler;
-                try
-                {
                     state.Act();
                     lock (this.sync)
                     {
@@ -223,23 +231,20 @@ namespace HMI.Core.Components.Business.StateMachine
                         }
                     }
 
-                    answerHandler?.Invoke();
+                    firstState = false;
                 }
-                catch (Exception e)
+            }
+            catch (Exception e)
+            {
+                Logger.Error("StateMachine: " + state?.GetType().Name + " failed", e);
+                lock (this.sync)
                 {
-                    Logger.Error("StateMachine: " + state.GetType().Name + " failed", e);
-                    lock (this.sync)
-                    {
-                        this.acting = null;
-                        this.running = false;
-                    }
-
-                    this.Status = StateMachineStatus.Failure;
-                    this.CurrentState = this.initialState;
-                    break;
+                    this.acting = null;
+                    this.running = false;
                 }
 
-                firstState = false;
+                this.Status = StateMachineStatus.Failure;
+                this.CurrentState = this.initialState;
             }
 
             this.UpdateAttachments();
