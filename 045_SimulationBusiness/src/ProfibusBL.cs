@@ -125,7 +125,7 @@ namespace Simulation.Business
             // Any non-Ok overall status is reported as a read failure.
             context.DeviceAccess.OnlineAccess.DeviceCommunication.ReadAsync(argumentsToRead, new ReadRequestCompleted((readResults, overallReadStatus) =>
             {
-                if (overallReadStatus == RequestStatus.Ok)
+                if (overallReadStatus == RequestStatus.Success)
                 {
                     List<ArgumentResult> internreadResults = new List<ArgumentResult>();
 
@@ -169,7 +169,7 @@ namespace Simulation.Business
             argumentsToRead.Add(dcArguments.totLowLimitWarning);
             context.DeviceAccess.OnlineAccess.DeviceCommunication.ReadAsync(argumentsToRead, new ReadRequestCompleted((readResults, overallReadStatus) =>
             {
-                if (overallReadStatus == RequestStatus.Ok)
+                if (overallReadStatus == RequestStatus.Success)
                 {
                     List<ArgumentResult> internreadResults = new List<ArgumentResult>();
 
@@ -213,7 +213,7 @@ namespace Simulation.Business
             argumentsToRead.Add(dcArguments.aoChannel);
             context.DeviceAccess.OnlineAccess.DeviceCommunication.ReadAsync(argumentsToRead, new ReadRequestCompleted((readResults, overallReadStatus) =>
             {
-                if (overallReadStatus == RequestStatus.Ok)
+                if (overallReadStatus == RequestStatus.Success)
                 {
                     List<ArgumentResult> internreadResults = new List<ArgumentResult>();
 
@@ -312,7 +312,7 @@ namespace Simulation.Business
             {
                 context.DeviceAccess.OnlineAccess.DeviceCommunication.ReadAsync(argumentsToRead, new ReadRequestCompleted((readResults, overallReadStatus) =>
                 {
-                    if (overallReadStatus == RequestStatus.Ok)
+                    if (overallReadStatus == RequestStatus.Success)
                     {
                         List<ArgumentResult> internreadResults = new List<ArgumentResult>();
 
@@ -347,7 +347,7 @@ namespace Simulation.Business
             {
                 if (argumentResult.CommunicationId == commId)
                 {
-                    return argumentResult.Data.Value;
+                    return argumentResult.Data.Value.ToString();
                 }
             }
             // This propagates out of the async completion handler. No failure callback is invoked,
@@ -726,7 +726,7 @@ namespace Simulation.Business
             {
                 context.DeviceAccess.OnlineAccess.DeviceCommunication.WriteAsync(argumentsToWrite, new WriteRequestCompleted((writeResults, writeStatus) =>
                 {
-                    if (writeStatus == RequestStatus.Ok)
+                    if (writeStatus == RequestStatus.Success)
                     {
                         OnWriteRequestSucceded();
                     }
@@ -819,7 +819,7 @@ namespace Simulation.Business
             {
                 context.DeviceAccess.OnlineAccess.DeviceCommunication.WriteAsync(argumentsToWrite, new WriteRequestCompleted((writeResults, writeStatus) =>
                 {
-                    if (writeStatus == RequestStatus.Ok)
+                    if (writeStatus == RequestStatus.Success)
                     {
                         OnWriteRequestSucceded();
                     }

@@ -163,7 +163,7 @@ namespace Simulation.UI.WinForms.ViewModels
                                                                                       string.Empty),
                                                                this.textTable.GetText(KeySimulation,
                                                                                       string.Empty),
-                                                               ShowMessageDialogButtons.Ok,
+                                                               ShowMessageDialogButtons.OK,
                                                                ShowMessageDialogIcon.Error,
                                                                ShowMessageDialogDefaultButton.Button1);
 
@@ -205,7 +205,7 @@ namespace Simulation.UI.WinForms.ViewModels
                         {
                             GlobalMethods.ShowMessage(this.env, this.textTable.GetText(KeyUnableToReadSimulationValues, string.Empty),
                                     this.textTable.GetText(KeySimulation,string.Empty),
-                                    ShowMessageDialogButtons.Ok,
+                                    ShowMessageDialogButtons.OK,
                                     ShowMessageDialogIcon.Error,
                                     ShowMessageDialogDefaultButton.Button1);
 
@@ -274,7 +274,7 @@ namespace Simulation.UI.WinForms.ViewModels
             {
                 GlobalMethods.ShowMessage(this.env, this.textTable.GetText(KeyCannotWriteSimulationValues, string.Empty),
                     this.textTable.GetText(KeySimulation, string.Empty),
-                    ShowMessageDialogButtons.Ok,
+                    ShowMessageDialogButtons.OK,
                     ShowMessageDialogIcon.Error,
                     ShowMessageDialogDefaultButton.Button1);
             }

@@ -116,11 +116,11 @@ namespace Simulation.UI.WinForms.ViewModels
 				// modes disable it.
 				switch (simulationData.targetMode)
 				{
-					case ProfibusModeValues.AUTO:
+					case GlobalConst.Automatic:
 						return false;
-					case ProfibusModeValues.MANUAL:
+					case GlobalConst.Manual:
 						return true;
-					case ProfibusModeValues.FAILSAFE_MODE:
+					case GlobalConst.OutOfService:
 						return false;
 					default:
 						return false;

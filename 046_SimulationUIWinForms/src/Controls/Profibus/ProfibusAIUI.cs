@@ -1,7 +1,6 @@
 using System;
 using System.Windows.Forms;
 using Simulation.Business.Interfaces;
-using Simulation.Business.Profibus;
 using Simulation.UI.WinForms.ViewModels;
 using Simulation.UI.WinForms.ViewModels.Interfaces;
 using HMI.Core.Infrastructure.Interfaces;
