@@ -9,7 +9,7 @@ namespace Common.Translation
     /// <summary>
     /// Holds one text table per language, filled from XML streams at construction.
     /// </summary>
-    public class TextTable : ITextTable
+    public class TextTable : MarshalByRefObject, ITextTable
     {
         private const string DefaultLanguageCode = "eng";
         private const string LanguageXMLTextIdTag = "ID";

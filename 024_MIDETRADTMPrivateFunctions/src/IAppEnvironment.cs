@@ -24,6 +24,11 @@ namespace MIDETRA.DTM.PrivateFunctions
         string AppPath { get; }
         string UserDataPath { get; }
 
+        /// <summary>
+        /// The folder of the application's own data (settings, logs), the same for every user.
+        /// </summary>
+        string AppDataPath { get; }
+
         CKeyEntryTable GetKeyEntryTable(string aTableName);
 
         /// <summary>

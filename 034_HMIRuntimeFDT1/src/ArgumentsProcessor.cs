@@ -215,7 +215,7 @@ namespace HMI.Runtime.FDT1
                     
                     // Read and visible are the defaults; an ArgumentType given in the XML
                     // overrides the type below.
-                    PluginArgs[i-index].ArgumentType = ArgumentType.Read;
+                    PluginArgs[i-index].ArgumentType = ArgumentType.Textbox;
                     PluginArgs[i-index].DisplayValue = passedArguments[i].DefaultValue;
                     PluginArgs[i-index].IsVisible = true;
 

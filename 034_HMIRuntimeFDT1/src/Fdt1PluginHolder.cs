@@ -6,7 +6,6 @@ using System.Threading;
 using System.Windows.Forms;
 using HMI.Core;
 using HMI.Core.Infrastructure.Interfaces;
-using HMI.Core.Infrastructure.Interfaces.DeviceAccess.Online;
 using HMI.Runtime.FDT1.Remoting;
 using HMI.Runtime.FDT1.Services.Communication;
 using HMI.Runtime.FDT1.Services.Communication.Offline.Gateway;

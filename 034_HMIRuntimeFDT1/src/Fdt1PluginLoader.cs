@@ -66,7 +66,7 @@ namespace HMI.Runtime.FDT1
                 Fdt1PluginHolder pluginHolder = new Fdt1PluginHolder(isRequiredFrameworkInstalled, appDataPath);
                 // The builder returns null for rejected arguments. Communication is still handed
                 // to the holder before that null check.
-                IPluginIdentifier pluginIdentifier = FdtPluginIdentifierBuilder.Build(args, env, HostType.Fdt1, pluginHolder.DataModelBackend, false);
+                IPluginIdentifier pluginIdentifier = FdtPluginIdentifierBuilder.Build(args, env, HostType.FDT1, pluginHolder.DataModelBackend, false);
                 pluginHolder.SetCommunication(env.Communication);
                 if (pluginIdentifier == null)
                 {
@@ -78,7 +78,7 @@ namespace HMI.Runtime.FDT1
                 DtmDeviceConnectionState connectionState = pluginIdentifier.Context.DeviceAccess.OnlineAccess.ConnectionState as DtmDeviceConnectionState;
                 if (connectionState != null)
                 {
-                    if (env.Communication != null && env.Communication.DeviceCommunicationStatus == TDeviceConnectionStatus.Connected)
+                    if (env.Communication != null && env.Communication.DeviceCommunicationStatus == TDeviceConnectionStatus.CMNSTATUS_ACTIVE)
                     {
                         connectionState.Online = true;
                     }
@@ -121,7 +121,7 @@ namespace HMI.Runtime.FDT1
                 // load succeeds.
                 if (!isLoaded & hasFallback)
                 {
-                    pluginIdentifier = FdtPluginIdentifierBuilder.Build(args, env, HostType.Fdt1, pluginHolder.DataModelBackend, true);
+                    pluginIdentifier = FdtPluginIdentifierBuilder.Build(args, env, HostType.FDT1, pluginHolder.DataModelBackend, true);
                     if (pluginIdentifier == null)
                     {
                         return null;

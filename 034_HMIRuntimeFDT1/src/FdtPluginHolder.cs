@@ -1,4 +1,5 @@
 using HMI.Core;
+using HMI.Runtime.Utils;
 using HMI.Runtime.Utils.Infrastructure;
 using System;
 using System.ComponentModel;
@@ -144,6 +145,40 @@ namespace HMI.Runtime.FDT1 {
         }
 
         /// <summary>
+        /// Loads the plugin in this process: finds it, gets its contract, initializes it and shows
+        /// its view in the holder. Only a plugin whose view is a WinForms control can be shown
+        /// here; for any other, and on any failure, false is returned and nothing is shown.
+        /// </summary>
+        public virtual bool LoadPlugin() {
+            if (PluginIdentifier == null) {
+                return false;
+            }
+            try {
+                IUIPlugin uiPlugin = PluginFinder.CreatePluginControl(PluginFinder.FindPluginInterface(PluginIdentifier));
+                Control view = uiPlugin?.PluginView as Control;
+                if (view == null) {
+                    return false;
+                }
+                IContext context = PluginIdentifier.Context;
+                context.HmiContract = new HmiContractProvider().GetContract(uiPlugin.GetRequiredContractType(context.CommunicationBus),
+                    new HmiContractContext(context.Arguments, context.Environment, context.TextTable), PluginIdentifier.HmiContractAssemblyName);
+                if (!uiPlugin.Initialize(context)) {
+                    return false;
+                }
+                view.Dock = DockStyle.Fill;
+                Controls.Add(view);
+                // Closing the holder closes the plugin (StopPlugin raises ClosePluginEvent).
+                ClosePluginEvent += uiPlugin.Close;
+                plugin = uiPlugin;
+                return true;
+            }
+            catch (Exception e) {
+                Logger.Error("Cannot load plugin " + PluginIdentifier.PluginAssemblyName, e);
+                return false;
+            }
+        }
+
+        /// <summary>
         /// Starts the plugin.
         /// </summary>
         public void StartPlugin() {
@@ -224,6 +259,14 @@ namespace HMI.Runtime.FDT1 {
         /// <param name="a_env"></param>
         public virtual void UpdateDataToExternalControl(MIDETRA.DTM.PrivateFunctions.IFunctionArgument[] a_parameters,
           MIDETRA.DTM.PrivateFunctions.IAppEnvironment a_env) {
+        }
+
+        //IExternalGUIControl
+        /// <summary>
+        /// The holder makes no snapshot of itself.
+        /// </summary>
+        public System.Drawing.Bitmap GetSnapshotBitmap() {
+            return null;
         }
 
         /// <summary>

@@ -441,6 +441,15 @@ Public MustInherit Class CAppEnvironment
   Public MustOverride ReadOnly Property UserDataPath() As String Implements MIDETRA.DTM.PrivateFunctions.IAppEnvironment.UserDataPath
   Public MustOverride Function GetPropertyStore(ByVal a_strName As String, ByVal a_bPersistent As Boolean) As MIDETRA.DTM.PrivateFunctions.IPropertyStore Implements MIDETRA.DTM.PrivateFunctions.IAppEnvironment.GetPropertyStore
 
+  ''' <summary>
+  ''' The DTM's folder below the common application data, named after its main assembly.
+  ''' </summary>
+  Public Overridable ReadOnly Property AppDataPath() As String Implements MIDETRA.DTM.PrivateFunctions.IAppEnvironment.AppDataPath
+    Get
+      Return IO.Path.Combine(System.Environment.GetFolderPath(System.Environment.SpecialFolder.CommonApplicationData), MainAssembly.GetName().Name)
+    End Get
+  End Property
+
 #End Region
 
 #Region "Methods"

@@ -152,16 +152,16 @@ namespace HMI.Runtime.FDT1.Services.Environment
                 case HMI.Core.Infrastructure.Enumerations.Severity.Error:
                     dtmSeverity = Severity.TrcError;
                     break;
-                case HMI.Core.Infrastructure.Enumerations.Severity.High:
+                case HMI.Core.Infrastructure.Enumerations.Severity.Critical:
                     dtmSeverity = Severity.TrcHigh;
                     break;
-                case HMI.Core.Infrastructure.Enumerations.Severity.Medium:
+                case HMI.Core.Infrastructure.Enumerations.Severity.Warning:
                     dtmSeverity = Severity.TrcMedium;
                     break;
-                case HMI.Core.Infrastructure.Enumerations.Severity.Low:
+                case HMI.Core.Infrastructure.Enumerations.Severity.Info:
                     dtmSeverity = Severity.TrcLow;
                     break;
-                case HMI.Core.Infrastructure.Enumerations.Severity.Off:
+                case HMI.Core.Infrastructure.Enumerations.Severity.Debug:
                     dtmSeverity = Severity.TrcOff;
                     break;
             }
@@ -286,7 +286,9 @@ namespace HMI.Runtime.FDT1.Services.Environment
         public ShowMessageDialogResult ShowMessage(string message, string caption, ShowMessageDialogButtons buttons, 
             ShowMessageDialogIcon icon, ShowMessageDialogDefaultButton defaultButton)
         {
-            return dtmEnvironment.ShowMessage(message, caption, buttons, icon, defaultButton);
+            // The dialog enums of the HMI have the values of the WinForms ones.
+            return (ShowMessageDialogResult)dtmEnvironment.ShowMessage(message, caption, (System.Windows.Forms.MessageBoxButtons)buttons,
+                (System.Windows.Forms.MessageBoxIcon)icon, (System.Windows.Forms.MessageBoxDefaultButton)defaultButton);
         }
 
         /// <summary>

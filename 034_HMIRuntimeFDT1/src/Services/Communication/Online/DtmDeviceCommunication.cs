@@ -40,7 +40,7 @@ namespace HMI.Runtime.FDT1.Services.Communication.Online
             {
                 if (operationCompletedCallback != null)
                 {
-                    operationCompletedCallback(null, RequestStatus.Failed);
+                    operationCompletedCallback(null, RequestStatus.Failure);
                 }
                 return;
             }
@@ -54,7 +54,7 @@ namespace HMI.Runtime.FDT1.Services.Communication.Online
             {
                 if (operationCompletedCallback != null)
                 {
-                    operationCompletedCallback(null, RequestStatus.Failed);
+                    operationCompletedCallback(null, RequestStatus.Failure);
                 }
                 return;
             }

@@ -56,7 +56,7 @@ namespace HMI.Runtime.FDT1.Services.Communication.Online
             }
 
             OperationCompletedCallback(resultArguments, 
-                completedSuccessfully ? RequestStatus.Ok : RequestStatus.Failed);
+                completedSuccessfully ? RequestStatus.Success : RequestStatus.Failure);
         }
     }
 }

@@ -80,7 +80,7 @@ namespace HMI.Runtime.FDT1.Services.Communication.Online
 
         private void MonitoredArgsReadComplete(IEnumerable<ArgumentResult> readResults, RequestStatus requestStatus)
         {
-            if (requestStatus == RequestStatus.Ok)
+            if (requestStatus == RequestStatus.Success)
             {
                 IList<ArgumentResult> dataToPropagate;
                 

@@ -2,7 +2,6 @@ using HMI.Core.Infrastructure;
 using HMI.Core.Infrastructure.Enumerations;
 using HMI.Core.Infrastructure.Interfaces;
 using HMI.Core.Infrastructure.Interfaces.DeviceAccess;
-using HMI.Core.Infrastructure.Interfaces.DeviceAccess.Online;
 using System;
 using System.Linq;
 
