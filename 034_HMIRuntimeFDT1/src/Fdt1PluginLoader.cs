@@ -187,7 +187,7 @@ namespace HMI.Runtime.FDT1
         /// </summary>
         private static bool IsNetFramework461OrLaterInstalled()
         {
-            using (RegistryKey ndpKey = RegistryKey.OpenRemoteBaseKey(RegistryHive.LocalMachine, "").OpenSubKey("SOFTWARE\\Microsoft\\NET Framework Setup\\NDP\\"))
+            using (RegistryKey ndpKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\\Microsoft\\NET Framework Setup\\NDP\\"))
             {
                 if (ndpKey == null)
                 {

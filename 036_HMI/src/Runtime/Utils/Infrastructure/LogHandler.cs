@@ -103,7 +103,7 @@ namespace HMI.Runtime.Utils.Infrastructure
         {
             // CodeBase is a file URI and still points to the original folder under shadow copying.
             // Uri.LocalPath turns it back into a file path.
-            return new Uri(Path.Combine(Path.GetDirectoryName(Assembly.GetAssembly(typeof(LogHandler)).CodeBase), ConfigFileName)).LocalPath;
+            return Path.Combine(Path.GetDirectoryName(new Uri(Assembly.GetAssembly(typeof(LogHandler)).CodeBase).LocalPath), ConfigFileName);
         }
 
         public void SetLogLevel(LogLevel level)
