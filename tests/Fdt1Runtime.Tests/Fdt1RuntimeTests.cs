@@ -143,5 +143,53 @@ namespace Fdt1Runtime.Tests
             Assert.Equal("9", sp.Value);
             Assert.Equal("7", device.Values["SP_ITEM"]);
         }
+
+        [Fact]
+        public void LoadPlugin_ErrorPaths()
+        {
+            Assert.Null(Fdt1PluginLoader.LoadPlugin(new IFunctionArgument[] { new FunctionArgument("Assembly", "Fdt1Runtime.Tests") }, env));
+
+            // No .NET Framework 4.6.1 is registered here, so an unknown plug-in gets no helper
+            // process: the holder shows the error text.
+            IFunctionArgument[] arguments = Arguments();
+            arguments[1] = new FunctionArgument("View", "NoSuchPlugin");
+            var holder = (FdtPluginHolder)Fdt1PluginLoader.LoadPlugin(arguments, env);
+            Assert.Null(holder.PluginControl);
+            Assert.Contains(holder.Controls.Find("errorMessageLabel", true), c => c.Text == "This function requires the .NET Framework 4.6.1 or later.");
+
+            IContext context = ((TestPlugin)((FdtPluginHolder)Fdt1PluginLoader.LoadPlugin(Arguments(new FunctionArgument("X", "0", "UNKNOWN_ITEM")), env)).PluginControl).Context;
+            List<ArgumentResult> results = Read(context.DeviceAccess.OnlineAccess.DeviceCommunication, context.Arguments[0], out RequestStatus status);
+            Assert.Equal(RequestStatus.Failure, status);
+            Assert.False(results[0].IsValid);
+        }
+
+        [Fact]
+        public void DeviceCommunication_RunsOneTransactionAtATimeAndReportsChangedValues()
+        {
+            IExternGUIControl holder = Fdt1PluginLoader.LoadPlugin(Arguments(new FunctionArgument("PV", "1.5", "PV_ITEM"), new FunctionArgument("SP", "7", "SP_ITEM")), env);
+            IContext context = ((TestPlugin)((FdtPluginHolder)holder).PluginControl).Context;
+            IDeviceCommunication communication = context.DeviceAccess.OnlineAccess.DeviceCommunication;
+
+            device.Answering.Reset();
+            var done = new CountdownEvent(3);
+            var values = new List<string>();
+            foreach (IArgument argument in new[] { context.Arguments[0], context.Arguments[1], context.Arguments[0] })
+            {
+                communication.ReadAsync(new[] { argument }, (r, s) => { lock (values) values.Add((string)r.Single().Data.Value); done.Signal(); }, 0);
+            }
+            device.Answering.Set();
+            Assert.True(done.Wait(5000));
+            Assert.Equal(new[] { "1.5", "7", "1.5" }, values);
+            Assert.Equal(1, device.MostOpenRequests);
+
+            var changes = new List<string>();
+            Guid subscription = communication.CreateSubscription(new[] { context.Arguments[0] }, (r, id) => { lock (changes) changes.Add((string)r.Single().Data.Value); }, 20, true);
+            Thread.Sleep(200);
+            device.Values["PV_ITEM"] = "2.5";
+            WaitFor(() => changes.Count == 1);
+            Thread.Sleep(200);
+            communication.CancelSubscription(subscription);
+            Assert.Equal(new[] { "2.5" }, changes);
+        }
     }
 }

@@ -44,7 +44,7 @@ namespace Fdt1Runtime.Tests
         }
 
         /// <summary>
-        /// Opens the screen of the block in a window; the device answers once it is shown. Its OUT
+        /// Opens the screen of the block in a window; the device answers once Answering is set. Its OUT
         /// value is 33.3 where the arguments say otherwise.
         /// </summary>
         private Control Open(int blockType)
@@ -71,7 +71,6 @@ namespace Fdt1Runtime.Tests
             form.Controls.Add(holder.ExternControl);
             holder.ExternControl.Dock = DockStyle.Fill;
             form.Show();
-            device.Answering.Set();
             return holder.ExternControl;
         }
 
@@ -108,6 +107,7 @@ namespace Fdt1Runtime.Tests
             foreach (int blockType in Blocks.Keys)
             {
                 Control screen = Open(blockType);
+                device.Answering.Set();
                 Fdt1RuntimeTests.WaitFor(() => Shows(screen, "tbx_OutValue", "33.3"));
                 Assert.Equal("Write to device", Find<Button>(screen, "btn_WriteToDevice").Text);
                 form.Close();
@@ -118,6 +118,7 @@ namespace Fdt1Runtime.Tests
         public void AnalogInput_WritesTheTargetModeAndSimulationValuesAndReadsThemBack()
         {
             Control screen = Open(0);
+            device.Answering.Set();
             var simulationValue = Find<TextBox>(screen, "tbx_SimValue");
             Fdt1RuntimeTests.WaitFor(() => Shows(screen, "tbx_OutValue", "33.3"));
 
@@ -144,6 +145,7 @@ namespace Fdt1Runtime.Tests
         {
             Control screen = Open(2);
             device.Values.TryRemove("P1", out string value);
+            device.Answering.Set();
 
             Fdt1RuntimeTests.WaitFor(() => env.Messages.Count == 1);
             Assert.Equal("Simulation: Unable to read the simulation values from the device.", env.Messages[0]);

@@ -72,8 +72,12 @@ namespace HMI.Runtime.FDT1.Services.Communication.Online
             if (!_isRequestInProgress)
             {
                 _isRequestInProgress = true;
-                // The same argument list is reused for every poll, so each
-                // DtmTransactionArgument's Result is left over from the previous read.
+                // The same argument list is reused for every poll, so the results of the
+                // previous read are cleared first.
+                foreach (var transactionArgument in _transactionArguments)
+                {
+                    transactionArgument.Result = null;
+                }
                 _transactionsHandler.CreateReadTransaction(_transactionArguments, MonitoredArgsReadComplete);
             }
         }
