@@ -8,7 +8,7 @@ Imports MIDETRA.DTM.FDT.Runtime.CRTDtmFunctions
 Imports MIDETRA.DTM.DeviceDTM.Business
 
 Imports MIDETRA.DTM.Global.Tracing
-Imports SAMSON.TurboDataSet
+Imports IXRIRIO.TurboDataSet
 Imports JALDETO.MaintenanceWindow
 
 Namespace DtmMainPrototypes

@@ -137,7 +137,7 @@ Namespace GUI
         ''' Sets the language.
         ''' </summary>
         ''' <param name="a_translator">The translator to be used.</param>
-        Public Sub SetLanguage(ByVal a_translator As CJaldetoPrivateGUITranslator) Implements Controls.IJaldetoCtrl.SetLanguage
+        Public Overloads Sub SetLanguage(ByVal a_translator As CJaldetoPrivateGUITranslator) Implements Controls.IJaldetoCtrl.SetLanguage
             ' The caption is only replaced when a key has been set; otherwise the current text,
             ' including one set through Caption, is kept.
             If Not m_TranslatorKey Is String.Empty Then
