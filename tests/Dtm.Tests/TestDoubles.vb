@@ -97,22 +97,35 @@ End Class
 
 ''' <summary>
 ''' The device behind ICommunication: reads answer the stored values, writes store them, and an
-''' item listed in Failing answers with its response code. Answers come at once.
+''' item listed in Failing answers with its response code. Answers come at once, or, while Hold
+''' is set, when Release is called.
 ''' </summary>
 Public Class TestCommunication
     Implements ICommunication
 
     Public ReadOnly Property Store As New Dictionary(Of String, String)
     Public ReadOnly Property Failing As New Dictionary(Of String, Byte)
-    Public ReadOnly Property Requests As New List(Of String)
+    Public Property Hold As Boolean
+    Private m_Held As New List(Of Action)
 
     Public Event ReadAsyncEvent As ReadAsyncEventHandler Implements ICommunication.ReadAsyncEvent
     Public Event WriteAsyncEvent As WriteAsyncEventHandler Implements ICommunication.WriteAsyncEvent
     Public Event ErrorAsyncEvent As ErrorAsyncEventHandler Implements ICommunication.ErrorAsyncEvent
 
+    Public Sub Release()
+        Hold = False
+        For Each answer As Action In m_Held
+            answer()
+        Next
+        m_Held.Clear()
+    End Sub
+
     Public Sub readAsyncGroup(ByVal aItems() As String) Implements ICommunication.readAsyncGroup
+        If Hold Then
+            m_Held.Add(Sub() readAsyncGroup(aItems))
+            Return
+        End If
         For Each item As String In aItems
-            Requests.Add("read " & item)
             If Failing.ContainsKey(item) Then
                 RaiseEvent ErrorAsyncEvent(New TestItemEventArgs(item, Nothing, Failing(item)))
             Else
@@ -122,8 +135,11 @@ Public Class TestCommunication
     End Sub
 
     Public Sub writeAsyncGroup(ByVal aItems() As String, ByVal aValues() As String) Implements ICommunication.writeAsyncGroup
+        If Hold Then
+            m_Held.Add(Sub() writeAsyncGroup(aItems, aValues))
+            Return
+        End If
         For i As Integer = 0 To aItems.Length - 1
-            Requests.Add("write " & aItems(i))
             If Failing.ContainsKey(aItems(i)) Then
                 RaiseEvent ErrorAsyncEvent(New TestItemEventArgs(aItems(i), Nothing, Failing(aItems(i))))
             Else
