@@ -128,7 +128,7 @@ namespace HMI.Controls.WPF.Containers.NotificationContainer
             }
         }
 
-        private bool IsTimoutView
+        public bool IsTimoutView
         {
             get
             {
@@ -207,6 +207,22 @@ namespace HMI.Controls.WPF.Containers.NotificationContainer
                 hideNotificationTimer.Stop();
                 hideNotificationTimer.Tick -= HideNotificationTimer_Tick;
             }                
+        }
+
+        private ICommand buttonClickCommand;
+        /// <summary>
+        /// Bound to the view's NotificationCommandClick: a click on a button ends a timeout view.
+        /// </summary>
+        public ICommand ButtonClickCommand
+        {
+            get
+            {
+                if (buttonClickCommand == null)
+                {
+                    buttonClickCommand = new DelegateCommand(o => HideTimeoutView());
+                }
+                return buttonClickCommand;
+            }
         }
 
         public ICommand commandYes;

@@ -1,5 +1,4 @@
 using HMI.Core;
-using HMI.Core.Helpers;
 using HMI.Core.Infrastructure;
 using HMI.Core.Infrastructure.Interfaces;
 using HMI.UI.Utils;
@@ -37,7 +36,7 @@ namespace HMI.Controls.WPF.Containers.ParametersControl.Controls
             DisableChangeNotification = true;
         }
 
-        public HmiParameterControl(IArgument arg, ITextTable txtTable, IHmiParameterChangedNotifier paramChangedNotifier) : this()
+        public HmiParameterControl(IArgument arg, ITextTable txtTable, IHmiParameterChangedNotifier paramChangedNotifier = null) : this()
         {
             TextTable = txtTable;
             HasMinValue = false;
@@ -62,7 +61,7 @@ namespace HMI.Controls.WPF.Containers.ParametersControl.Controls
 
         }
 
-        public HmiParameterControl(string label, string value, string dispValue, string unit) : this()
+        public HmiParameterControl(string label, string value = null, string dispValue = null, string unit = null) : this()
         {
             LabelText = label;
             Value = value;
@@ -237,13 +236,13 @@ namespace HMI.Controls.WPF.Containers.ParametersControl.Controls
 
         private static ParameterType IArgumetTypeToHmiArgumentType(ArgumentType argType)
         {
-            if (argType == ArgumentType.String)
+            if (argType == ArgumentType.Textbox)
                 return ParameterType.Textbox;
-            if (argType == ArgumentType.Number)
+            if (argType == ArgumentType.Numeric)
                 return ParameterType.Numeric;
-            if (argType == ArgumentType.ComboList)
+            if (argType == ArgumentType.Listbox)
                 return ParameterType.Listbox;
-            if (argType == ArgumentType.Combo)
+            if (argType == ArgumentType.Combobox)
                 return ParameterType.Combobox;
             if (argType == ArgumentType.Separator)
                 return ParameterType.Separator;
