@@ -36,7 +36,7 @@ namespace ConversionPlugin.Business
         void ReadSensorAsync(ReadSensorCompleted readSensorCompleted);
         void ReadTableUnitsAsync(ReadTableUnitsCompleted readTableUnitsCompleted, bool readCached);
         void WriteTableUnitsAsync(ITableUnits units, WriteTableUnitsCompleted writeTableUnitsCompleted);
-        void ReadTableAsync(ReadTableCompleted readTableCompleted, bool readCached);
+        void ReadTableAsync(ReadTableCompleted readTableCompleted, bool readCached = false);
         void WriteTableAsync(ITableUnits units, TableEntries entries, bool isTableActive, WriteTableCompleted writeTableCompleted);
         void DeleteTableAsync(ITableUnits units, bool isTableActive, DeleteTableCompleted deleteTableCompleted);
     }

@@ -2,8 +2,6 @@ namespace ConversionPlugin.Business
 {
    using HMI.Core.Infrastructure.Interfaces.StateMachine.Data;
 
-   using ITable = ConversionPlugin.Business.ITable;
-
    /// <summary>
    /// Carries the units between a state machine and its states; the states fill it in place.
    /// </summary>

@@ -36,7 +36,7 @@ namespace ConversionPlugin.Business.HART
       protected override void OnOnlineReadFailed()
       {
          base.OnOnlineReadFailed();
-         this.ParentStateMachine.Status = StateMachineStatus.Error;
+         this.ParentStateMachine.Status = StateMachineStatus.Failure;
          // On failure the machine returns to an idle start state with no next state.
          this.ParentStateMachine.CurrentState = new StartState(this.Arguments, this.DeviceAccess, this.ParentStateMachine, null);
       }
@@ -48,7 +48,7 @@ namespace ConversionPlugin.Business.HART
          units.SensorValue = this.contractTable.SensorUnit.Value;
          units.OutputValue = this.contractTable.OutputUnit.Value;
 
-         this.ParentStateMachine.Status = StateMachineStatus.Finished;
+         this.ParentStateMachine.Status = StateMachineStatus.Success;
          this.ParentStateMachine.CurrentState = new StartState(this.Arguments, this.DeviceAccess, this.ParentStateMachine, null);
       }
    }

@@ -19,7 +19,7 @@ namespace ConversionPlugin.Business.HART
 
       public override void Act()
       {
-         this.ParentStateMachine.Status = StateMachineStatus.Running;
+         this.ParentStateMachine.Status = StateMachineStatus.Active;
          // A null next state leaves the machine with nothing further to run.
          this.ParentStateMachine.CurrentState = this.nextState;
          // Reports zero progress each time the machine is started.

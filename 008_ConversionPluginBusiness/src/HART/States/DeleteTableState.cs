@@ -47,7 +47,7 @@ namespace ConversionPlugin.Business.HART.States
       protected override void OnOnlineWriteFailed()
       {
          base.OnOnlineWriteFailed();
-         this.ParentStateMachine.Status = StateMachineStatus.Error;
+         this.ParentStateMachine.Status = StateMachineStatus.Failure;
          this.ParentStateMachine.CurrentState = new StartState(this.Arguments, this.DeviceAccess, this.ParentStateMachine, null);
       }
 
@@ -58,7 +58,7 @@ namespace ConversionPlugin.Business.HART.States
       protected override void OnOnlineWriteSucceeded()
       {
          base.OnOnlineWriteSucceeded();
-         this.ParentStateMachine.Status = StateMachineStatus.Finished;
+         this.ParentStateMachine.Status = StateMachineStatus.Success;
          this.ParentStateMachine.CurrentState = this.nextState;
       }
    }

@@ -33,7 +33,7 @@ namespace ConversionPlugin.Business.HART.States
       protected override void OnOnlineReadFailed()
       {
          base.OnOnlineReadFailed();
-         this.ParentStateMachine.Status = StateMachineStatus.Error;
+         this.ParentStateMachine.Status = StateMachineStatus.Failure;
          this.ParentStateMachine.CurrentState = new StartState(this.Arguments, this.DeviceAccess, this.ParentStateMachine, null);
       }
 
@@ -46,7 +46,7 @@ namespace ConversionPlugin.Business.HART.States
          payload.SensorValue = this.contract.CurrentSensorValue.Value;
          payload.SensorUnit = this.contract.CurrentSensorUnit.Value;
 
-         this.ParentStateMachine.Status = StateMachineStatus.Finished;
+         this.ParentStateMachine.Status = StateMachineStatus.Success;
          this.ParentStateMachine.CurrentState = new StartState(this.Arguments, this.DeviceAccess, this.ParentStateMachine, null);
       }
    }

@@ -40,7 +40,7 @@ namespace ConversionPlugin.Business.HART.States
       protected override void OnOnlineReadFailed()
       {
          base.OnOnlineReadFailed();
-         this.ParentStateMachine.Status = StateMachineStatus.Error;
+         this.ParentStateMachine.Status = StateMachineStatus.Failure;
          this.ParentStateMachine.CurrentState = new StartState(this.Arguments, this.DeviceAccess, this.ParentStateMachine, null);
       }
 
@@ -67,7 +67,7 @@ namespace ConversionPlugin.Business.HART.States
 
          var nextState = this.GetNextState(entryCount);
 
-         this.ParentStateMachine.Status = StateMachineStatus.Finished;
+         this.ParentStateMachine.Status = StateMachineStatus.Success;
          this.ParentStateMachine.CurrentState = nextState;
       }
 

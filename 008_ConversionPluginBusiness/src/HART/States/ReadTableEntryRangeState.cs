@@ -62,7 +62,7 @@ namespace ConversionPlugin.Business.HART.States
          Logger.Debug(string.Format("{0}.{1}()", typeof(ReadTableEntryRangeState).Name, "OnOnlineReadFailed"));
 
          base.OnOnlineReadFailed();
-         this.ParentStateMachine.Status = StateMachineStatus.Error;
+         this.ParentStateMachine.Status = StateMachineStatus.Failure;
          this.ParentStateMachine.CurrentState = new StartState(this.Arguments, this.DeviceAccess, this.ParentStateMachine, null);
       }
 
@@ -91,7 +91,7 @@ namespace ConversionPlugin.Business.HART.States
 
          var nextState = this.GetNextState();
 
-         this.ParentStateMachine.Status = StateMachineStatus.Finished;
+         this.ParentStateMachine.Status = StateMachineStatus.Success;
          this.ParentStateMachine.CurrentState = nextState;
       }
 

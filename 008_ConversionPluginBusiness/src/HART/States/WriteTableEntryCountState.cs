@@ -71,7 +71,7 @@ namespace ConversionPlugin.Business.HART.States
             base.OnOnlineWriteFailed();
 
             // Write failed, return to start state.
-            this.ParentStateMachine.Status = StateMachineStatus.Failed;
+            this.ParentStateMachine.Status = StateMachineStatus.Failure;
             this.ParentStateMachine.CurrentState = new StartState(this.Arguments, this.DeviceAccess, this.ParentStateMachine, null);
         }
 
@@ -87,7 +87,7 @@ namespace ConversionPlugin.Business.HART.States
 
             // Status is set before CurrentState so the machine sees success of this step when the
             // next state takes over.
-            this.ParentStateMachine.Status = StateMachineStatus.Succeeded;
+            this.ParentStateMachine.Status = StateMachineStatus.Success;
             this.ParentStateMachine.CurrentState = nextState;
         }
 

@@ -82,7 +82,7 @@ namespace ConversionPlugin.Business.HART.States
             base.OnOnlineWriteFailed();
 
             // Write failed, return to start state.
-            this.ParentStateMachine.Status = StateMachineStatus.Failed;
+            this.ParentStateMachine.Status = StateMachineStatus.Failure;
             this.ParentStateMachine.CurrentState = new StartState(this.Arguments, this.DeviceAccess, this.ParentStateMachine, null);
         }
 
@@ -94,7 +94,7 @@ namespace ConversionPlugin.Business.HART.States
 
             IState nextState = this.GetNextState();
 
-            this.ParentStateMachine.Status = StateMachineStatus.Succeeded;
+            this.ParentStateMachine.Status = StateMachineStatus.Success;
             this.ParentStateMachine.CurrentState = nextState;
         }
 

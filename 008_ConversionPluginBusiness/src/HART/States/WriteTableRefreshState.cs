@@ -52,7 +52,7 @@ namespace ConversionPlugin.Business.HART.States
                 Logger.Debug(String.Format("{0}.{1}(): nothing to do here, restart the cycle.", typeof(WriteTableRefreshState).Name, "Act"));
                 // Reports success through the write path so the outcome matches a real refresh.
                 base.OnOnlineWriteSucceeded();
-                this.ParentStateMachine.Status = StateMachineStatus.Succeeded;
+                this.ParentStateMachine.Status = StateMachineStatus.Success;
                 this.ParentStateMachine.CurrentState = new StartState(this.Arguments, this.DeviceAccess, this.ParentStateMachine, null);
             }
         }
@@ -66,21 +66,21 @@ namespace ConversionPlugin.Business.HART.States
             base.OnOnlineWriteFailed();
 
             // Read failed, return to start state.
-            this.ParentStateMachine.Status = StateMachineStatus.Failed;
+            this.ParentStateMachine.Status = StateMachineStatus.Failure;
             this.ParentStateMachine.CurrentState = new StartState(this.Arguments, this.DeviceAccess, this.ParentStateMachine, null);
         }
 
         protected override void OnOnlineReadSucceeded()     // Because read data from context is refresh.
         {
             // Blocks the calling thread for maxAge milliseconds before reporting success, giving
-            // the device time to apply the refresh.
-            Thread.Sleep(this.maxAge);
+            // the device time to apply the refresh; a maxAge of -1 (left to the runtime) waits not.
+            Thread.Sleep(Math.Max(this.maxAge, 0));
 
             Logger.Debug(String.Format("{0}.{1}()", typeof(WriteTableRefreshState).Name, "OnOnlineReadSucceeded"));
 
             base.OnOnlineWriteSucceeded();
 
-            this.ParentStateMachine.Status = StateMachineStatus.Succeeded;
+            this.ParentStateMachine.Status = StateMachineStatus.Success;
             this.ParentStateMachine.CurrentState = new StartState(this.Arguments, this.DeviceAccess, this.ParentStateMachine, null);
         }
     }

@@ -46,7 +46,7 @@ namespace ConversionPlugin.Business.HART.States
             base.OnOnlineWriteFailed();
 
             // Write failed, return to start state.
-            this.ParentStateMachine.Status = StateMachineStatus.Failed;
+            this.ParentStateMachine.Status = StateMachineStatus.Failure;
             this.ParentStateMachine.CurrentState = new StartState(this.Arguments, this.DeviceAccess, this.ParentStateMachine, null);
         }
 
@@ -54,7 +54,7 @@ namespace ConversionPlugin.Business.HART.States
         {
             base.OnOnlineWriteSucceeded();
 
-            this.ParentStateMachine.Status = StateMachineStatus.Succeeded;
+            this.ParentStateMachine.Status = StateMachineStatus.Success;
             this.ParentStateMachine.CurrentState = new StartState(this.Arguments, this.DeviceAccess, this.ParentStateMachine, null);
         }
     }

@@ -23,7 +23,7 @@ namespace VALMERIA.HART.FDT12.HMIContract.ConversionPlugin
             this.pluginArgs = new STRUCT_ConversionEdit_Table_PluginArguments(arguments: context.Arguments, environment: context.Environment, offset: 0);
             // Runs validation once, right after the view is created, so a bad argument array fails
             // at construction and not on a later property read.
-            new Validation_().Validate_STRUCT_ConversionEdit_Table_PluginArguments(pluginArgs: this.pluginArgs, contextArguments: context.Arguments);
+            new Validation_().Validate_STRUCT_ConversionEdit_Table_PluginArguments(value: this.pluginArgs, args: context.Arguments);
         }
 
         /// <summary>
@@ -32,6 +32,11 @@ namespace VALMERIA.HART.FDT12.HMIContract.ConversionPlugin
         public int MaxAge => -1;
 
         public BusType BusType => BusType.HART;
+
+        /// <summary>
+        /// The contract ships no resources of its own.
+        /// </summary>
+        public IHmiContractResourceResolver ResourceResolver => null;
 
         public IArgument DeviceTag => this.pluginArgs.STRUCT_ConversionEdit_Device_Identification.PAR_lblstTag;
 
