@@ -287,6 +287,8 @@ namespace ConversionChartTable.UI.WPF.ViewModels
             get { return deviceTableValidity; }
             set 
             {
+                deviceTableValidity = value;
+
                 // Update the device validity image
                 DeviceTableValidityImage = GetDeviceTableValidityImage(value);
 

@@ -44,7 +44,7 @@ namespace ConversionPlugin
 		/// </summary>
 		public override Type GetRequiredContractType(BusType bus)
 		{
-			if (bus == BusType.Hart)
+			if (bus == BusType.HART)
 			{
 				return typeof(IHartHmiContract);
 			}

@@ -151,7 +151,7 @@ namespace ConversionPlugin.UI.WPF.ViewsModels.Steps
 
             switch (error)
             {
-                case eTableCSVError.OverOne:
+                case eTableCSVError.ImportTooManyRows:
                     retValue = this.TextTable.GetText("ConversionPlugin.View.ImportTooManyLines");
                     break;
 
@@ -312,7 +312,7 @@ namespace ConversionPlugin.UI.WPF.ViewsModels.Steps
 
             // Taken from business.Table and refreshed on every device read.
             this.ConversionChartTableModel.MaxRowCount = this.business.Table.MaxEntryCount;
-            this.ConversionChartTableModel.DeviceTableValidity = Validity.NotChecked;
+            this.ConversionChartTableModel.DeviceTableValidity = Validity.Unknown;
             this.ConversionChartTableModel.DeviceTableValidityVisible = true;
 
             this.ConversionChartTableModel.DeviceTableActive = business.Table.IsActive;
@@ -439,7 +439,7 @@ namespace ConversionPlugin.UI.WPF.ViewsModels.Steps
                         this.OutputUnitClasses.Select(table.Units.OutputValue);
                         this.outputUnitClass = this.OutputUnitClasses.SelectedUnitClass;
                         this.outputUnit = this.OutputUnitClasses.SelectedUnitClass?.SelectedUnit;
-                        this.ConversionChartTableModel.DeviceTableValidity = table.IsValid ? Validity.Valid : Validity.NotValid;
+                        this.ConversionChartTableModel.DeviceTableValidity = table.IsValid ? Validity.Valid : Validity.Invalid;
                         this.ConversionChartTableModel.DeviceTableActive = table.IsActive;
                         // Refreshed on every read because the entry limit comes from
                         // business.Table and may differ after a device exchange.

@@ -1,4 +1,4 @@
-using HMI.Controls.WPF.Containers;
+using NotificationContainer = HMI.Controls.WPF.Containers.NotificationContainer;
 using HMI.Core.Infrastructure.Interfaces;
 using HMI.UI.Utils;
 
@@ -61,14 +61,14 @@ namespace ConversionPlugin.UI.WPF.ViewsModels.Steps
             string title = string.Empty;
             string message = string.Empty;
 
-            NotificationContainer.eMessageType messageType = NotificationContainer.eMessageType.Info;
+            NotificationContainer.eMessageType messageType = NotificationContainer.eMessageType.Information;
 
             switch (notificationType)
             {
                 case NotificationType.DeviceOffline:
                     title = this.TextTable.GetText("HMI.Controls.WPF.Notification.OnlineFunctionHeader", "");
                     message = this.TextTable.GetText("HMI.Controls.WPF.Notification.OnlineFunction", "");
-                    messageType = NotificationContainer.eMessageType.Warn;
+                    messageType = NotificationContainer.eMessageType.Warning;
                     break;
                 case NotificationType.DeviceError:
                     title = this.TextTable.GetText("HMI.Controls.WPF.Notification.Error", "");
@@ -78,16 +78,16 @@ namespace ConversionPlugin.UI.WPF.ViewsModels.Steps
                 case NotificationType.DeviceBusy:
                     title = this.TextTable.GetText("ConversionPlugin.View.DeviceBusy", "");
                     message = this.TextTable.GetText("ConversionPlugin.View.DeviceBusyMessage", "");
-                    messageType = NotificationContainer.eMessageType.Warn;
+                    messageType = NotificationContainer.eMessageType.Warning;
                     break;
                 // Completion notices carry their text in the title only; the message stays empty.
                 case NotificationType.DeviceWriteCompleted:
                     title = this.TextTable.GetText("ConversionPlugin.View.WriteTableCompletedMessage", "");
-                    messageType = NotificationContainer.eMessageType.Success;
+                    messageType = NotificationContainer.eMessageType.Information;
                     break;
                 case NotificationType.DeviceDeleteCompleted:
                     title = this.TextTable.GetText("ConversionPlugin.View.DeleteTableCompletedMessage", "");
-                    messageType = NotificationContainer.eMessageType.Success;
+                    messageType = NotificationContainer.eMessageType.Information;
                     break;
             }
 
@@ -100,7 +100,7 @@ namespace ConversionPlugin.UI.WPF.ViewsModels.Steps
         /// </summary>
         public void ShowMessageWithTimeout(string title, string message, NotificationContainer.eMessageType messageType)
         {
-            // Dropping to None first makes ViewType actually change, so a notice shown while
+            // Dropping to Hidden first makes ViewType actually change, so a notice shown while
             // another is still up re-raises the overlay instead of only swapping its text.
             this.ShowView(false);
             this.Title = title;
@@ -110,11 +110,11 @@ namespace ConversionPlugin.UI.WPF.ViewsModels.Steps
         }
 
         /// <summary>
-        /// Overlay makes the notice visible; None hides it.
+        /// Timeout makes the notice visible (it hides itself); Hidden hides it.
         /// </summary>
         private void ShowView(bool visible)
         {
-            this.ViewType = visible ? NotificationContainer.eViewType.Overlay : NotificationContainer.eViewType.None;
+            this.ViewType = visible ? NotificationContainer.eViewType.Timeout : NotificationContainer.eViewType.Hidden;
         }
     }
 }
