@@ -19,8 +19,8 @@ namespace HMI.Runtime.FDI
 
         public static IPluginHolder LoadAndStartPlugin(IPluginIdentifier pluginIdentifier)
         {
-            // Holder is partial; LoadPlugin is not shown here, so plugin may stay null, and
-            // PluginControl then throws on access.
+            // LoadPlugin (the other part of this class) creates the plugin; a plugin that is not
+            // found throws ArgumentException there.
             IPluginHolder pluginHolder = new FdiPluginHolder();
             pluginHolder.Initialize(pluginIdentifier);
             bool loadSuccess = pluginHolder.LoadPlugin();

@@ -6,6 +6,7 @@ using HMI.Runtime.FDI.Services.Communication;
 using HMI.Runtime.FDI.Services.Environment;
 using HMI.Runtime.Utils.Infrastructure;
 using HMI.Utils.Common;
+using Common.Translation;
 using System;
 using System.Collections.Generic;
 using System.Globalization;
@@ -147,7 +148,7 @@ namespace HMI.Runtime.FDI
                 {
                     // Each plugin gets its own Context but shares the same device access,
                     // environment and text table.
-                    IPluginIdentifier pluginIdentifier = BuildPluginIdentifier(GetAssemblyName(), pluginName, GetHmiContractAssemblyName(), new Infrastructure.Context(arguments, this._frameworkEnvironment, deviceAccessImpl, this.textTable, Core.Infrastructure.Enumerations.HostType.WinForms, this.GetCommunicationBus()));
+                    IPluginIdentifier pluginIdentifier = BuildPluginIdentifier(GetAssemblyName(), pluginName, GetHmiContractAssemblyName(), new Infrastructure.Context(arguments, this._frameworkEnvironment, deviceAccessImpl, this.textTable, Core.Infrastructure.Enumerations.HostType.FDI, this.GetCommunicationBus()));
                     pluginIdentifiers.Add(pluginIdentifier);
                 }
             }
@@ -303,7 +304,7 @@ namespace HMI.Runtime.FDI
         public List<IPluginHolder> PluginHolders { get { return this._pluginHolders; } }
 
         private SatelliteAssembliesIgnorer satelliteAssembliesIgnorer = new SatelliteAssembliesIgnorer();
-        private readonly TextTable textTable = new TextTable();
+        private readonly TextTable textTable = new TextTable("eng", new Stream[0]);
 
         protected bool IsRunningInOnlineContext { get; private set; }
 

@@ -32,7 +32,7 @@ namespace HMI.Runtime.FDI.Infrastructure
         /// Creates a default FdiNode of type String. DoNotUpdate is set to true, unlike the
         /// node-wrapping constructor.
         /// </summary>
-        public Argument(CultureInfo culture, string communicationId, string defaultValue = "", CommunicationFormat commFormat = CommunicationFormat.Usint, ValueFormat valueFormat = ValueFormat.NoType, int arraySize = -1)
+        public Argument(CultureInfo culture, string communicationId, string defaultValue = "", CommunicationFormat commFormat = CommunicationFormat.UInt8, ValueFormat valueFormat = ValueFormat.Unknown, int arraySize = -1)
         {
             this.Id = Guid.NewGuid().ToString();
             this.encapsulated = new FdiNode(communicationId);
@@ -46,7 +46,7 @@ namespace HMI.Runtime.FDI.Infrastructure
             this.DoNotUpdate = true;
         }
 
-        public Argument(CultureInfo culture, string communicationId, string label, string defaultValue, CommunicationFormat commFormat = CommunicationFormat.Usint, ValueFormat valueFormat = ValueFormat.NoType, int arraySize = -1)
+        public Argument(CultureInfo culture, string communicationId, string label, string defaultValue, CommunicationFormat commFormat = CommunicationFormat.UInt8, ValueFormat valueFormat = ValueFormat.Unknown, int arraySize = -1)
         {
             this.Id = Guid.NewGuid().ToString();
             this.encapsulated = new FdiNode(communicationId);
@@ -221,7 +221,7 @@ namespace HMI.Runtime.FDI.Infrastructure
 
         public ItemClassification Classification
         {
-            get { return ItemClassification.None; }
+            get { return ItemClassification.NONE; }
         }
 
         public bool DoNotUpdate { get; set; }

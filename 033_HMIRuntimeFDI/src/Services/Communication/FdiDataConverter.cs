@@ -3,6 +3,7 @@ using Fdi.DeviceAccess;
 using HMI.Core.Infrastructure.DeviceAccess;
 using HMI.Core.Infrastructure.Enumerations;
 using System.Linq;
+using DataValue = Fdi.DataTypes.DataValue;
 
 namespace HMI.Runtime.FDI.Services.Communication
 {
@@ -110,15 +111,15 @@ namespace HMI.Runtime.FDI.Services.Communication
             var uVal = ConvertObjectToUlong(obj);
             switch (communicationFormat)
             {
-                case CommunicationFormat.Byte:
+                case CommunicationFormat.Nibble:
                     // Width is a minimum digit count; larger values produce more digits, e.g. 300
                     // with X1 gives 12C.
                     return uVal.ToString("X1");
-                case CommunicationFormat.Word:
+                case CommunicationFormat.UInt8:
                     return uVal.ToString("X2");
-                case CommunicationFormat.UWord:
+                case CommunicationFormat.UInt16:
                     return uVal.ToString("X4");
-                case CommunicationFormat.DWord:
+                case CommunicationFormat.UInt32:
                     return uVal.ToString("X8");
                 default:
                     return "";
@@ -129,13 +130,13 @@ namespace HMI.Runtime.FDI.Services.Communication
         {
             switch (communicationFormat)
             {
-                case CommunicationFormat.Byte:
+                case CommunicationFormat.Nibble:
                     return System.Convert.ToUInt64(hexStr, 16);
-                case CommunicationFormat.Word:
+                case CommunicationFormat.UInt8:
                     return System.Convert.ToUInt64(hexStr, 16);
-                case CommunicationFormat.UWord:
+                case CommunicationFormat.UInt16:
                     return System.Convert.ToUInt64(hexStr, 16);
-                case CommunicationFormat.DWord:
+                case CommunicationFormat.UInt32:
                     return System.Convert.ToUInt64(hexStr, 16);
                 default:
                     return 0;
@@ -176,7 +177,7 @@ namespace HMI.Runtime.FDI.Services.Communication
             // Zero or more means an array value; a negative size marks a scalar.
             if (argIdentifier.Data.ArraySize >= 0)
             {
-                if (argIdentifier.CommunicationFormat == CommunicationFormat.Byte)
+                if (argIdentifier.CommunicationFormat == CommunicationFormat.Nibble)
                 {
                     var objValues = (object[])argIdentifier.Data.Value;
                     // Byte arrays are emitted pairwise swapped: [1,2,3] becomes 2,1,3 -> "213".
@@ -215,16 +216,16 @@ namespace HMI.Runtime.FDI.Services.Communication
             int charNeeded = 1;
             switch (argIdentifier.CommunicationFormat)
             {
-                case CommunicationFormat.Byte:
+                case CommunicationFormat.Nibble:
                     charNeeded = 1;
                     break;
-                case CommunicationFormat.Word:
+                case CommunicationFormat.UInt8:
                     charNeeded = 2;
                     break;
-                case CommunicationFormat.UWord:
+                case CommunicationFormat.UInt16:
                     charNeeded = 4;
                     break;
-                case CommunicationFormat.DWord:
+                case CommunicationFormat.UInt32:
                     charNeeded = 8;
                     break;
             }
@@ -236,7 +237,7 @@ namespace HMI.Runtime.FDI.Services.Communication
 
             DataValue[] dataVal = new DataValue[argIdentifier.Data.ArraySize];
             int currIndex = 0;
-            if (argIdentifier.CommunicationFormat == CommunicationFormat.Byte)
+            if (argIdentifier.CommunicationFormat == CommunicationFormat.Nibble)
             {
                 // Mirrors the read swap: "213" gives values 1,2,3 for ArraySize 3.
                 for (int i = 0; i + 1 < argIdentifier.Data.ArraySize; i += 2)

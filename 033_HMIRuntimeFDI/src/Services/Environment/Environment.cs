@@ -222,7 +222,7 @@ namespace HMI.Runtime.FDI.Services.Environment
 
             switch (severity)
             {
-                case Severity.None:
+                case Severity.Debug:
                     fdiSeverity = TraceEventTypes.Verbose;
                     break;
                 case Severity.Info:
@@ -234,7 +234,7 @@ namespace HMI.Runtime.FDI.Services.Environment
                 case Severity.Error:
                     fdiSeverity = TraceEventTypes.Error;
                     break;
-                case Severity.Fatal:
+                case Severity.Critical:
                     fdiSeverity = TraceEventTypes.Critical;
                     break;
             }

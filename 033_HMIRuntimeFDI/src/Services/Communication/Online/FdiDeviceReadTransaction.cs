@@ -75,7 +75,7 @@ namespace HMI.Runtime.FDI.Services.Communication.Online
                     resultArguments.Add(readResult);
                 }
             }
-            OperationCompletedCallback?.Invoke(resultArguments, hasError ? RequestStatus.communicationError : RequestStatus.Ok);
+            OperationCompletedCallback?.Invoke(resultArguments, hasError ? RequestStatus.Failure : RequestStatus.Success);
             NotifyTransactionFinished();
         }
 

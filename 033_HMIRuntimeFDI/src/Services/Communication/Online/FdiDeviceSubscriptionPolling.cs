@@ -73,7 +73,7 @@ namespace HMI.Runtime.FDI.Services.Communication.Online
         {
             // Failed polls are not reported, but the flag is still cleared so the next tick can
             // read again.
-            if (requestStatus == RequestStatus.Ok)
+            if (requestStatus == RequestStatus.Success)
             {
                 MonitoredDataChangedCallback?.Invoke(readResults, Id);
             }

@@ -8,6 +8,7 @@ using HMI.Runtime.FDI.Infrastructure;
 using System;
 using System.Collections.Generic;
 using System.Threading.Tasks;
+using DataValue = Fdi.DataTypes.DataValue;
 
 namespace HMI.Runtime.FDI.Services.Communication.Online
 {

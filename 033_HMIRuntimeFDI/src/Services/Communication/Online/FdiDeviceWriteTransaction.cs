@@ -148,7 +148,7 @@ namespace HMI.Runtime.FDI.Services.Communication.Online
             }
 
             // Execute completion handler
-            OperationCompletedCallback?.Invoke(argumentResults, comError ? RequestStatus.Error : RequestStatus.Success);
+            OperationCompletedCallback?.Invoke(argumentResults, comError ? RequestStatus.Failure : RequestStatus.Success);
 
             // Signals the base class after the callback has returned, so the transaction is only
             // marked finished once the caller has seen the results.
@@ -252,7 +252,7 @@ namespace HMI.Runtime.FDI.Services.Communication.Online
 
             // An argument is treated as an array either when its type says so or when it declares
             // a positive ArraySize. Each element then gets its own specifier.
-            if (transactionArgument.Identifier.Data.Type == Core.Infrastructure.Enumerations.ArgumentDataType.ARRAY || (transactionArgument.Identifier.Data.ArraySize > 0))
+            if (transactionArgument.Identifier.Data.Type == Core.Infrastructure.Enumerations.ArgumentDataType.Array || (transactionArgument.Identifier.Data.ArraySize > 0))
             {
                 writeSpecifiers.AddRange(this.CreateWriteDataSpecifierForArray(transactionArgument));
             }
