@@ -13,7 +13,7 @@ namespace ConfigData.Business
         /// </summary>
         public static IConfigDataBusiness CreateBusiness(IDeviceAccess deviceAccess, IHmiContract hmiContract, bool onlineMode = false)
         {
-            if (hmiContract.BusType == BusType.Ff)
+            if (hmiContract.BusType == BusType.FoundationFieldbus)
             {
                 return new LevelFFConfigDataBusiness(
                     hmiContract as BlockData.Contract.ConfigData.FF.IFFConfigDataArguments,

@@ -19,7 +19,7 @@ namespace ConversionTable.Business
         {
             // Only fieldbus FF devices get a business; the contract is cast to the FF table
             // arguments, so a contract that is not one yields null arguments.
-            if (hmiContract.BusType == HMI.Core.Infrastructure.Enumerations.BusType.FF)
+            if (hmiContract.BusType == HMI.Core.Infrastructure.Enumerations.BusType.FoundationFieldbus)
             {
                 return new LevelFFConversionTableBusiness(hmiContract as BlockData.Contract.ConversionTable.FF.IFFConversionTableArguments, deviceAccess);
             }

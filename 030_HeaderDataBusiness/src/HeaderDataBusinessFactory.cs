@@ -13,7 +13,7 @@ namespace HeaderData.Business
     {
         public static IHeaderDataBusiness CreateBusiness(IDeviceAccess deviceAccess, IHmiContract hmiContract)
         {
-            if (hmiContract.BusType == BusType.Foundation)
+            if (hmiContract.BusType == BusType.FoundationFieldbus)
             {
                 // The contract is cast with "as", so a contract lacking the FF header arguments
                 // passes null arguments.

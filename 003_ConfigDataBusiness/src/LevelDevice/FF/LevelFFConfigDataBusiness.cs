@@ -6,8 +6,6 @@ using System.Threading.Tasks;
 using BlockData.Contract.ConfigData.FF;
 using BlockData.DataModel.ConfigData.FF;
 using Communication.Extensions;
-using Communication.Extensions.Arguments;
-using Communication.Extensions.DeviceObjects;
 using Components.Contract;
 using HMI.Core;
 using HMI.Core.Infrastructure;

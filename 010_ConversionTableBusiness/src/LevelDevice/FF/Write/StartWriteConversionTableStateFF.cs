@@ -21,7 +21,7 @@ namespace ConversionTable.Business.LevelDevice.FF.Write
         {
             HMI.Core.Logger.Info("StartWriteConversionTableStateFF -> Act");
 
-            ParentStateMachine.Status = StateMachineStatus.Executing;
+            ParentStateMachine.Status = StateMachineStatus.Active;
 
             // The table type must reach the device before the distance pairs are written.
             ParentStateMachine.CurrentState = new WriteConversionTableTypeStateFF(Arguments, DeviceAccess, ParentStateMachine);

@@ -59,7 +59,7 @@ namespace ConversionTable.Business.LevelDevice.FF.Write
             {
                 // Offline, nothing is written; the run stops and returns to the start state for
                 // the next attempt.
-                ParentStateMachine.Status = StateMachineStatus.Stopped;
+                ParentStateMachine.Status = StateMachineStatus.Offline;
 
                 ParentStateMachine.CurrentState = new StartWriteConversionTableStateFF(Arguments, DeviceAccess, ParentStateMachine);
             }
@@ -85,7 +85,7 @@ namespace ConversionTable.Business.LevelDevice.FF.Write
 
             // A failure while still online counts as a write failure; a lost connection counts as
             // stopped.
-            ParentStateMachine.Status = DeviceAccess.OnlineAccess.ConnectionState.Online ? StateMachineStatus.Failure : StateMachineStatus.Stopped;
+            ParentStateMachine.Status = DeviceAccess.OnlineAccess.ConnectionState.Online ? StateMachineStatus.Failure : StateMachineStatus.Offline;
 
             ParentStateMachine.CurrentState = new StartWriteConversionTableStateFF(Arguments, DeviceAccess, ParentStateMachine);
         }

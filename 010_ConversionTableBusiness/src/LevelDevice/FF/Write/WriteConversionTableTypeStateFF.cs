@@ -52,7 +52,7 @@ namespace ConversionTable.Business.LevelDevice.FF.Write
             }
             else
             {
-                ParentStateMachine.Status = StateMachineStatus.Stopped;
+                ParentStateMachine.Status = StateMachineStatus.Offline;
 
                 ParentStateMachine.CurrentState = new StartWriteConversionTableStateFF(Arguments, DeviceAccess, ParentStateMachine);
             }
@@ -80,7 +80,7 @@ namespace ConversionTable.Business.LevelDevice.FF.Write
 
             HMI.Core.Logger.Error("WriteConversionTableTypeStateFF -> OnOnlineWriteFailed");
 
-            ParentStateMachine.Status = DeviceAccess.OnlineAccess.ConnectionState.Online ? StateMachineStatus.Failure : StateMachineStatus.Stopped;
+            ParentStateMachine.Status = DeviceAccess.OnlineAccess.ConnectionState.Online ? StateMachineStatus.Failure : StateMachineStatus.Offline;
 
             ParentStateMachine.CurrentState = new StartWriteConversionTableStateFF(Arguments, DeviceAccess, ParentStateMachine);
         }
