@@ -1,5 +1,4 @@
 using HMI.Core.Components;
-using HMI.Core.Components.Attributes;
 using HMI.Core.Infrastructure.Interfaces;
 using Config.UI.WPF.Views;
 using Config.UI.WPF.ViewModels;
