@@ -9,7 +9,7 @@ Imports MIDETRA.DTM.Global.Tracing
 ''' interface and the device business share.
 ''' </summary>
 <System.Runtime.InteropServices.ComVisible(False)> _
-Public Class CRTContext
+Public MustInherit Class CRTContext
 
     Private m_Tracer As CMethodTracer
     Private m_XmlHelpers As CRTXmlHelpers
@@ -35,13 +35,9 @@ Public Class CRTContext
     Private m_bAcceptCommRequestWhileGoingOffline As Boolean = True
     Private Shared m_nInvokeIdCounter As Integer = 0
 
-    ''' <summary>
-    ''' Creates the context for a DTM installed in aAppPath (the folder of the DTM's assemblies
-    ''' and its XMLData folder).
-    ''' </summary>
-    Public Sub New(ByVal aAppPath As String, ByVal aTraceService As ITracer)
-        m_Tracer = New CMethodTracer(aTraceService)
-        m_XmlHelpers = New CRTXmlHelpers(aAppPath)
+    Public Sub New()
+        m_Tracer = New CMethodTracer(Nothing)
+        m_XmlHelpers = New CRTXmlHelpers()
         m_Translator = New CRTTranslator(Me)
         m_FDTContainer = New CRTFDTContainer(Me)
         m_Communicator = New CRTCommunicator(Me)
@@ -52,6 +48,24 @@ Public Class CRTContext
         m_AuditTrail = New CRTAuditTrail(Me)
         m_FunctionMan = New CRTFunctionManager(Me)
     End Sub
+
+    ''' <summary>
+    ''' Sets the installation folder of the DTM (the folder of its assemblies and of its XMLData
+    ''' folder). Derived contexts read their settings here.
+    ''' </summary>
+    Public Overridable Sub Initialize(ByVal aAppPath As String)
+        m_XmlHelpers.AppPath = aAppPath
+    End Sub
+
+    ''' <summary>
+    ''' The arguments of a private function: one per named parameter.
+    ''' </summary>
+    Public MustOverride Function CreateFunctionArguments(ByVal aNames As String()) As MIDETRA.DTM.PrivateFunctions.IFunctionArgument()
+
+    ''' <summary>
+    ''' The application environment handed to a private function.
+    ''' </summary>
+    Public MustOverride Function CreateAppEnvironment() As MIDETRA.DTM.PrivateFunctions.IAppEnvironment
 
 #Region "Runtime objects"
 

@@ -30,23 +30,22 @@ Public Class CRTXmlHelpers
     Private Shared m_Forms As Dictionary(Of String, String)
     Private Shared ReadOnly m_FormTagPattern As New Regex("\$\(([^)]+)\)")
 
-    Private m_strAppPath As String
+    Private m_strAppPath As String = ""
     Private m_PreferredSchemaSubDirectories As String() = New String() {}
-
-    Public Sub New(ByVal aAppPath As String)
-        m_strAppPath = aAppPath
-        If Not m_strAppPath.EndsWith(Path.DirectorySeparatorChar.ToString()) AndAlso Not m_strAppPath.EndsWith("\") Then
-            m_strAppPath &= Path.DirectorySeparatorChar
-        End If
-    End Sub
 
     ''' <summary>
     ''' The installation folder of the DTM, ending with a separator.
     ''' </summary>
-    Public ReadOnly Property AppPath() As String
+    Public Property AppPath() As String
         Get
             Return m_strAppPath
         End Get
+        Set(ByVal value As String)
+            m_strAppPath = value
+            If Not m_strAppPath.EndsWith(Path.DirectorySeparatorChar.ToString()) AndAlso Not m_strAppPath.EndsWith("\") Then
+                m_strAppPath &= Path.DirectorySeparatorChar
+            End If
+        End Set
     End Property
 
     ''' <summary>

@@ -21,7 +21,8 @@ namespace Jigfdt.Fdt100
     public interface IFdtChannelCollection
     {
         int Count { get; }
-        object Item(int index);
+        /// <summary>The channel at a position (int) or with a channel id (string).</summary>
+        object Item(object index);
     }
 
     /// <summary>Frame services a DTM calls on its container.</summary>
