@@ -183,9 +183,9 @@ Public Class CRTDtmInformation
     Public ReadOnly Property DataSet() As DataSet
         Get
             If m_DataSet Is Nothing Then
-                Dim dataSet As New DataSet()
-                dataSet.ReadXml(m_RTContext.XmlHelpers.GetDataFilePath("DTMDataModel.xml"))
-                m_DataSet = dataSet
+                Dim tables As New DataSet()
+                tables.ReadXml(m_RTContext.XmlHelpers.GetDataFilePath("DTMDataModel.xml"))
+                m_DataSet = tables
             End If
             Return m_DataSet
         End Get

@@ -177,7 +177,7 @@ Public Class CRTDtmSingleData
             m_WaitingRequests.Clear()
         End SyncLock
         For Each request As KeyValuePair(Of String, Action) In waiting
-            request.Value()
+            request.Value.Invoke()
         Next
     End Sub
 
