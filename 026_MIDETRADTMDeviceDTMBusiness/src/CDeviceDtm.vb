@@ -62,11 +62,12 @@ Public Class CDeviceDtm
     End Function
 
     ''' <summary>
-    ''' A change of the FDT state updates the locks of the bus configuration parameters.
+    ''' A change of the FDT state updates the locks of the bus configuration parameters, once the
+    ''' data model has been built (from Running on).
     ''' </summary>
     Public Overrides Sub DtmEvent(ByVal aEvent As RTDtmEventType, Optional ByVal aEventParameter As Object = Nothing)
         MyBase.DtmEvent(aEvent, aEventParameter)
-        If aEvent = RTDtmEventType.FdtStateChanged AndAlso RTContext.DataModel IsNot Nothing Then
+        If aEvent = RTDtmEventType.FdtStateChanged AndAlso FdtState >= RTDtmFdtState.dfsRunning Then
             CType(RTContext.DataModel, CDtmDataModel).UpdateCommuncicationParameterLocks()
         End If
         RaiseEvent DtmEventRaised(aEvent, aEventParameter)
