@@ -58,8 +58,13 @@ Public Class CDtmContext
                                          End Function)
     End Function
 
+    ''' <summary>
+    ''' An environment whose communication reads and writes the DTM's parameters.
+    ''' </summary>
     Public Overrides Function CreateAppEnvironment() As IAppEnvironment
-        Return New CDtmAppEnvironment(Me)
+        Dim environment As New CDtmAppEnvironment(Me)
+        environment.SetCommunication(New CDtmCommunication(Me))
+        Return environment
     End Function
 
 End Class

@@ -78,6 +78,22 @@ Public Class DtmRuntimeTests
     End Sub
 
     <Fact>
+    Public Sub PrivateFunctionCommunicationReadsItemsFromTheDevice()
+        Dim frame As New CFrame()
+        Dim dtm As CDeviceDtm = StartNew(New CTestDtm(), frame, 201)
+        Dim communication As MIDETRA.DTM.PrivateFunctions.ICommunication = dtm.RTContext.CreateAppEnvironment().Communication
+        Assert.False(communication.openConnection(MIDETRA.DTM.PrivateFunctions.TValidateType.DefaultValidation))
+        Assert.True(CType(dtm, IDtm).SetCommunication(frame))
+        frame.Memory(130) = New Byte() {32, &H43, &H7A, 0, 0}
+        Dim values As New Concurrent.BlockingCollection(Of String)
+        AddHandler communication.ReadAsyncEvent, Sub(args As MIDETRA.DTM.PrivateFunctions.IReadItemEventArgs) values.Add(args.Item & "=" & args.Value)
+        communication.readAsyncGroup(New String() {"UPPER"})
+        Dim value As String = Nothing
+        Assert.True(values.TryTake(value, 20000))
+        Assert.Equal("UPPER=250", value)
+    End Sub
+
+    <Fact>
     Public Sub StateChangesAreRefusedInTheWrongFdtState()
         Dim frame As New CFrame()
         Dim dtm As New CTestDtm()
