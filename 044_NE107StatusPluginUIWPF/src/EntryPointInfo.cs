@@ -31,12 +31,12 @@ namespace NE107StatusPlugin.UI.WPF
         /// </summary>
         public override Type GetRequiredContractType(BusType bus)
         {
-            if (bus == BusType.FFBus)
+            if (bus == BusType.FoundationFieldbus)
             {
                 return typeof(IFFNE107Contract);
             }
 
-            if (bus == BusType.HARTBus)
+            if (bus == BusType.HART)
             {
                 return typeof(IHARTNE107Contract);
             }

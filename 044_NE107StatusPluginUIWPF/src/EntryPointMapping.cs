@@ -34,7 +34,7 @@ namespace NE107StatusPlugin.UI.WPF
         /// </summary>
         public override Type GetRequiredContractType(BusType bus)
         {
-            if (bus != BusType.FFBus)
+            if (bus != BusType.FoundationFieldbus)
             {
                 return null;
             }

@@ -277,7 +277,7 @@ namespace NE107StatusPlugin.UI.WPF.ViewModels.InfoStatus
         {
             // Selection is allowed only once the state machine has processed data, so a run is not
             // started mid-cycle.
-            return config.StateMachine.Status == StateMachineStatus.DataProcessed;
+            return config.StateMachine.Status == StateMachineStatus.Success;
         }
 
         /// <summary>

@@ -2,7 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.ComponentModel;
 using System.Linq;
-using HMI.Controls.WPF.Containers;
+using NotificationContainer = HMI.Controls.WPF.Containers.NotificationContainer;
 using HMI.Core.Infrastructure;
 using HMI.UI.Utils;
 using NE107.Business.Configuration;
@@ -395,7 +395,7 @@ namespace NE107StatusPlugin.UI.WPF.ViewModels.Mapping
     /// </summary>
     private void OnSetDefault(object obj)
     {
-      NotificationPanelType = NotificationContainer.eViewType.Notification;
+      NotificationPanelType = NotificationContainer.eViewType.YesNo;
     }
 
     private bool CanRead(object obj)
@@ -465,7 +465,7 @@ namespace NE107StatusPlugin.UI.WPF.ViewModels.Mapping
     /// </summary>
     private void NotificationPanelClosedForSetToDefault(NotificationContainer.HideStateArgument e)
     {
-      if (e.HideState == NotificationContainer.eHideState.Confirm)
+      if (e.HideState == NotificationContainer.eHideState.Yes)
       {
         mappingTransmission.SetToDefault();
       }

@@ -21,6 +21,7 @@ namespace NE107StatusPlugin.UI.WPF.ViewModels.Status
 
         #region Fields of methods
         private int categoryMask;
+        private EventViewModel selectedEvent;
         #endregion
 
         #region Properties
@@ -63,9 +64,24 @@ namespace NE107StatusPlugin.UI.WPF.ViewModels.Status
                 
             }
         }
+
+        /// <summary>
+        /// Gets the event selected last, whose description and action are shown.
+        /// </summary>
+        public EventViewModel SelectedEvent
+        {
+            get { return selectedEvent; }
+            private set { SetProperty(ref selectedEvent, value); }
+        }
         #endregion
         #endregion
 
-
+        /// <summary>
+        /// Called by an event row when it is selected.
+        /// </summary>
+        internal void OnSelectionChanged(EventTreeItemViewModel item)
+        {
+            SelectedEvent = item.Event;
+        }
     }
 }

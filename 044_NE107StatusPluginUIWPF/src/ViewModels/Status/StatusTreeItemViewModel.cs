@@ -5,23 +5,6 @@ using System.Collections.ObjectModel;
 namespace NE107StatusPlugin.UI.WPF.ViewModels.Status
 {
   /// <summary>
-  /// Common shape of the status tree rows: each has a label, the category it belongs to, the owning
-  /// status view model and its child rows.
-  /// </summary>
-  internal interface IStatusTreeItemViewModel
-  {
-    string Label { get; }
-
-    CategoryViewModel Category { get; }
-
-    CategoryStatusViewModel Owner { get; }
-
-    bool IsSelected { get; set; }
-
-    ObservableCollection<IStatusTreeItemViewModel> StatusItems { get; }
-  }
-
-  /// <summary>
   /// Abstract class to represent common functionality for status tree items
   /// </summary>
   /// <inheritdoc/>

@@ -1,0 +1,16 @@
+using System.Windows.Controls;
+using HMI.Core.Infrastructure.Interfaces;
+
+namespace NE107StatusPlugin.UI.WPF.Views
+{
+    /// <summary>
+    /// Plug-in view that hosts a detachable view model.
+    /// </summary>
+    public partial class DetailedStatus : UserControl, IPluginView
+    {
+        public DetailedStatus()
+        {
+            InitializeComponent();
+        }
+    }
+}
