@@ -37,7 +37,7 @@ namespace ConversionPlugin.Tests
         /// </summary>
         private class Control : HmiParameterControl
         {
-            public Control(IArgument arg, Notifier notifier) : base(arg, new Rig().TextTable, notifier)
+            public Control(IArgument arg, Notifier notifier) : base(arg, Rig.Texts(), notifier)
             {
             }
 
@@ -72,7 +72,7 @@ namespace ConversionPlugin.Tests
                 ["b"] = new KeyValuePair<string, string>("B", "1"),
                 ["c"] = new KeyValuePair<string, string>("C", "2"),
             };
-            var control = new HmiBitListboxParameterControl(new Argument("5", ArgumentType.Listbox, bits), new Rig().TextTable, notifier);
+            var control = new HmiBitListboxParameterControl(new Argument("5", ArgumentType.Listbox, bits), Rig.Texts(), notifier);
 
             Assert.Equal(new[] { true, false, true }, control.ListboxSourceData.ConvertAll(item => item.IsChecked));
             control.ListboxSourceData[0].IsChecked = false;

@@ -52,7 +52,7 @@ namespace ConversionPlugin.Tests
             var item = new ConversionChartTableItem(1, 1);
             var rows = new ObservableCollection<ConversionChartTableItem> { new ConversionChartTableItem(0, 0), item };
             var validator = new DefaultGridCellValidator { MinValue = 0, MaxValue = 100 };
-            var texts = new TableErrorTextProvider(new Rig().TextTable);
+            var texts = new TableErrorTextProvider(Rig.Texts());
 
             Assert.False(validator.ValidateCell(item, "ten", "Unit", rows, out eGridCellError error, out int row, out double limit));
             Assert.Equal("Row 2: the value is no number.", texts.CellErrorToStringError(error, row, limit));
@@ -67,7 +67,7 @@ namespace ConversionPlugin.Tests
         [Fact]
         public void Notice_ShownAgainWhileVisible_IsHiddenFirst_SoTheOverlayShowsIt()
         {
-            var notification = new NotificationViewModel(new Rig().TextTable);
+            var notification = new NotificationViewModel(Rig.Texts());
             notification.Show(NotificationType.DeviceOffline);
             var viewTypes = new List<eViewType>();
             ((INotifyPropertyChanged)notification).PropertyChanged += (s, e) =>

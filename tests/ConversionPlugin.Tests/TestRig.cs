@@ -144,12 +144,16 @@ namespace ConversionPlugin.Tests
         public IEnvironment Environment { get; } = new FakeEnvironment();
         public FakeDevice Device { get; } = new FakeDevice();
         public IDeviceAccess DeviceAccess => this.Device;
-        public ITextTable TextTable { get; } = new TextTable("eng",
-            AssemblyResourcesResolver.GetAssemblyStreamResources("ConversionPlugin.UI.WPF"));
+        public ITextTable TextTable { get; } = Texts();
         public HostType RunningHost => HostType.FDT1;
         public BusType CommunicationBus => BusType.HART;
         public INavigation Navigation { get; set; }
         public IBusiness Business { get; }
+
+        /// <summary>
+        /// The plug-in's text table, loaded from its assembly as UIPluginBase does.
+        /// </summary>
+        public static ITextTable Texts() => new TextTable("eng", AssemblyResourcesResolver.GetAssemblyStreamResources("ConversionPlugin.UI.WPF"));
 
         /// <summary>
         /// Input units (marker, EMF, Resistance, Percent), output units (marker, 17 classes), table

@@ -73,7 +73,7 @@ namespace ConversionPlugin.Business.HART.States
         protected override void OnOnlineReadSucceeded()     // Because read data from context is refresh.
         {
             // Blocks the calling thread for maxAge milliseconds before reporting success, giving
-            // the device time to apply the refresh; a maxAge of -1 (left to the runtime) waits not.
+            // the device time to apply the refresh; a maxAge of -1 (the runtime's default age) does not wait.
             Thread.Sleep(Math.Max(this.maxAge, 0));
 
             Logger.Debug(String.Format("{0}.{1}()", typeof(WriteTableRefreshState).Name, "OnOnlineReadSucceeded"));
