@@ -71,6 +71,11 @@ Namespace Methods
             Return MyBase.Close()
         End Function
 
+        Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+            If disposing Then m_RefreshTimer.Dispose()
+            MyBase.Dispose(disposing)
+        End Sub
+
         Private Sub m_RefreshTimer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles m_RefreshTimer.Tick
             If ICommunication Is Nothing OrElse m_Reading Then Return
             m_Reading = True

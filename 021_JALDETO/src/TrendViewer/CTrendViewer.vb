@@ -59,6 +59,11 @@ Namespace TrendViewer
             Return MyBase.Close()
         End Function
 
+        Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+            If disposing Then m_RefreshTimer.Dispose()
+            MyBase.Dispose(disposing)
+        End Sub
+
         ''' <summary>
         ''' Adds the current values at the seconds since the viewer started.
         ''' </summary>
