@@ -2,10 +2,8 @@ using System;
 using System.Globalization;
 using System.Windows.Forms;
 using JALDETO.Conversion;
-using DtmLib;
 using MIDETRA.DTM.PrivateFunctions;
 using JALDETO.GUI;
-using JALDETO.Logger;
 using System.Diagnostics;
 
 namespace ESK4_PrivateFunctions
@@ -134,7 +132,7 @@ namespace ESK4_PrivateFunctions
                         // Flags are changed by adding or subtracting the bit value, so each change
                         // is guarded by a test of that bit; without the guard a second call would
                         // carry into other flags.
-                        a_args[i].TreeItemFlags += TTreeItemFlags.eAdvancedHintFlag;
+                        a_args[i].TreeItemFlags |= TTreeItemFlags.eAdvancedHintFlag;
                     }
                 }                
             }
@@ -177,11 +175,11 @@ namespace ESK4_PrivateFunctions
                     {
                         if ((a_args[i].TreeItemFlags & TTreeItemFlags.eAdvancedHintFlag) == 0)
                         {
-                            a_args[i].TreeItemFlags += TTreeItemFlags.eAdvancedHintFlag;
+                            a_args[i].TreeItemFlags |= TTreeItemFlags.eAdvancedHintFlag;
                         }
                         if ((a_args[i].TreeItemFlags & TTreeItemFlags.eHiddenHintFlag) == 0)
                         {
-                            a_args[i].TreeItemFlags += TTreeItemFlags.eHiddenHintFlag;
+                            a_args[i].TreeItemFlags |= TTreeItemFlags.eHiddenHintFlag;
                         }
                     }
                 }             
@@ -227,7 +225,7 @@ namespace ESK4_PrivateFunctions
             else if ((a_args[0].IntValue == 1) & ((a_args[1].TreeItemFlags & TTreeItemFlags.eAdvancedHintFlag) == 0))
             {
                 //Tabelle einblenden
-                a_args[1].TreeItemFlags += TTreeItemFlags.eAdvancedHintFlag;
+                a_args[1].TreeItemFlags |= TTreeItemFlags.eAdvancedHintFlag;
             }
             return true;
         }
@@ -254,11 +252,11 @@ namespace ESK4_PrivateFunctions
                 //Einblenden:
                 if ((a_args[2].TreeItemFlags & TTreeItemFlags.eAdvancedHintFlag) == 0)
                 {
-                    a_args[2].TreeItemFlags += TTreeItemFlags.eAdvancedHintFlag;
+                    a_args[2].TreeItemFlags |= TTreeItemFlags.eAdvancedHintFlag;
                 }
                 if ((a_args[3].TreeItemFlags & TTreeItemFlags.eAdvancedHintFlag) == 0)
                 {
-                    a_args[3].TreeItemFlags += TTreeItemFlags.eAdvancedHintFlag;
+                    a_args[3].TreeItemFlags |= TTreeItemFlags.eAdvancedHintFlag;
                 }
             }
             return true;

@@ -8,7 +8,7 @@ Public Class CGDCTrendValues2
     Private m_ValidArgs() As MIDETRA.DTM.PrivateFunctions.IFunctionArgument
     Private m_env As MIDETRA.DTM.PrivateFunctions.IAppEnvironment
     Private m_JALDETOTrendValues As JALDETO.TrendViewer.CTrendViewer
-    Private m_InitialArgsList() As CDeviceMeasuredValue
+    Private m_InitialArgsList() As CGdcMVUtils.StartArgs
     Private m_Selectors As New Collection
     Private m_Initial_Selectors_readout_finished As Boolean = False
     Private m_SelectorArray() As Integer

@@ -60,7 +60,7 @@ Partial Class CDeviceDetection
         'Conv_Number
         '
         Me.Conv_Number.Caption = "Parameter Name"
-        Me.Conv_Number.ControlType = JALDETO.GUI.Controls.CParameterControl.e_ParamType.PT_STRING
+        Me.Conv_Number.ControlType = JALDETO.GUI.Controls.CParameterControl.e_ParamType.[String]
         Me.Conv_Number.Conversion = 1
         Me.Conv_Number.Edit = ""
         Me.Conv_Number.Location = New System.Drawing.Point(32, 96)

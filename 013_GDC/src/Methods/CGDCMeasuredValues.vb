@@ -2,11 +2,9 @@ Option Strict Off
 Option Explicit On
 
 Imports MIDETRA.DTM.PrivateFunctions
-Imports JALDETO.UIXControls
 Imports JALDETO.Methods
 Imports System.Windows.Forms
 Imports System.Diagnostics
-Imports MIDETRA.DTM.Images
 
 Namespace Methods
 ''' <summary>
@@ -82,7 +80,7 @@ Class CGDCMeasuredValues
         End Set
     End Property
 
-    Public Sub SetLanguage(ByVal a_strLanguage As String)
+    Public Sub SetLanguage(ByVal a_strLanguage As String) Implements IExternGUIControl.SetLanguage
         If Not m_JALDETOMeasuredValues Is Nothing Then
             m_JALDETOMeasuredValues.SetLanguage(a_strLanguage)
         End If

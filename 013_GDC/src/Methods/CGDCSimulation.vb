@@ -448,7 +448,7 @@ Friend Class CGDCSimulation
                 Case "VALUE"
                     m_SimulationCtrls(iNewPos).ParamCtr.ControlType = e_ParamType.Value
                 Case "COMBOBOX"
-                    m_SimulationCtrls(iNewPos).ParamCtr.ControlType = e_ParamType.ComboBox
+                    m_SimulationCtrls(iNewPos).ParamCtr.ControlType = e_ParamType.Combo
                 Case "STRING"
                     m_SimulationCtrls(iNewPos).ParamCtr.ControlType = e_ParamType.String
             End Select
@@ -639,7 +639,7 @@ Friend Class CGDCSimulation
         If Not ICommunication Is Nothing Then
             If m_simulation_Continuously = False Then
                 ' check if value is valid
-                If sender.ParamCtr.DataState <> JALDETO.GUI.Controls.CParameterControl.e_DataState.Invalid Then
+                If sender.ParamCtr.DataState <> JALDETO.GUI.Controls.CParameterControl.e_DataState.ERROR Then
                     If AppEnvironment.ShowMessage(Translator.GetEntry("MSG_Sim_will_impact_output"),
                                                   Translator.GetEntry("CAP_Simulation_GDCLib"),
                                                   MessageBoxButtons.OKCancel,

@@ -75,7 +75,7 @@ Class CGDCTrendValues
         End Set
     End Property
 
-    Public Sub SetLanguage(ByVal a_strLanguage As String)
+    Public Sub SetLanguage(ByVal a_strLanguage As String) Implements IExternGUIControl.SetLanguage
         If Not m_JALDETOTrendValues Is Nothing Then
             m_JALDETOTrendValues.SetLanguage(a_strLanguage)
         End If

@@ -80,7 +80,7 @@ Partial Class CHartUnits
         'CParam_HartUnits
         '
         Me.CParam_HartUnits.Caption = "HART Units"
-        Me.CParam_HartUnits.ControlType = JALDETO.GUI.Controls.CParameterControl.e_ParamType.IPT_INT
+        Me.CParam_HartUnits.ControlType = JALDETO.GUI.Controls.CParameterControl.e_ParamType.Value
         Me.CParam_HartUnits.Conversion = 1
         Me.CParam_HartUnits.Edit = ""
         Me.CParam_HartUnits.Location = New System.Drawing.Point(32, 120)

@@ -62,7 +62,7 @@ Friend Class CHartUnits
         CParam_HartUnits.FuncArg = Me.FunctionArguments(0)
         ' Replaces the integer type set by the designer, so the selection shows as the HARTUnits
         ' enumeration.
-        CParam_HartUnits.ControlType = JALDETO.GUI.Controls.CParameterControl.e_ParamType.IPT_ENUM
+        CParam_HartUnits.ControlType = JALDETO.GUI.Controls.CParameterControl.e_ParamType.Combo
         CParam_HartUnits.Edit = "HARTUnits"
         CParam_HartUnits.Visible = True
         Me.Translator.RegisterCtrl(CParam_HartUnits)

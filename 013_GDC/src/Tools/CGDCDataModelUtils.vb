@@ -102,16 +102,16 @@ Public Class CGDCDataModelUtils
         End Try
     End Function
     ''' <summary>
-    ''' Only the ifPARAMETER_MODIFIED bit of a_args(0) is cleared, and every other flag is kept. The
+    ''' Only the acModified bit of a_args(0) is cleared, and every other flag is kept. The
     ''' result is "" on success and on error alike.
     ''' </summary>
     Public Shared Function ResetModifiedFlag(ByVal a_args() As IFunctionArgument, ByVal a_env As IAppEnvironment) As String
 
         Try
 
-            If ((a_args(0).ParameterFlags And TParameterFlags.ifPARAMETER_MODIFIED) = TParameterFlags.ifPARAMETER_MODIFIED) Then
+            If ((a_args(0).ParameterFlags And TParameterFlags.acModified) = TParameterFlags.acModified) Then
 
-                a_args(0).ParameterFlags = a_args(0).ParameterFlags And (Not TParameterFlags.ifPARAMETER_MODIFIED)
+                a_args(0).ParameterFlags = a_args(0).ParameterFlags And (Not TParameterFlags.acModified)
             End If
 
             Return ""

@@ -154,12 +154,12 @@ Public Class CValidation
                     Return False
                 End Try
 
-                ' Only ifVISIBLE is set or cleared, and other tree-item flags are kept. A
+                ' Only tiVisible is set or cleared, and other tree-item flags are kept. A
                 ' parameter with no dependency lines stays visible.
                 If (bValid = True) Then
-                    a_args(m).TreeItemFlags = a_args(m).TreeItemFlags Or TTreeItemFlags.ifVISIBLE
+                    a_args(m).TreeItemFlags = a_args(m).TreeItemFlags Or TTreeItemFlags.tiVisible
                 Else
-                    a_args(m).TreeItemFlags = a_args(m).TreeItemFlags And (Not TTreeItemFlags.ifVISIBLE)
+                    a_args(m).TreeItemFlags = a_args(m).TreeItemFlags And (Not TTreeItemFlags.tiVisible)
                 End If
             Loop
             ' Reached only after every parameter up to PARAMETER_END is handled. An exception

@@ -1,4 +1,3 @@
-Imports JALDETO.DTM.PrFunc
 Imports JALDETO.GUI
 Imports System.Windows.Forms
 

@@ -1,6 +1,6 @@
 Namespace PrFunc_ha45B900
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> <System.CLSCompliant(False)> Partial Class ResetFunction
-    Inherits JALDETO.VALMERIA.HART.FDT12.DTMFunctions.CJaldetoAuxPrivateGUICommWithDeviceFunctionHandling
+    Inherits CJaldetoAuxPrivateGUICommWithDeviceFunctionHandling
 
     'UserControl overrides dispose to clean up the component list.
     <System.Diagnostics.DebuggerNonUserCode()> _

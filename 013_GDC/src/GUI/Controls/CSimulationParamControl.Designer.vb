@@ -58,7 +58,7 @@ Partial Class CSimulationParamControl
         'CParameterControl
         '
         Me.CParameterControl.Caption = "Parameter Name"
-        Me.CParameterControl.ControlType = JALDETO.GUI.Controls.CParameterControl.e_ParamType.SimParam
+        Me.CParameterControl.ControlType = JALDETO.GUI.Controls.CParameterControl.e_ParamType.Value
         Me.CParameterControl.Conversion = 1.0R
         Me.CParameterControl.Dock = System.Windows.Forms.DockStyle.Left
         Me.CParameterControl.Edit = ""
