@@ -114,10 +114,11 @@ Public Class TestCommunication
 
     Public Sub Release()
         Hold = False
-        For Each answer As Action In m_Held
+        Dim held As Action() = m_Held.ToArray()
+        m_Held.Clear()
+        For Each answer As Action In held
             answer()
         Next
-        m_Held.Clear()
     End Sub
 
     Public Sub readAsyncGroup(ByVal aItems() As String) Implements ICommunication.readAsyncGroup
