@@ -33,7 +33,7 @@ Public Class CDtmGUIControl
     <System.Runtime.InteropServices.ComRegisterFunction()> _
     Public Overloads Shared Sub RegisterFunction(ByVal t As Type)
         ' This runs at COM registration and registers the type under the HART protocol.
-        Runtime.CRTRegisterServices.Register(t, Runtime.CRTRegisterServices.RTCommProtocolId.KCommProHart)
+        Runtime.CRTRegisterServices.Register(t, Runtime.CRTRegisterServices.RTCommProtocolId.Hart)
     End Sub
     <System.Runtime.InteropServices.ComUnregisterFunction()> _
     Public Overloads Shared Sub UnregisterFunction(ByVal t As Type)
@@ -44,7 +44,7 @@ End Class
 <Microsoft.VisualBasic.ComClass("D9B78C99-CFD8-42b6-839C-731707E539F2", "84CD2A48-A57E-45b4-8D24-C6303E4DA6BB", "434374B6-9865-4620-B5CB-4736077D26BE")> _
 <System.Runtime.InteropServices.ProgId("ha45d601_1_00.CDtmMain")> _
 Public Class CDtmMain
-    Inherits DtmMain.CDtmMainPrototypeHART
+    Inherits JALDETO.DtmMainPrototypes.CDtmMainPrototypeHART
 
     ''' <summary>
     ''' These values must stay identical to the literals in the ComClass attribute above.
@@ -57,7 +57,7 @@ Public Class CDtmMain
     Public Sub New()
         ' The function is Shared because instance members cannot be used before the base
         ' constructor runs.
-        MyBase.New(GetInstallationPath(), False)
+        MyBase.New(GetInstallationPath())
     End Sub
     Private Shared Function GetInstallationPath() As String
         Dim localPath As Uri = New Uri(System.Reflection.MethodBase.GetCurrentMethod.DeclaringType.Assembly.CodeBase)

@@ -26,8 +26,16 @@ Public Class CDeviceDtm
         MyBase.New(aContext)
         aContext.DtmInterface = Me
         aContext.Initialize(aInstallationPath)
-        aContext.DataModel = CreateDataModel(aContext)
+        Create()
         Tracer.ReportMessage(New SystemInformationSummary(Me.GetType().Assembly).Retrieve(), ITracer.RTSeverity.Information, True)
+    End Sub
+
+    ''' <summary>
+    ''' Creates the data model of the device (CreateDataModel); a derived DTM calls it again
+    ''' once its own constructor has set what its data model needs.
+    ''' </summary>
+    Protected Sub Create()
+        RTContext.DataModel = CreateDataModel(RTContext)
     End Sub
 
     ''' <summary>

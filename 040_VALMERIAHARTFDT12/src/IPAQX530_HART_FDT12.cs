@@ -5,9 +5,8 @@ using System.Windows.Forms;
 
 using MIDETRA.DTM.FDT.Runtime;
 
-using DtmMainLib.DtmMain;
+using JALDETO.DtmMainPrototypes;
 using DtmMainLib.GUI;
-using HCF;
 
 namespace VALMERIA.HART.FDT12
 {
@@ -52,7 +51,7 @@ namespace VALMERIA.HART.FDT12
         public static void RegisterFunction(Type t)
         {
             // Runs during COM registration and registers this control for the HART protocol.
-            CRTRegisterServices.Register(t, CRTRegisterServices.RTCommProtocolId.COP_HART);
+            CRTRegisterServices.Register(t, CRTRegisterServices.RTCommProtocolId.Hart);
         }
 
         [ComUnregisterFunction]
@@ -100,7 +99,7 @@ namespace VALMERIA.HART.FDT12
         /// The installation path is computed by a static method because instance members cannot be
         /// used before the base constructor runs.
         /// </summary>
-        public DtmMain() : base(GetInstallationPath(), false)
+        public DtmMain() : base(GetInstallationPath())
         { }
 
         public override void AboutDialog()

@@ -4,6 +4,10 @@ namespace Jigfdt.Fdt100
     /// <summary>The ActiveX user interface of a DTM, as the frame application sees it.</summary>
     public interface IDtmActiveXControl
     {
+        /// <summary>Binds the control to the DTM and the function (an FDT FunctionCall document) it shows.</summary>
+        bool Init(IDtm dtm, string functionCall);
+        /// <summary>The frame closes the control; False keeps it open.</summary>
+        bool PrepareToRelease();
     }
 
     /// <summary>The access level of the user, as the frame reports it in the user information.</summary>

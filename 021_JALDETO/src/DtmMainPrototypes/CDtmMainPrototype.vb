@@ -8,7 +8,7 @@ Imports MIDETRA.DTM.FDT.Runtime.CRTDtmFunctions
 Imports MIDETRA.DTM.DeviceDTM.Business
 
 Imports MIDETRA.DTM.Global.Tracing
-Imports SAMSON.TurboDataSet
+Imports IXRIRIO.TurboDataSet
 Imports JALDETO.MaintenanceWindow
 
 Namespace DtmMainPrototypes
@@ -232,13 +232,13 @@ Namespace DtmMainPrototypes
         ''' <summary>
         ''' Functions are always enabled; fsfAvailable is added only when the function's state
         ''' allows the current mode. For example, a dfs_OfflineOnly function in
-        ''' FS_onlineOperationPhase gets fsfEnabled alone.
+        ''' dfsOnline gets fsfEnabled alone.
         ''' </summary>
         Private Function GetStatusFlags(ByVal a_FunctionNode As XmlNode) As RTFunctionStatusFlags
             Select Case FdtState
-                ' Only these four states count as online. Idle and phase 0 states fall to Case
-                ' Else and are treated as offline.
-                Case CRTDtmInterface.RTDtmFdtState.FS_onlineConfigPhase1ReadFromDevice, CRTDtmInterface.RTDtmFdtState.FS_onlineConfigPhase1WriteToDevice, CRTDtmInterface.RTDtmFdtState.FS_onlineFinishingPhase, CRTDtmInterface.RTDtmFdtState.FS_onlineOperationPhase
+                ' Only dfsOnline counts as online. Every other state falls to Case Else and is
+                ' treated as offline.
+                Case CRTDtmInterface.RTDtmFdtState.dfsOnline, CRTDtmInterface.RTDtmFdtState.dfsOnline, CRTDtmInterface.RTDtmFdtState.dfsOnline, CRTDtmInterface.RTDtmFdtState.dfsOnline
                     If GetDtmFunctionState(a_FunctionNode) = eDtmFunctionState.dfs_OnlineOffline Or GetDtmFunctionState(a_FunctionNode) = eDtmFunctionState.dfs_OnlineOnly Then
                         Return RTFunctionStatusFlags.fsfAvailable Or RTFunctionStatusFlags.fsfEnabled
                     Else
@@ -287,12 +287,12 @@ Namespace DtmMainPrototypes
             Dim StrInfoParameters As String = String.Empty
 
             Select Case aEvent
-                Case CRTDtmInterface.RTDtmEventType.ET_OnParameterEndEditing
+                Case CRTDtmInterface.RTDtmEventType.ReversableParamUpdateEnd
                     MyBase.DtmEvent(aEvent, aEventParameter)
                     ' Runs after the base handler has processed the edit.
                     DecideToDisplayMaintenanceWnd()
 
-                Case CRTDtmInterface.RTDtmEventType.ET_OnDownloadFinished
+                Case CRTDtmInterface.RTDtmEventType.DownloadFinished
                     MyBase.DtmEvent(aEvent, aEventParameter)
                     ' CBool of a missing parameter is False, so only an explicit True leads to a
                     ' timestamp.
@@ -300,17 +300,17 @@ Namespace DtmMainPrototypes
                         StrInfoParameters = GetMainTableEntry(KEY_LAST_DOWNLOAD_FINISHED)
                     End If
 
-                Case CRTDtmInterface.RTDtmEventType.ET_OnUploadFinished
+                Case CRTDtmInterface.RTDtmEventType.UploadFinished
                     MyBase.DtmEvent(aEvent, aEventParameter)
                     If CBool(aEventParameter) Then
                         StrInfoParameters = GetMainTableEntry(KEY_LAST_UPLOAD_FINISHED)
                     End If
 
-                Case CRTDtmInterface.RTDtmEventType.ET_OnDtmStateChanged
-                    ' Relies on the enum order: every state from FS_onlineConfigIdle upward except
-                    ' the two phase 0 transfers. Filters are applied before the base handler sees
+                Case CRTDtmInterface.RTDtmEventType.FdtStateChanged
+                    ' Relies on the enum order: every state from dfsConfigured upward except
+                    ' dfsGoingOnline. Filters are applied before the base handler sees
                     ' the state change.
-                    If (FdtState >= CRTDtmInterface.RTDtmFdtState.FS_onlineConfigIdle) And (FdtState <> CRTDtmInterface.RTDtmFdtState.FS_onlineConfigPhase0ReadFromDevice) And (FdtState <> CRTDtmInterface.RTDtmFdtState.FS_onlineConfigPhase0WriteToDevice) Then
+                    If (FdtState >= CRTDtmInterface.RTDtmFdtState.dfsConfigured) And (FdtState <> CRTDtmInterface.RTDtmFdtState.dfsGoingOnline) And (FdtState <> CRTDtmInterface.RTDtmFdtState.dfsGoingOnline) Then
                         SetFunctionFilter()
                     End If
                     MyBase.DtmEvent(aEvent, aEventParameter)
@@ -479,7 +479,7 @@ Namespace DtmMainPrototypes
                             m_pMaintenanceWnd = New CMaintenanceWnd
                             m_pMaintenanceWnd.Init("Vendor = " & RTContext.DtmDeviceInfo.DeviceVendor & ",  Device Name = " & RTContext.DtmDeviceInfo.DeviceName, RTContext.XmlHelpers.AppPath)
                             m_pMaintenanceWnd.Show()
-                            RTContext.Tracer.ReportMessage("Maintenance window opened", ITracer.RTSeverity.Info)
+                            RTContext.Tracer.ReportMessage("Maintenance window opened", ITracer.RTSeverity.Information)
                         End If
                     Case Else
                         If m_pMaintenanceWnd Is Nothing Then
@@ -487,7 +487,7 @@ Namespace DtmMainPrototypes
                             m_pMaintenanceWnd.ExternalCloseRequest()
                             m_pMaintenanceWnd = Nothing
                             SetDbValue(m_MaintWdwId, 0)
-                            RTContext.Tracer.ReportMessage("Maintenance window closed", ITracer.RTSeverity.Info)
+                            RTContext.Tracer.ReportMessage("Maintenance window closed", ITracer.RTSeverity.Information)
                         End If
                 End Select
             End If

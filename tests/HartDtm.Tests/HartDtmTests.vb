@@ -1,0 +1,115 @@
+Imports System.Text.RegularExpressions
+Imports System.Windows.Forms
+Imports FdtFrame
+Imports Jigfdt.Fdt100
+Imports MIDETRA.DTM.DeviceDTM.Business
+Imports Xunit
+
+<Collection("WinForms")>
+Public Class HartDtmTests
+
+    Private Shared Function ValueOf(ByVal aDtm As Object, ByVal aName As String) As String
+        Return Regex.Match(CType(aDtm, IDtmParameter).GetParameters(""), "name=""" & aName & """[^>]* value=""([^""]*)""").Groups(1).Value
+    End Function
+
+    Private Shared Function Logged(ByVal aFrame As CFdtFrame, ByVal aEvent As String) As Boolean
+        Return WaitFor(Function()
+                           SyncLock aFrame.Events
+                               Return aFrame.Events.Contains(aEvent)
+                           End SyncLock
+                       End Function)
+    End Function
+
+    Private Shared Function Float(ByVal aValue As Single) As Byte()
+        Dim bytes As Byte() = BitConverter.GetBytes(aValue)
+        Array.Reverse(bytes)
+        Return bytes
+    End Function
+
+    <Fact>
+    Public Sub Ha45d601DtmRunsFromTheFrame()
+        Dim frame As New CFdtFrame()
+        Dim device As HartDevice.CHartDevice = frame.Channel.Device
+        device.Commands(0) = New Byte() {254, 69, 214}
+        device.Commands(140) = New Byte() {33, 0, 0, 0, 0, 0, 0, 0, 0}
+        Array.Copy(Float(250), 0, device.Commands(140), 5, 4)
+        device.Commands(141) = Text.Encoding.ASCII.GetBytes("TT-101  ")
+        Assert.True(frame.CreateDtm("ha45d601_1_00.CDtmMain"))
+        ' The private function with a user interface, linked as the DTM data links one.
+        Dim tables As Data.DataSet = CType(frame.Dtm, CDeviceDtm).RTContext.DtmInformation.DataSet
+        tables.Tables("D601_TREE").Rows.Add("TAG_EDITOR", "Tag", "Function", "L_TAG_EDITOR", "0")
+        tables.Tables("LINK_FUNC").Rows.Add("L_TAG_EDITOR", "HartDtm.Tests.dll", "HartDtm.Tests.CTagEditor.Open", "TAG")
+        Assert.True(frame.InitNew("ha45d601"))
+        Assert.Equal("About MIDETRA DTM", CloseMessageBox(AddressOf frame.About))
+
+        ' DEVICE_CHECK is an online-only function (DTM_FUNCTION_STATE 2 in _TREE).
+        Assert.Equal(New String() {"TAG_EDITOR"}, frame.FunctionIds)
+        Dim window As Form = frame.OpenFunction("TAG_EDITOR")
+        Dim editor As TextBox = CType(window.Controls(0).Controls(0), TextBox)
+        Assert.IsType(Of ha45d601_1_00.CDtmGUIControl)(window.Controls(0))
+        Assert.Equal("HA45D601", editor.Text)
+        editor.Text = "TT-100"
+        window.Close()
+        Assert.Equal("TT-100", ValueOf(frame.Dtm, "TAG"))
+
+        Assert.True(frame.Connect())
+        Assert.True(frame.Upload())
+        Assert.True(Logged(frame, "Upload finished: True"))
+        Assert.Contains("Online: True", frame.Events)
+        Assert.Equal("250", ValueOf(frame.Dtm, "PV_URV"))
+        Assert.Equal("TT-101", ValueOf(frame.Dtm, "TAG"))
+        Assert.NotEqual("", ValueOf(frame.Dtm, "LAST_UPLOAD"))
+        Assert.Contains("DEVICE_CHECK", frame.FunctionIds)
+
+        Assert.True(CType(frame.Dtm, IDtmParameter).SetParameters("", "<FDT><DtmParameter><Variable name=""PV_URV"" value=""80""/></DtmParameter></FDT>"))
+        Assert.True(frame.Download())
+        Assert.True(Logged(frame, "Download finished: True"))
+        Assert.Equal(Float(80), device.Commands(140).Skip(5).ToArray())
+        Assert.NotEqual("", ValueOf(frame.Dtm, "LAST_DOWNLOAD"))
+
+        Dim file As String = IO.Path.GetTempFileName()
+        Dim saved As String = CType(frame.Dtm, IDtmParameter).GetParameters("")
+        frame.Save(file)
+        Assert.True(frame.Load(file))
+        Assert.Equal(saved, CType(frame.Dtm, IDtmParameter).GetParameters(""))
+    End Sub
+
+    <Fact>
+    Public Sub Ha45B900DtmOf040RunsFromTheFrame()
+        Dim frame As New CFdtFrame()
+        frame.Channel.Device.Commands(0) = New Byte() {254, 69, 185}
+        frame.Channel.Device.Commands(150) = New Byte() {19}.Concat(Float(12.5)).ToArray()
+        Assert.True(frame.Start("IPAQX530_HART_FDT12.DtmMain", "ha45B900"))
+        Assert.Equal("Fabrikam DTM Version", CloseMessageBox(AddressOf frame.About))
+        Assert.True(frame.Connect())
+        Assert.True(frame.Upload())
+        Assert.True(Logged(frame, "Upload finished: True"))
+        Assert.Equal("12.5", ValueOf(frame.Dtm, "PV_URV"))
+        Assert.True(CType(frame.Dtm, IDtmParameter).SetParameters("", "<FDT><DtmParameter><Variable name=""PV_UNIT"" value=""17""/></DtmParameter></FDT>"))
+        Assert.True(frame.Download())
+        Assert.True(Logged(frame, "Download finished: True"))
+        Assert.Equal(17, frame.Channel.Device.Commands(150)(0))
+    End Sub
+
+    <Fact>
+    Public Sub MaintenanceWindowFollowsItsParameter()
+        Dim frame As New CFdtFrame()
+        Assert.True(frame.Start("ha45d601_1_00.CDtmMain", "ha45d601"))
+        Dim parameters As IDtmParameter = CType(frame.Dtm, IDtmParameter)
+        parameters.SetParameters("", "<FDT><DtmParameter><Variable name=""MAINT_WND"" value=""1""/></DtmParameter></FDT>")
+        Dim window As Form = Application.OpenForms.OfType(Of JALDETO.MaintenanceWindow.CMaintenanceWnd)().Single()
+        Assert.True(window.Visible)
+        parameters.SetParameters("", "<FDT><DtmParameter><Variable name=""MAINT_WND"" value=""0""/></DtmParameter></FDT>")
+        Assert.False(window.Visible)
+    End Sub
+
+    <Fact>
+    Public Sub ConfigIsRefusedAfterTheEvaluationDate()
+        Dim frame As New CFdtFrame()
+        Dim started As Boolean = True
+        Assert.Equal("ha45d601 Betaversion!", CloseMessageBox(Sub() started = frame.Start("HartDtm.Tests.CExpiredDtm", "ha45d601")))
+        Assert.False(started)
+        Assert.Contains("Config: False", frame.Events)
+    End Sub
+
+End Class
