@@ -2,8 +2,8 @@
 ' does the host's part. It creates a DTM main object by its ProgId or type name (no COM: the
 ' class is looked up in the assemblies of the frame's folder), hands it the frame as container
 ' and a HART channel with the device stand-in behind it, runs InitNew and Config, lists the
-' DTM's functions and opens one in the DTM's GUI control, and asks the DTM to connect, upload,
-' download, save and load its data.
+' DTM's functions and opens one in the DTM's GUI control (or has the DTM run it), and asks the
+' DTM to connect, upload, download, save and load its data.
 '
 '     FdtFrame.exe <DTM ProgId or type name> [device type name] [device data file]
 Imports System.IO
@@ -53,6 +53,7 @@ Public Class CFdtFrame
         Controls.Add(lstFunctions)
         Controls.Add(pnlButtons)
         AddButton("Open function", Sub() OpenFunction(SelectedFunction()))
+        AddButton("Invoke function", Sub() InvokeFunction(SelectedFunction()))
         AddButton("About", AddressOf About)
         AddButton("Connect", AddressOf Connect)
         AddButton("Upload", AddressOf Upload)
@@ -216,6 +217,14 @@ Public Class CFdtFrame
         AddHandler window.FormClosing, Sub(sender As Object, e As FormClosingEventArgs) e.Cancel = Not control.PrepareToRelease()
         window.Show()
         Return window
+    End Function
+
+    ''' <summary>
+    ''' Asks the DTM to run the function itself (a function without user interface); the DTM
+    ''' reports the end through OnInvokedFunctionFinished.
+    ''' </summary>
+    Public Function InvokeFunction(ByVal aFunctionId As String) As Boolean
+        Return Logged("InvokeFunctionRequest " & aFunctionId, CType(m_Dtm, IDtm).InvokeFunctionRequest(NextInvokeId(), "<FDT><FunctionCall functionId=""" & aFunctionId & """/></FDT>"))
     End Function
 
     ''' <summary>

@@ -60,6 +60,8 @@ Public Class HartDtmTests
         Assert.Equal("TT-101", ValueOf(frame.Dtm, "TAG"))
         Assert.NotEqual("", ValueOf(frame.Dtm, "LAST_UPLOAD"))
         Assert.Contains("DEVICE_CHECK", frame.FunctionIds)
+        Assert.True(frame.InvokeFunction("DEVICE_CHECK"))
+        Assert.True(Logged(frame, "Function finished: True"))
 
         Assert.True(CType(frame.Dtm, IDtmParameter).SetParameters("", "<FDT><DtmParameter><Variable name=""PV_URV"" value=""80""/></DtmParameter></FDT>"))
         Assert.True(frame.Download())
