@@ -58,8 +58,8 @@ Public Class CFdtFrame
         AddButton("Connect", AddressOf Connect)
         AddButton("Upload", AddressOf Upload)
         AddButton("Download", AddressOf Download)
-        AddButton("Save...", Sub() WithFileDialog(New SaveFileDialog(), AddressOf Save))
-        AddButton("Load...", Sub() WithFileDialog(New OpenFileDialog(), AddressOf Load))
+        AddButton("Save...", Sub() WithFileDialog(New SaveFileDialog(), AddressOf SaveData))
+        AddButton("Load...", Sub() WithFileDialog(New OpenFileDialog(), AddressOf LoadData))
     End Sub
 
     Private Sub AddButton(ByVal aText As String, ByVal aAction As Action)
@@ -249,7 +249,7 @@ Public Class CFdtFrame
         Return Logged("DownloadRequest", CType(m_Dtm, IDtmOnlineParameter).DownloadRequest(NextInvokeId(), ""))
     End Function
 
-    Public Sub Save(ByVal aFileName As String)
+    Public Sub SaveData(ByVal aFileName As String)
         Using stream As New FileStream(aFileName, FileMode.Create)
             CType(m_Dtm, UCOMIPersistStreamInit).Save(New CComStream(stream), True)
         End Using
@@ -259,7 +259,7 @@ Public Class CFdtFrame
     ''' <summary>
     ''' Creates the DTM again from the saved data and runs it to Configured.
     ''' </summary>
-    Public Function Load(ByVal aFileName As String) As Boolean
+    Public Function LoadData(ByVal aFileName As String) As Boolean
         m_Dtm = CreateObject(m_strProgId)
         Using stream As New FileStream(aFileName, FileMode.Open)
             CType(m_Dtm, UCOMIPersistStreamInit).Load(New CComStream(stream))

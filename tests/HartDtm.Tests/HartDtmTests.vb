@@ -71,8 +71,8 @@ Public Class HartDtmTests
 
         Dim file As String = IO.Path.GetTempFileName()
         Dim saved As String = CType(frame.Dtm, IDtmParameter).GetParameters("")
-        frame.Save(file)
-        Assert.True(frame.Load(file))
+        frame.SaveData(file)
+        Assert.True(frame.LoadData(file))
         Assert.Equal(saved, CType(frame.Dtm, IDtmParameter).GetParameters(""))
     End Sub
 
