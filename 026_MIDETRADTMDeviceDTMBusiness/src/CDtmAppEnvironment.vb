@@ -130,7 +130,7 @@ Public Class CDtmFunctionArgument
 
     Public Property Value() As String Implements IFunctionArgument.Value
         Get
-            Return m_Parameter.GetClassDisplayValue()
+            Return m_Parameter.ValueText
         End Get
         Set(ByVal value As String)
             m_Parameter.ValueFromString(value)
@@ -185,9 +185,12 @@ Public Class CDtmFunctionArgument
         End Get
     End Property
 
+    ''' <summary>
+    ''' The entries "value:text" of an enum.
+    ''' </summary>
     Public ReadOnly Property RawDisplayList() As String() Implements IFunctionArgument.RawDisplayList
         Get
-            Return New String() {}
+            Return m_Parameter.Values.Select(Function(entry As KeyValuePair(Of String, String)) entry.Key & ":" & entry.Value).ToArray()
         End Get
     End Property
 
@@ -217,5 +220,48 @@ Public Class CDtmFunctionArgument
             m_TreeItemFlags = value
         End Set
     End Property
+
+End Class
+
+''' <summary>
+''' A constant among a private function's arguments (a text in quotes in the function link): its
+''' value is the text; it has no ID, name or communication item.
+''' </summary>
+<System.Runtime.InteropServices.ComVisible(False)> _
+Public Class CDtmConstantArgument
+    Implements IFunctionArgument
+
+    Public Sub New(ByVal aText As String)
+        Value = aText
+    End Sub
+
+    Public Property Value() As String Implements IFunctionArgument.Value
+
+    Public Property IntValue() As Integer Implements IFunctionArgument.IntValue
+        Get
+            Return Convert.ToInt32(Value, Globalization.CultureInfo.InvariantCulture)
+        End Get
+        Set(ByVal value As Integer)
+            Me.Value = value.ToString(Globalization.CultureInfo.InvariantCulture)
+        End Set
+    End Property
+
+    Public ReadOnly Property DoubleValue() As Double Implements IFunctionArgument.DoubleValue
+        Get
+            Return Convert.ToDouble(Value, Globalization.CultureInfo.InvariantCulture)
+        End Get
+    End Property
+
+    Public ReadOnly Property Name() As String = "" Implements IFunctionArgument.Name
+    Public ReadOnly Property ID() As String = "" Implements IFunctionArgument.ID
+    Public ReadOnly Property DefaultValue() As String = "" Implements IFunctionArgument.DefaultValue
+    Public ReadOnly Property Unit() As String = "" Implements IFunctionArgument.Unit
+    Public ReadOnly Property Edit() As String = "" Implements IFunctionArgument.Edit
+    Public ReadOnly Property Conversion() As String = "" Implements IFunctionArgument.Conversion
+    Public ReadOnly Property CommunicationItem() As String = "" Implements IFunctionArgument.CommunicationItem
+    Public ReadOnly Property RawDisplayList() As String() = New String() {} Implements IFunctionArgument.RawDisplayList
+    Public ReadOnly Property [Class]() As TArgumentClass = TArgumentClass.edit Implements IFunctionArgument.Class
+    Public Property ParameterFlags() As TParameterFlags Implements IFunctionArgument.ParameterFlags
+    Public Property TreeItemFlags() As TTreeItemFlags Implements IFunctionArgument.TreeItemFlags
 
 End Class

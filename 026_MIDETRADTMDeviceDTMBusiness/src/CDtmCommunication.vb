@@ -22,11 +22,13 @@ Public Class CDtmCommunication
         Private m_strItem As String
         Private m_strValue As String
         Private m_bOk As Boolean
+        Private m_ResponseCode As Byte()
 
-        Public Sub New(ByVal aItem As String, ByVal aValue As String, ByVal abOk As Boolean)
+        Public Sub New(ByVal aItem As String, ByVal aValue As String, ByVal abOk As Boolean, ByVal aResponseCode As Byte())
             m_strItem = aItem
             m_strValue = aValue
             m_bOk = abOk
+            m_ResponseCode = aResponseCode
         End Sub
 
         Public ReadOnly Property Item() As String Implements ICommunicationItemEventArgs.Item
@@ -41,9 +43,12 @@ Public Class CDtmCommunication
             End Get
         End Property
 
+        ''' <summary>
+        ''' The device's response code when it refused the item; else empty.
+        ''' </summary>
         Public ReadOnly Property ResponseCode() As Byte() Implements ICommunicationItemEventArgs.ResponseCode
             Get
-                Return New Byte() {}
+                Return If(m_bOk, New Byte() {}, m_ResponseCode)
             End Get
         End Property
 
@@ -126,9 +131,11 @@ Public Class CDtmCommunication
     Private Sub Finished(ByVal aItems As String(), ByVal abWrite As Boolean, ByVal abOk As Boolean)
         m_bError = Not abOk
         Dim parameters As IRTParameterList = m_RTContext.DataModel.GetParameterList()
+        Dim response As MIDETRA.DTM.FDT.Comm_HART.CCommHartPacket = TryCast(m_RTContext.Communicator.LastResponse, MIDETRA.DTM.FDT.Comm_HART.CCommHartPacket)
+        Dim responseCode As Byte() = If(response Is Nothing, New Byte() {}, New Byte() {response.ResponseCode})
         For Each item As String In aItems
             Dim parameter As IRTParameter = parameters.Lookup(item)
-            Dim args As New CItemEventArgs(item, If(parameter Is Nothing, Nothing, parameter.ValueText), abOk AndAlso parameter IsNot Nothing)
+            Dim args As New CItemEventArgs(item, If(parameter Is Nothing, Nothing, parameter.ValueText), abOk AndAlso parameter IsNot Nothing, responseCode)
             If args.ResponseCodeClass = TResponseCodeClass.rcClassError Then
                 RaiseEvent ErrorAsyncEvent(args)
             ElseIf abWrite Then

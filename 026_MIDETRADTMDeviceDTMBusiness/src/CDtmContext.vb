@@ -47,11 +47,12 @@ Public Class CDtmContext
     End Function
 
     ''' <summary>
-    ''' One argument per parameter name of the data model.
+    ''' One argument per parameter name of the data model, a constant for a text in quotes.
     ''' </summary>
     Public Overrides Function CreateFunctionArguments(ByVal aNames As String()) As IFunctionArgument()
         Dim parameters As IRTParameterList = DataModel.GetParameterList()
         Return Array.ConvertAll(aNames, Function(name As String) As IFunctionArgument
+                                             If name.StartsWith("""") Then Return New CDtmConstantArgument(name.Trim(""""c))
                                              Dim parameter As CDtmParameter = CType(parameters.Lookup(name), CDtmParameter)
                                              If parameter Is Nothing Then Throw New ArgumentException(String.Format("Parameter '{0}' not found", name))
                                              Return New CDtmFunctionArgument(parameter)
@@ -64,7 +65,37 @@ Public Class CDtmContext
     Public Overrides Function CreateAppEnvironment() As IAppEnvironment
         Dim environment As New CDtmAppEnvironment(Me)
         environment.SetCommunication(New CDtmCommunication(Me))
+        environment.SetDatabaseProvider(New CDtmDatabaseProvider(Me))
         Return environment
+    End Function
+
+End Class
+
+''' <summary>
+''' The tables of the DTM's data (XMLData\DTMDataModel.xml) and its dictionary, as the
+''' application environment hands them to a private function.
+''' </summary>
+<System.Runtime.InteropServices.ComVisible(False)> _
+Public Class CDtmDatabaseProvider
+    Implements MIDETRA.DTM.Model.DataModel.IDatabaseProvider
+
+    Private m_Context As CDtmContext
+
+    Public Sub New(ByVal aContext As CDtmContext)
+        m_Context = aContext
+    End Sub
+
+    Public Function GetTable(ByVal a_strTableName As String) As LANTAVIA.Libraries.VirtDatabase.CDatabaseTable Implements MIDETRA.DTM.Model.DataModel.IDatabaseProvider.GetTable
+        Dim table As Data.DataTable = m_Context.DtmInformation.DataSet.Tables(a_strTableName)
+        Return If(table Is Nothing, Nothing, New LANTAVIA.Libraries.VirtDatabase.CDatabaseTable(table))
+    End Function
+
+    Public Function GetKeyEntryTable(ByVal aTableName As String) As CKeyEntryTable Implements MIDETRA.DTM.Model.DataModel.IDatabaseProvider.GetKeyEntryTable
+        Return Nothing
+    End Function
+
+    Public Function GetDictionaryText(ByVal a_strKey As String) As String Implements MIDETRA.DTM.Model.DataModel.IDatabaseProvider.GetDictionaryText
+        Return m_Context.Translator.GetText(a_strKey, "DTMDataModel")
     End Function
 
 End Class

@@ -42,6 +42,7 @@ Public Class CRTCommunicator
     Private m_strRequestInvokeId As String = ""
     Private m_strShutdownInvokeId As String = ""
     Private m_nRetries As Integer = 0
+    Private m_LastResponse As CRTCommPacket
 
     Public Sub New(ByVal aRTContext As CRTContext)
         m_RTContext = aRTContext
@@ -72,6 +73,15 @@ Public Class CRTCommunicator
         Set(ByVal value As DCommStateChange)
             m_CommStateChangeDelegate = value
         End Set
+    End Property
+
+    ''' <summary>
+    ''' The device's answer to the last transaction (the failed one when a job has failed).
+    ''' </summary>
+    Public ReadOnly Property LastResponse() As CRTCommPacket
+        Get
+            Return m_LastResponse
+        End Get
     End Property
 
     Public ReadOnly Property CommState() As RTCommunicatorCommState
@@ -170,6 +180,7 @@ Public Class CRTCommunicator
     Public Sub OnTransactionResponse(ByVal InvokeId As String, ByVal Response As String)
         If InvokeId <> m_strRequestInvokeId OrElse m_CurrentJob Is Nothing Then Return
         Dim packet As CRTCommPacket = ReadResponse(Response)
+        m_LastResponse = packet
         If packet IsNot Nothing AndAlso packet.SchemaCommType = RTCommSchemaType.RTComm_Error AndAlso m_nRetries < m_Protocol.BusyRetryCount Then
             m_nRetries += 1
             SendTransaction()

@@ -58,7 +58,7 @@ Public MustInherit Class CRTContext
     End Sub
 
     ''' <summary>
-    ''' The arguments of a private function: one per named parameter.
+    ''' The arguments of a private function: one per named parameter or constant (a text in quotes).
     ''' </summary>
     Public MustOverride Function CreateFunctionArguments(ByVal aNames As String()) As MIDETRA.DTM.PrivateFunctions.IFunctionArgument()
 

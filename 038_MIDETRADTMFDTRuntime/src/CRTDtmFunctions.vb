@@ -274,7 +274,8 @@ Public Class CRTFunctionManager
 
     ''' <summary>
     ''' Calls the method linked to the function with its arguments and an application
-    ''' environment, and returns its result (a private function returns its IExternGUIControl).
+    ''' environment, and returns its result (a private function returns its IExternGUIControl);
+    ''' a link that names a class creates it with them. An argument in quotes is a constant.
     ''' The arguments and environment used are returned too, for the control's data exchange.
     ''' </summary>
     Public Function InvokeLinkFunction(ByVal aFunctionId As String, ByRef aArguments As IFunctionArgument(), ByRef aEnvironment As IAppEnvironment) As Object
@@ -292,13 +293,21 @@ Public Class CRTFunctionManager
         Dim functionName As String = CRTDtmInit.GetItem(linkRow, "Function")
         Dim separator As Integer = functionName.LastIndexOf("."c)
         Dim linkAssembly As Assembly = Assembly.LoadFrom(IO.Path.Combine(m_RTContext.XmlHelpers.AppPath, CRTDtmInit.GetItem(linkRow, "Dll")))
-        Dim method As MethodInfo = linkAssembly.GetType(functionName.Substring(0, separator), True).GetMethod(functionName.Substring(separator + 1), BindingFlags.Public Or BindingFlags.Static)
-        If method Is Nothing Then
-            Throw New MissingMethodException(functionName)
+        Dim linkClass As Type = linkAssembly.GetType(functionName)
+        Dim method As MethodInfo = Nothing
+        If linkClass Is Nothing Then
+            method = linkAssembly.GetType(functionName.Substring(0, separator), True).GetMethod(functionName.Substring(separator + 1), BindingFlags.Public Or BindingFlags.Static)
+            If method Is Nothing Then
+                Throw New MissingMethodException(functionName)
+            End If
         End If
-        Dim argNames As String = CRTDtmInit.GetItem(linkRow, "Args")
-        aArguments = m_RTContext.CreateFunctionArguments(If(argNames = "", New String() {}, argNames.Split(";"c)))
+        Dim argNames As New List(Of String)
+        For Each argName As Text.RegularExpressions.Match In Text.RegularExpressions.Regex.Matches(CRTDtmInit.GetItem(linkRow, "Args"), """[^""]*""|[^;]+")
+            argNames.Add(argName.Value)
+        Next
+        aArguments = m_RTContext.CreateFunctionArguments(argNames.ToArray())
         aEnvironment = m_RTContext.CreateAppEnvironment()
+        If method Is Nothing Then Return Activator.CreateInstance(linkClass, New Object() {aArguments, aEnvironment})
         Return method.Invoke(Nothing, New Object() {aArguments, aEnvironment})
     End Function
 

@@ -16,10 +16,20 @@ Public Class CHartDevice
     Public ReadOnly Commands As New Dictionary(Of Integer, Byte())
 
     ''' <summary>
+    ''' The response code with which the device refuses a command (a device error such as a wrong
+    ''' password), for each command that it refuses; a refused command is not run.
+    ''' </summary>
+    Public ReadOnly ResponseCodes As New Dictionary(Of Integer, Byte)
+
+    ''' <summary>
     ''' Runs a command; returns the response code, aResponse the response data.
     ''' </summary>
     Public Function Transaction(ByVal aCommand As Integer, ByVal aData As Byte(), ByRef aResponse As Byte()) As Byte
         SyncLock Commands
+            If ResponseCodes.ContainsKey(aCommand) Then
+                aResponse = New Byte() {}
+                Return ResponseCodes(aCommand)
+            End If
             If aData.Length > 0 Then
                 Commands(aCommand) = aData
             ElseIf Not Commands.ContainsKey(aCommand) Then

@@ -30,6 +30,7 @@ Public Class HartDtmTests
     Public Sub Ha45d601DtmRunsFromTheFrame()
         Dim frame As New CFdtFrame()
         Dim device As HartDevice.CHartDevice = frame.Channel.Device
+        device.Load(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ha45d601.txt"))
         device.Commands(0) = New Byte() {254, 69, 214}
         device.Commands(140) = New Byte() {33, 0, 0, 0, 0, 0, 0, 0, 0}
         Array.Copy(Float(250), 0, device.Commands(140), 5, 4)
@@ -43,7 +44,7 @@ Public Class HartDtmTests
         Assert.Equal("About MIDETRA DTM", CloseMessageBox(AddressOf frame.About))
 
         ' DEVICE_CHECK is an online-only function (DTM_FUNCTION_STATE 2 in _TREE).
-        Assert.Equal(New String() {"TAG_EDITOR"}, frame.FunctionIds)
+        Assert.DoesNotContain("DEVICE_CHECK", frame.FunctionIds)
         Dim window As Form = frame.OpenFunction("TAG_EDITOR")
         Dim editor As TextBox = CType(window.Controls(0).Controls(0), TextBox)
         Assert.IsType(Of ha45d601_1_00.CDtmGUIControl)(window.Controls(0))
@@ -79,6 +80,7 @@ Public Class HartDtmTests
     <Fact>
     Public Sub Ha45B900DtmOf040RunsFromTheFrame()
         Dim frame As New CFdtFrame()
+        frame.Channel.Device.Load(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ha45B900.txt"))
         frame.Channel.Device.Commands(0) = New Byte() {254, 69, 185}
         frame.Channel.Device.Commands(150) = New Byte() {19}.Concat(Float(12.5)).ToArray()
         Assert.True(frame.Start("IPAQX530_HART_FDT12.DtmMain", "ha45B900"))

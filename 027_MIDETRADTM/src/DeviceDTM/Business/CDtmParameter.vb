@@ -62,6 +62,15 @@ Namespace DeviceDTM.Business
             End Get
         End Property
 
+        ''' <summary>
+        ''' The entries "value=text" of an enum: value and text each.
+        ''' </summary>
+        Public ReadOnly Property Values() As IList(Of KeyValuePair(Of String, String))
+            Get
+                Return m_Values
+            End Get
+        End Property
+
         Public ReadOnly Property IsLocked() As Boolean
             Get
                 Return m_bLocked
