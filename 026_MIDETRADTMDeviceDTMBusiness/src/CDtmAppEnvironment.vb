@@ -166,7 +166,7 @@ Public Class CDtmFunctionArgument
 
     Public ReadOnly Property Edit() As String Implements IFunctionArgument.Edit
         Get
-            Return m_Parameter.DataType
+            Return m_Parameter.Edit
         End Get
     End Property
 

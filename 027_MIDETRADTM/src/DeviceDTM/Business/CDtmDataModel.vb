@@ -101,7 +101,7 @@ Namespace DeviceDTM.Business
             Dim server As New CTransServer(CProcessTransServer.MainServerId)
             For Each row As DataRow In tables.Tables(CTrovisModelBase.GetItem(versionRow, "_PARAM")).Rows
                 server.AddParameter(New CDtmParameter(Me, CTrovisModelBase.GetItem(row, "ID"), CTrovisModelBase.GetItem(row, "Label"), CTrovisModelBase.GetItem(row, "Type"), _
-                                                      CTrovisModelBase.GetItem(row, "Unit"), CTrovisModelBase.GetItem(row, "Default"), CTrovisModelBase.GetItem(row, "Values")))
+                                                      CTrovisModelBase.GetItem(row, "Unit"), CTrovisModelBase.GetItem(row, "Default"), CTrovisModelBase.GetItem(row, "Values")) With {.Edit = CTrovisModelBase.GetItem(row, "Edit")})
             Next
             m_MainTable = tables.Tables(CTrovisModelBase.GetItem(versionRow, "_MAIN"))
             Dim creators As CTrovisModelBase.TCreators = m_ProtocolFactory.GetDatabaseCreators()

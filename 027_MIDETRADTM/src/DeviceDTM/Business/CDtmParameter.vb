@@ -9,7 +9,7 @@ Namespace DeviceDTM.Business
 
     ''' <summary>
     ''' A parameter of the DTM, from a row of the _PARAM table: ID, Label, Type (int, float,
-    ''' string or enum), Unit, Default, and for enum the Values "value=text;value=text".
+    ''' string or enum), Unit, Default, for enum the Values "value=text;value=text", and Edit.
     ''' </summary>
     <System.Runtime.InteropServices.ComVisible(False)> _
     Public Class CDtmParameter
@@ -70,6 +70,11 @@ Namespace DeviceDTM.Business
                 Return m_Values
             End Get
         End Property
+
+        ''' <summary>
+        ''' How the value is shown: a C format such as "%.2f" (the _PARAM column Edit).
+        ''' </summary>
+        Public Property Edit() As String = ""
 
         Public ReadOnly Property IsLocked() As Boolean
             Get
