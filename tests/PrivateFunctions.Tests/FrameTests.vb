@@ -123,4 +123,75 @@ Public Class FrameTests
             Assert.True(rig.Invoke("VERIFY_DEVICE"))
         End Using
     End Sub
+
+    ''' <summary>
+    ''' Goes to step 1, chooses the action, enters the password and goes on to step 2.
+    ''' </summary>
+    Private Shared Sub RunWizard(ByVal a_Wizard As Control, ByVal a_Action As String, ByVal a_Password As String)
+        FrameRig.Find(Of CJaldetoProgressBar)(a_Wizard, "CJaldetoProgressBar1").State = 0
+        [Next](a_Wizard)
+        FrameRig.Find(Of RadioButton)(a_Wizard, a_Action).Checked = True
+        FrameRig.Find(Of TextBox)(a_Wizard, "tbx_Password").Text = a_Password
+        [Next](a_Wizard)
+    End Sub
+
+    <Fact>
+    Public Sub Ha45d601WriteProtectionShowsTheDevicesRefusal()
+        Using rig As New FrameRig("ha45d601_1_00.CDtmMain", "ha45d601")
+            Dim wizard As Control = rig.Open("WRITE_PROTECTION")
+            rig.Device.Commands(153) = {1}
+            RunWizard(wizard, "rbt_EnableWP", "1234")
+            Assert.True(FrameRig.WaitFor(Function() rig.Messages.Count = 1))
+            Assert.Equal("Information: The write protection is enabled.", rig.Messages(0))
+            Assert.Equal(New Byte() {1}.Concat(Text.Encoding.ASCII.GetBytes("1234      ")), rig.Device.Commands(152))
+
+            rig.Device.ResponseCodes(152) = &H10
+            RunWizard(wizard, "rbt_DisableWP", "4321")
+            Assert.True(FrameRig.WaitFor(Function() rig.Messages.Count = 3))
+            Assert.Equal({"Information: The password is wrong.", "Information: The write protection is not disabled."}, rig.Messages.Skip(1))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Ha45B900FunctionsWorkWithTheDevice()
+        Using rig As New FrameRig("IPAQX530_HART_FDT12.DtmMain", "ha45B900")
+            rig.AnswerButton = "Yes"
+            ' The reset runs the device function 3 and ends it again (251, 250, 251, 251).
+            Dim reset As Control = rig.Open("RESET")
+            Dim progress As ProgressBar = FrameRig.Find(Of ProgressBar)(reset, "ProgressBar1")
+            Dim stages As New SortedSet(Of Integer)
+            Dim timer As New Timer With {.Interval = 10}
+            AddHandler timer.Tick, Sub() stages.Add(progress.Value)
+            timer.Start()
+            FrameRig.Find(Of Button)(reset, "Button1PerformReset").PerformClick()
+            Assert.True(FrameRig.WaitFor(Function() stages.Contains(400) AndAlso FrameRig.Find(Of Button)(reset, "Button1PerformReset").Enabled))
+            timer.Dispose()
+            ' The third stage waits for the sensor (function 3) before the function is ended.
+            Assert.Contains(stages, Function(s) s > 200 AndAlso s < 300)
+            Assert.Equal(New Byte() {251, 250, 251, 251}, rig.Device.Commands(160).Take(4))
+            Assert.Equal(": Reset the device now?", rig.Messages(0))
+
+            Dim session As Control = rig.Open("EDIT_SESSION_RESET")
+            FrameRig.Find(Of Button)(session, "Button1PerformReset").PerformClick()
+            Assert.True(FrameRig.WaitFor(Function() rig.Device.Commands.ContainsKey(161)))
+            Assert.Equal({1}, rig.Device.Commands(161).Select(Function(b) CInt(b)))
+
+            ' The write protection of the ha45B900 is enabled with action 1.
+            rig.AnswerButton = "OK"
+            rig.Device.Commands(163) = {1}
+            Dim wizard As Control = rig.Open("WRITE_PROTECTION")
+            RunWizard(wizard, "rbt_EnableWP", "secret")
+            Assert.True(FrameRig.WaitFor(Function() rig.Messages.Last() = "Information: The write protection is enabled."))
+            Assert.Equal(New Byte() {1}.Concat(Text.Encoding.ASCII.GetBytes("secret  ")), rig.Device.Commands(162))
+
+            ' Functions run by the DTM: the values follow the length unit ft, the tracking velocity ft/s.
+            CType(rig.Frame.Dtm, Jigfdt.Fdt100.IDtmParameter).SetParameters("", "<FDT><DtmParameter><Variable name=""LEN_UNIT_SEL"" value=""17709""/></DtmParameter></FDT>")
+            Assert.True(rig.Invoke("UNITS"))
+            Assert.Equal({"17709", "17400"}, {rig.ValueOf("LEN_UNIT"), rig.ValueOf("VEL_UNIT")})
+            Assert.Equal(3.2808, Double.Parse(rig.ValueOf("SENSOR_HEIGHT"), Globalization.CultureInfo.InvariantCulture), 4)
+            Assert.Equal(3.2808, Double.Parse(rig.ValueOf("TRACKING_VELOCITY"), Globalization.CultureInfo.InvariantCulture), 4)
+            Assert.True(rig.Invoke("LONG_TAG"))
+            Assert.Equal("HA45B900", rig.ValueOf("LONG_TAG"))
+        End Using
+    End Sub
 End Class

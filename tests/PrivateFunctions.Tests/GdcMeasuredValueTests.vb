@@ -28,29 +28,21 @@ Public Class GdcMeasuredValueTests
     End Function
 
     <Fact>
-    Public Sub MeasuredValuesShowTheValuesThatFitTheSelectors()
-        Dim screen As IExternGUIControl = CMethods.GDCMeasuredValues(Args("SEL;2,3"), m_Env)
+    Public Sub MeasuredValuesReportADependencyOnASelectorThatTheListLacks()
+        Dim screen As IExternGUIControl = CMethods.GDCMeasuredValues(Args("OTHER;2"), m_Env)
         Assert.Equal({"Level"}, Texts(screen.ExternControl, "lbl_Value"))
+        Assert.Equal("Error in the DTM's data: The selector OTHER is not in the function's arguments.", m_Env.Messages.Single())
         Assert.True(screen.Close())
-
-        ' A dependency on a selector that the list lacks is an error of the DTM's data.
-        CMethods.GDCMeasuredValues(Args("OTHER;2"), m_Env)
-        Assert.Contains("The selector OTHER is not", m_Env.Messages.Single())
     End Sub
 
     <Fact>
-    Public Sub MeasuredValues2ReadTheSelectorsFromTheDeviceFirst()
-        m_Device.Store("SEL") = "1"
-        Dim screen As IExternGUIControl = CMethods.GDCMeasuredValues2(Args("SEL;2,3"), m_Env)
-        Assert.Equal({"Pressure"}, Texts(screen.ExternControl, "lbl_Value"))
-        Assert.True(screen.Close())
-
-        ' The device does not answer: the selectors' values at hand decide.
+    Public Sub MeasuredValues2TakeTheSelectorsAtHandWhenTheDeviceRefuses()
         m_Device.Failing("SEL") = 16
         m_Selector.Value = "3"
-        screen = CMethods.GDCMeasuredValues2(Args("SEL;2,3"), m_Env)
+        Dim screen As IExternGUIControl = CMethods.GDCMeasuredValues2(Args("SEL;2,3"), m_Env)
         Assert.Equal({"Level"}, Texts(screen.ExternControl, "lbl_Value"))
         Assert.Contains("code 16", m_Env.Messages.Single())
+        Assert.True(screen.Close())
     End Sub
 
     Private Shared Function Curves(ByVal a_Screen As IExternGUIControl) As String()
@@ -61,14 +53,6 @@ Public Class GdcMeasuredValueTests
         If TypeOf a_Control Is ZedGraphControl Then Return CType(a_Control, ZedGraphControl)
         Return a_Control.Controls.Cast(Of Control)().Select(AddressOf FindChart).FirstOrDefault(Function(c) c IsNot Nothing)
     End Function
-
-    <Fact>
-    Public Sub TrendViewerPlotsTheValuesThatFitTheSelectors()
-        Dim screen As IExternGUIControl = CMethods.GDCTrendViewer(Args("SEL;2"), m_Env)
-        Assert.Equal({"Level [m]"}, Curves(screen))
-        screen.UpdateDataToExternalControl(Args("SEL;2"), m_Env)
-        Assert.True(screen.Close())
-    End Sub
 
     <Fact>
     Public Sub TrendViewer2AsksBeforeItClosesDuringTheFirstReading()

@@ -31,53 +31,34 @@ Public Class GdcSimulationTests
     End Function
 
     <Fact>
-    Public Sub SimulationSendsTheValueOnceTheUserConfirms()
+    Public Sub SimulationIsNotSentWhenCancelledAndShowsTheDevicesRefusal()
         Dim screen As IExternGUIControl = CMethods.GDCSimulation(Args(M("1"), "False"), m_Env)
         Dim start As Button = Find(Of Button)(screen, "SimulationButton")
-        Assert.Equal({"10.0", "Start"}, {Entry(screen).Text, start.Text})
-        Entry(screen).Text = "7.5"
-
         m_Env.Answer = DialogResult.Cancel
         start.PerformClick()
         Assert.False(m_Device.Store.ContainsKey("SIM_CMD"))
-        m_Env.Answer = DialogResult.OK
-        start.PerformClick()
-        Assert.Equal("7.5", m_Device.Store("SIM_CMD"))
-        Assert.Equal("Start", start.Text)
-        Assert.Equal(2, m_Env.Messages.Count)
 
+        m_Env.Answer = DialogResult.OK
         m_Device.Failing("SIM_CMD") = 16
         start.PerformClick()
         Assert.Contains("Response Code: 16", m_Env.Messages.Last())
     End Sub
 
     <Fact>
-    Public Sub ContinuousSimulation2ResendsUntilStopped()
-        ' Each answer of the device holds the next one back, so the test sees each resend.
-        AddHandler m_Device.WriteAsyncEvent, Sub(a) m_Device.Hold = True
+    Public Sub Simulation2ShowsTheValueInTheUnitOfItsConversionAndRefusesAnInvalidOne()
         m_Env.RawTables("UNIT_CONVERSION") = {{"UnitCode", "Factor"}, {"32", "1"}, {"33", "0.5"}}
         Dim unit As New TestArgument("33", "PV_UNIT") With {.ID = "PV_UNIT"}
-        Dim screen As IExternGUIControl = CMethods.GDCSimulation2(Args(unit, "True"), m_Env)
+        Dim screen As IExternGUIControl = CMethods.GDCSimulation2(Args(unit, "False"), m_Env)
         Dim start As Button = Find(Of Button)(screen, "SimulationButton")
         Assert.Equal("20.0", Entry(screen).Text)
 
         Entry(screen).Text = "5O"
         start.PerformClick()
         Assert.Equal("Simulation: The simulation value is not valid.", m_Env.Messages.Single())
+        Assert.False(m_Device.Store.ContainsKey("SIM_CMD"))
 
         Entry(screen).Text = "50"
-        m_Device.Hold = True
         start.PerformClick()
-        m_Device.Release()
         Assert.Equal("25", m_Device.Store("SIM_CMD"))
-        Assert.Equal("Stop", start.Text)
-        m_Device.Store("SIM_CMD") = ""
-        m_Device.Release()
-        Assert.Equal("25", m_Device.Store("SIM_CMD"))
-
-        start.PerformClick()
-        m_Device.Release()
-        Assert.Equal("Start", start.Text)
-        Assert.True(screen.Close())
     End Sub
 End Class

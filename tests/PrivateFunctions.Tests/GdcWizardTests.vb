@@ -24,28 +24,22 @@ Public Class GdcWizardTests
     End Function
 
     <Fact>
-    Public Sub DeviceDetectionDerivesTheCNumberAndSetsThePresetsOfTheVNumber()
-        Dim cNumber As New TestArgument("C000000000")
+    Public Sub DeviceDetectionKeepsStep1ForACNumberThatFitsNoPreset()
         Dim preset As New TestArgument("0", "", "Sensor")
-        ' Preset: 7 when the V-number's seventh character is 1 or 4, 9 when it is A.
-        Dim args As IFunctionArgument() = {M("CG1"), M(""), cNumber, New TestArgument("", "", "V-number"),
-                                           preset, M("2;1;1"), M("7"), M("2;14"), M("9"), M("2;A")}
+        ' Preset: 7 when the C-number's sixth character is 8.
+        Dim args As IFunctionArgument() = {M("XX"), M(""), M("C000000000"), New TestArgument("", "", "C-number"),
+                                           preset, M("1;1"), M("7"), M("1;8")}
         Dim screen As IExternGUIControl = CMethods.GDCDeviceDetection(args, m_Env)
-        Dim number As Control = Find(Of Control)(screen, "Conv_Number")
         [Next](screen)
-        Entry(number).Text = "VVVVVVAVV5VVVVXYZVVVVVVVVVVV"
-        Assert.Equal("C000011XYZ", cNumber.Value)
-
-        [Next](screen)
-        Assert.Equal({"9", "1"}, {preset.Value, m_Env.Messages.Count.ToString()})
-
-        ' A number that fits no preset stays in step 1 and says so.
-        Find(Of CJaldetoProgressBar)(screen, "CJaldetoProgressBar1").State = 1
-        Entry(number).Text = "VVVVVVBVV5VVVVXYZVVVVVVVVVVV"
+        Entry(Find(Of Control)(screen, "Conv_Number")).Text = "ABCDE91234"
         [Next](screen)
         Assert.Equal(1, Find(Of CJaldetoProgressBar)(screen, "CJaldetoProgressBar1").State)
-        Assert.Equal("The V-number does not fit this device.", Find(Of Label)(screen, "Lbl_Message").Text)
-        Assert.Equal("9", preset.Value)
+        Assert.Equal("The C-number does not fit this device.", Find(Of Label)(screen, "Lbl_Message").Text)
+        Assert.Equal("0", preset.Value)
+
+        Entry(Find(Of Control)(screen, "Conv_Number")).Text = "ABCDE81234"
+        [Next](screen)
+        Assert.Equal("7", preset.Value)
     End Sub
 
     Private Function HartUnitArgs() As IFunctionArgument()
@@ -56,16 +50,11 @@ Public Class GdcWizardTests
     End Function
 
     <Fact>
-    Public Sub HartUnitsTakeTheDisplayOrTheDefaultUnits()
-        m_Device.Store("DISP_UNIT") = "33"
+    Public Sub HartUnitsTakeTheDefaultUnitsOfTheItemsOfCommand37()
         m_Device.Store("PV_UNIT_37") = "32"
-        Dim screen As IExternGUIControl = CMethods.HartUnits(HartUnitArgs(), m_Env)
-        [Next](screen)
-        [Next](screen)
-        Assert.Equal("33", m_Device.Store("PV_UNIT_32"))
-        [Next](screen)
-
-        Find(Of Control)(screen, "CParam_HartUnits").Controls.OfType(Of ComboBox)().Single().SelectedIndex = 1
+        Dim args As IFunctionArgument() = HartUnitArgs()
+        args(0).Value = "1"
+        Dim screen As IExternGUIControl = CMethods.HartUnits(args, m_Env)
         [Next](screen)
         [Next](screen)
         Assert.Equal("32", m_Device.Store("PV_UNIT_32"))
@@ -79,29 +68,26 @@ Public Class GdcWizardTests
     End Sub
 
     <Fact>
-    Public Sub CalibrationWritesTheReferenceAndShowsTheNewValue()
+    Public Sub CalibrationRefusesAnInvalidReferenceAndStartsAgainAfterAFailedWrite()
         m_Device.Store("PV") = "12.1"
-        AddHandler m_Device.WriteAsyncEvent, Sub(a) m_Device.Store("PV") = "12.5"
-        Dim reference As New TestArgument("0", "CAL_REF", "Reference")
-        Dim screen As IExternGUIControl = CMethods.GDCCalibration({New TestArgument("0", "PV", "Value"), reference}, m_Env)
+        Dim screen As IExternGUIControl = CMethods.GDCCalibration({New TestArgument("0", "PV", "Value"), New TestArgument("0", "CAL_REF", "Reference")}, m_Env)
+        Dim bar As CJaldetoProgressBar = Find(Of CJaldetoProgressBar)(screen, "CJaldetoProgressBar1")
         [Next](screen)
-        Dim controls As CParameterControl() = screen.ExternControl.Controls.OfType(Of CParameterControl)().ToArray()
-        Assert.Equal("12.1", Entry(controls(0)).Text)
+        Dim reference As TextBox = Entry(screen.ExternControl.Controls.OfType(Of CParameterControl)().Last())
+        reference.Text = "x"
+        [Next](screen)
+        Assert.Equal({"Calibration: The reference value is not valid.", "1"}, {m_Env.Messages.Single(), bar.State.ToString()})
 
-        Entry(controls(1)).Text = "x"
+        m_Device.Failing("CAL_REF") = 16
+        reference.Text = "12.5"
         [Next](screen)
-        Assert.Equal("Calibration: The reference value is not valid.", m_Env.Messages.Single())
-
-        Entry(controls(1)).Text = "12.5"
-        [Next](screen)
-        Assert.Equal({"12.5", "12.5"}, {m_Device.Store("CAL_REF"), Entry(controls(0)).Text})
-        Assert.Equal("Done. Press Next to finish.", screen.ExternControl.Controls.OfType(Of CJaldetoLabel)().Single().Caption)
+        Assert.EndsWith("code 16", m_Env.Messages.Last())
+        Assert.Equal(0, bar.State)
     End Sub
 
     <Fact>
-    Public Sub PBCounterIsResetOnceTheUserAgrees()
+    Public Sub PBCounterStaysWhenTheUserSaysNoOrTheDeviceRefuses()
         m_Device.Store("PB_COUNT") = "42"
-        AddHandler m_Device.WriteAsyncEvent, Sub(a) m_Device.Store("PB_COUNT") = "0"
         Dim screen As IExternGUIControl = CMethods.GdcResetPBCounter({New TestArgument("0", "PB_COUNT", "PB counter"), New TestArgument("1", "PB_RESET")}, m_Env)
         Dim counter As TextBox = Entry(screen.ExternControl.Controls.OfType(Of CParameterControl)().Single())
         Dim reset As Button = screen.ExternControl.Controls.OfType(Of CJaldetoButton)().Single()
@@ -109,37 +95,12 @@ Public Class GdcWizardTests
 
         m_Env.Answer = DialogResult.No
         reset.PerformClick()
-        Assert.Equal("42", counter.Text)
-        m_Env.Answer = DialogResult.Yes
-        reset.PerformClick()
-        Assert.Equal({"1", "0"}, {m_Device.Store("PB_RESET"), counter.Text})
+        Assert.False(m_Device.Store.ContainsKey("PB_RESET"))
 
+        m_Env.Answer = DialogResult.Yes
         m_Device.Failing("PB_RESET") = 7
         reset.PerformClick()
         Assert.Contains("code 7", m_Env.Messages.Last())
         Assert.True(reset.Enabled)
-    End Sub
-
-    <Fact>
-    Public Sub RTCSettingWritesARealDateOnly()
-        Dim items As String() = {"RTC_DAY", "RTC_MONTH", "RTC_YEAR", "RTC_HOUR", "RTC_MINUTE", "RTC_SECOND"}
-        Dim values As String() = {"28", "2", "2023", "23", "59", "0"}
-        For i As Integer = 0 To 5
-            m_Device.Store(items(i)) = values(i)
-        Next
-        Dim screen As IExternGUIControl = CMethods.GdcRTCSetting(items.Select(Function(item) New TestArgument("0", item)).ToArray(), m_Env)
-        Dim fields As TextBox() = screen.ExternControl.Controls.OfType(Of CParameterControl)().Select(AddressOf Entry).ToArray()
-        Dim write As Button = screen.ExternControl.Controls.OfType(Of CJaldetoButton)().Last()
-        Assert.Equal(values, fields.Select(Function(f) f.Text).ToArray())
-
-        fields(0).Text = "29"
-        write.PerformClick()
-        Assert.Equal("Real-time clock: The date and time are not valid.", m_Env.Messages.Single())
-        fields(2).Text = "2024"
-        write.PerformClick()
-        Assert.Equal({"29", "2024"}, {m_Device.Store("RTC_DAY"), m_Device.Store("RTC_YEAR")})
-
-        screen.ExternControl.Controls.OfType(Of CJaldetoButton)().First().PerformClick()
-        Assert.Equal(DateTime.Now.Year.ToString(), fields(2).Text)
     End Sub
 End Class

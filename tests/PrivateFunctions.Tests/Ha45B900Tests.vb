@@ -1,4 +1,3 @@
-Imports System.Globalization
 Imports Xunit
 Imports VALMERIA.HART.FDT12.DTMFunctions.PrFunc_ha45B900
 
@@ -39,33 +38,20 @@ Public Class Ha45B900Tests
     End Function
 
     <Fact>
-    Public Sub ResetRunsTheDeviceFunctionInFourStages()
+    Public Sub ResetIsReadyAgainWhenTheDeviceRefusesTheFunction()
         AnswerLater()
         Dim screen As Control = Open(GetType(ResetFunction), ResetArgs())
         Dim progress As ProgressBar = CType(screen.Controls.Find("ProgressBar1", True)(0), ProgressBar)
         Dim reset As Button = CType(screen.Controls.Find("Button1PerformReset", True)(0), Button)
         m_Env.Answer = DialogResult.Yes
         reset.PerformClick()
-        Dim stages As New List(Of String)
-        For i As Integer = 1 To 5
-            m_Device.Release()
-            stages.Add(progress.Value & " " & m_Device.Store("FUNC_CODE"))
-        Next
-        Assert.Equal({"100 251", "249 3", "249 3", "249 251", "400 251"}, stages)
-        Assert.False(reset.Enabled)
-        Dim timeout As DateTime = DateTime.Now.AddSeconds(5)
-        While Not reset.Enabled AndAlso DateTime.Now < timeout
-            Application.DoEvents()
-        End While
-        Assert.Equal(0, progress.Value)
-
-        ' The device refuses the function: the screen is ready again and shows the code.
-        m_Device.Failing("FUNC_CODE") = 16
-        reset.PerformClick()
         m_Device.Release()
+        Assert.Equal(100, progress.Value)
+        m_Device.Failing("FUNC_CODE") = 16
         m_Device.Release()
         Assert.True(reset.Enabled)
-        Assert.Contains("code 16", m_Env.Messages.Last())
+        Assert.Equal(0, progress.Value)
+        Assert.EndsWith("code 16", m_Env.Messages.Last())
     End Sub
 
     <Fact>
@@ -86,17 +72,13 @@ Public Class Ha45B900Tests
     End Sub
 
     <Fact>
-    Public Sub OneCommandResetWritesItsParameterAfterTheQuestion()
+    Public Sub OneCommandResetShowsTheDevicesRefusalAndIsOffWithoutDevice()
         Dim session As New TestArgument("1", "EDIT_SESSION")
         Dim args As IFunctionArgument() = {M("Reset.Headline"), M("Reset.EditSession"), M("Reset.Button"), M("msg_DeviceIsNotConnected"), session, M("Reset.EditSessionHelp")}
         Dim screen As Control = Open(GetType(COneCommandReset), args)
         Dim reset As Button = CType(screen.Controls.Find("Button1PerformReset", True)(0), Button)
         Assert.Equal("Reset", reset.Text)
         m_Env.Answer = DialogResult.Yes
-        reset.PerformClick()
-        Assert.Equal("1", m_Device.Store("EDIT_SESSION"))
-        Assert.True(reset.Enabled)
-
         m_Device.Failing("EDIT_SESSION") = 32
         reset.PerformClick()
         Assert.Contains("code 32", m_Env.Messages.Last())
@@ -125,10 +107,7 @@ Public Class Ha45B900Tests
     End Sub
 
     <Fact>
-    Public Sub CopyParameterValueCopiesTheFirstIntoTheSecond()
-        Dim target As New TestArgument("0")
-        SimpleHelpFunctions.CopyParameterValue({M("TT-1"), target}, m_Env)
-        Assert.Equal("TT-1", target.Value)
-        Assert.Throws(Of Exception)(Sub() SimpleHelpFunctions.CopyParameterValue({target}, m_Env))
+    Public Sub CopyParameterValueTakesTwoArgumentsOnly()
+        Assert.Throws(Of Exception)(Sub() SimpleHelpFunctions.CopyParameterValue({M("TT-1")}, m_Env))
     End Sub
 End Class

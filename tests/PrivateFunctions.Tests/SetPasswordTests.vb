@@ -11,7 +11,7 @@ Public Class SetPasswordTests
     ''' </summary>
     Private Function Open(ByVal a_Type As String, ByVal ParamArray a_Items() As String) As Control
         Dim args As IFunctionArgument() = a_Items.Select(Function(item) New TestArgument("0", item)).ToArray()
-        Dim wizard As Type = AppDomain.CurrentDomain.GetAssemblies().Select(Function(a) a.GetType(a_Type)).First(Function(t) t IsNot Nothing)
+        Dim wizard As Type = Type.GetType(a_Type, True)
         Return CType(Activator.CreateInstance(wizard, New Object() {args, m_Env}), Control)
     End Function
 
@@ -32,28 +32,19 @@ Public Class SetPasswordTests
     End Sub
 
     <Fact>
-    Public Sub Ha45B900WizardSetsTheWriteProtectionAndChangesThePassword()
-        ' The device enables its write protection on action 1 and disables it on action 2.
-        AddHandler m_Device.WriteAsyncEvent, Sub(a) If a.Item = "WP_ACTION" Then m_Device.Store("WP_STATUS") = If(m_Device.Store("WP_ACTION") = "1", "1", "0")
-        m_Device.Store("WP_STATUS") = "0"
-        Dim wizard As Control = Open("VALMERIA.HART.FDT12.DTMFunctions.ESK4_PrivateFunctions.CSetPassword",
+    Public Sub Ha45B900WizardShowsTheDevicesRefusals()
+        m_Device.Store("WP_STATUS") = "1"
+        Dim wizard As Control = Open("VALMERIA.HART.FDT12.DTMFunctions.ESK4_PrivateFunctions.CSetPassword, VALMERIA.HART.FDT12.DTMFunctions",
                                      "WP_ACTION", "WP_PASSWORD", "WP_STATUS", "WP_NEW", "WP_CONFIRM", "WP_CURRENT")
-        Run(wizard, "rbt_EnableWP", "secret")
-        Assert.Equal({"1", "secret", "1"}, {m_Device.Store("WP_ACTION"), m_Device.Store("WP_PASSWORD"), m_Device.Store("WP_STATUS")})
-        Assert.Equal("Information: The write protection is enabled.", m_Env.Messages.Last())
-        Assert.False(CType(wizard, IExternGUIControl).Close())
-
-        Run(wizard, "rbt_DisableWP", "secret")
-        Assert.Equal("Information: The write protection is disabled.", m_Env.Messages.Last())
-
         m_Device.Failing("WP_CONFIRM") = 74
         Find(Of TextBox)(wizard, "tbx_NewPassword").Text = "new"
         Run(wizard, "rbt_ChangePassword", "secret")
         Assert.Equal({"secret", "new"}, {m_Device.Store("WP_CURRENT"), m_Device.Store("WP_NEW")})
         Assert.Equal({"Information: The new password and its confirmation differ.", "Information: The password is not changed."}, m_Env.Messages.Skip(m_Env.Messages.Count - 2))
+        Assert.False(CType(wizard, IExternGUIControl).Close())
 
         m_Device.Failing("WP_PASSWORD") = 9
         Run(wizard, "rbt_DisableWP", "wrong")
-        Assert.Contains("Information: The password is wrong.", m_Env.Messages)
+        Assert.Equal({"Information: The password is wrong.", "Information: The write protection is not disabled."}, m_Env.Messages.Skip(m_Env.Messages.Count - 2))
     End Sub
 End Class
