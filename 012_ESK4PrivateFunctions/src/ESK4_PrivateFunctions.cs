@@ -129,7 +129,7 @@ namespace ESK4_PrivateFunctions
                 {
                     if ((a_args[i].TreeItemFlags & TTreeItemFlags.eAdvancedHintFlag) == 0)
                     {
-                        // Flags are changed by adding or subtracting the bit value, so each change
+                        // Flags are set with |= and cleared by subtracting the bit value, so each change
                         // is guarded by a test of that bit; without the guard a second call would
                         // carry into other flags.
                         a_args[i].TreeItemFlags |= TTreeItemFlags.eAdvancedHintFlag;
@@ -215,7 +215,7 @@ namespace ESK4_PrivateFunctions
         public static bool SwitchCompressibilityOnOff(IFunctionArgument[] a_args, IAppEnvironment a_env)
         {
             // Uses non-short-circuit & on purpose or not, both sides are evaluated; the flag test
-            // keeps += and -= from being applied twice, which would corrupt other bits of the flag
+            // keeps -= from being applied twice, which would corrupt other bits of the flag
             // value.
             if (a_args[0].IntValue == 0 & ((a_args[1].TreeItemFlags & TTreeItemFlags.eAdvancedHintFlag) != 0))
             {
