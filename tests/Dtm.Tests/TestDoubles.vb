@@ -34,6 +34,7 @@ Public Class TestEnvironment
     Public ReadOnly Property MainAssembly As Reflection.Assembly Implements IAppEnvironment.MainAssembly
     Public ReadOnly Property AppropriateGuiLabel As String Implements IAppEnvironment.AppropriateGuiLabel
     Public ReadOnly Property UserDataPath As String Implements IAppEnvironment.UserDataPath
+    Public ReadOnly Property AppDataPath As String Implements IAppEnvironment.AppDataPath
 
     Public Function GetKeyEntryTable(ByVal aTableName As String) As CKeyEntryTable Implements IAppEnvironment.GetKeyEntryTable
         Return Nothing

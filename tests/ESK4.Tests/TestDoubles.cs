@@ -56,6 +56,7 @@ namespace ESK4.Tests
         public bool PrivateDialogEnabled => true;
         public string AppropriateGuiLabel => "";
         public string UserDataPath => "";
+        public string AppDataPath => "";
         public CKeyEntryTable GetKeyEntryTable(string aTableName) => null;
         public string GetDictionaryText(string a_strKey) => null;
         public object GetConfigValue(string aKey, object aDefaultValue) => aDefaultValue;
