@@ -19,20 +19,19 @@ Public Class CDeviceDtm
     Public Event DtmEventRaised(ByVal aEvent As RTDtmEventType, ByVal aEventParameter As Object)
 
     ''' <summary>
-    ''' Binds the context to this DTM, reads the settings of the installation folder, creates
-    ''' the data model and traces the system information.
+    ''' Binds the context to this DTM, reads the settings of the installation folder and traces
+    ''' the system information. The derived DTM creates the data model (Create).
     ''' </summary>
     Public Sub New(ByVal aContext As CDtmContext, ByVal aInstallationPath As String)
         MyBase.New(aContext)
         aContext.DtmInterface = Me
         aContext.Initialize(aInstallationPath)
-        Create()
         Tracer.ReportMessage(New SystemInformationSummary(Me.GetType().Assembly).Retrieve(), ITracer.RTSeverity.Information, True)
     End Sub
 
     ''' <summary>
-    ''' Creates the data model of the device (CreateDataModel); a derived DTM calls it again
-    ''' once its own constructor has set what its data model needs.
+    ''' Creates the data model of the device (CreateDataModel); a derived DTM calls it once its
+    ''' own constructor has set what its data model needs.
     ''' </summary>
     Protected Sub Create()
         RTContext.DataModel = CreateDataModel(RTContext)

@@ -19,6 +19,7 @@ Public Class CTestDtm
 
     Public Sub New(Optional ByVal aPath As String = Nothing)
         MyBase.New(New CDtmContext(), If(aPath, InstallPath))
+        Create()
     End Sub
 End Class
 
@@ -30,6 +31,7 @@ Public Class CTestProfibusDtm
 
     Public Sub New()
         MyBase.New(New CDtmContext(), CTestDtm.InstallPath)
+        Create()
     End Sub
 
     Protected Overrides Function CreateDataModel(ByVal aRtContext As CRTContext) As CDtmDataModel
