@@ -238,7 +238,7 @@ Namespace DtmMainPrototypes
             Select Case FdtState
                 ' Only dfsOnline counts as online. Every other state falls to Case Else and is
                 ' treated as offline.
-                Case CRTDtmInterface.RTDtmFdtState.dfsOnline, CRTDtmInterface.RTDtmFdtState.dfsOnline, CRTDtmInterface.RTDtmFdtState.dfsOnline, CRTDtmInterface.RTDtmFdtState.dfsOnline
+                Case CRTDtmInterface.RTDtmFdtState.dfsOnline
                     If GetDtmFunctionState(a_FunctionNode) = eDtmFunctionState.dfs_OnlineOffline Or GetDtmFunctionState(a_FunctionNode) = eDtmFunctionState.dfs_OnlineOnly Then
                         Return RTFunctionStatusFlags.fsfAvailable Or RTFunctionStatusFlags.fsfEnabled
                     Else
@@ -310,7 +310,7 @@ Namespace DtmMainPrototypes
                     ' Relies on the enum order: every state from dfsConfigured upward except
                     ' dfsGoingOnline. Filters are applied before the base handler sees
                     ' the state change.
-                    If (FdtState >= CRTDtmInterface.RTDtmFdtState.dfsConfigured) And (FdtState <> CRTDtmInterface.RTDtmFdtState.dfsGoingOnline) And (FdtState <> CRTDtmInterface.RTDtmFdtState.dfsGoingOnline) Then
+                    If (FdtState >= CRTDtmInterface.RTDtmFdtState.dfsConfigured) And (FdtState <> CRTDtmInterface.RTDtmFdtState.dfsGoingOnline) Then
                         SetFunctionFilter()
                     End If
                     MyBase.DtmEvent(aEvent, aEventParameter)
