@@ -466,17 +466,12 @@ Public Class CRTUserInformation
     ''' The level is the FdtUserLevel name without its "ful" prefix, case ignored.
     ''' </summary>
     Public Function ReadXML(ByVal aXml As String, ByVal aRTContext As CRTContext) As Boolean
-        Try
-            Dim doc As XmlDocument = aRTContext.XmlHelpers.CreateDocFromXML(aXml, False)
-            Dim node As XmlNode = aRTContext.XmlHelpers.SelectSingleNode(doc.DocumentElement, "UserInformation", Nothing, True)
-            Dim level As String = aRTContext.XmlHelpers.ReadAttribute("userLevel", node, Nothing, True)
-            m_UserLevel = CType([Enum].Parse(GetType(Jigfdt.Fdt100.FdtUserLevel), "ful" & level, True), Jigfdt.Fdt100.FdtUserLevel)
-            m_strUserName = aRTContext.XmlHelpers.ReadAttribute("name", node, Nothing, False)
-            Return True
-        Catch ex As Exception
-            aRTContext.LogErrorMessage(GetType(CRTUserInformation).Name & ": " & aRTContext.GetRuntimeDictionaryMessage("xml_read_error") & " " & ex.Message)
-            Return False
-        End Try
+        Return aRTContext.XmlHelpers.ReadElement(aXml, "UserInformation", True, aRTContext, GetType(CRTUserInformation), _
+                                                 Sub(node As XmlNode)
+                                                     Dim level As String = aRTContext.XmlHelpers.ReadAttribute("userLevel", node, Nothing, True)
+                                                     m_UserLevel = CType([Enum].Parse(GetType(Jigfdt.Fdt100.FdtUserLevel), "ful" & level, True), Jigfdt.Fdt100.FdtUserLevel)
+                                                     m_strUserName = aRTContext.XmlHelpers.ReadAttribute("name", node, Nothing, False)
+                                                 End Sub)
     End Function
 
 End Class

@@ -121,15 +121,8 @@ Public Class CRTFunctionCall
     End Property
 
     Public Function ReadXML(ByVal aXml As String, ByVal aRTContext As CRTContext) As Boolean
-        Try
-            Dim doc As XmlDocument = aRTContext.XmlHelpers.CreateDocFromXML(aXml, False)
-            Dim node As XmlNode = aRTContext.XmlHelpers.SelectSingleNode(doc.DocumentElement, "//FunctionCall", Nothing, True)
-            m_strFunctionId = aRTContext.XmlHelpers.ReadAttribute("functionId", node, Nothing, True)
-            Return True
-        Catch ex As Exception
-            aRTContext.LogErrorMessage(GetType(CRTFunctionCall).Name & ": " & aRTContext.GetRuntimeDictionaryMessage("xml_read_error") & " " & ex.Message)
-            Return False
-        End Try
+        Return aRTContext.XmlHelpers.ReadElement(aXml, "//FunctionCall", True, aRTContext, GetType(CRTFunctionCall), _
+                                                 Sub(node As XmlNode) m_strFunctionId = aRTContext.XmlHelpers.ReadAttribute("functionId", node, Nothing, True))
     End Function
 
 End Class

@@ -64,14 +64,8 @@ Public Class CRTDtmInit
     ''' Reads the device type from an FDT document with a DtmDeviceType element.
     ''' </summary>
     Public Function ReadXML(ByVal aXml As String, ByVal aRTContext As CRTContext) As Boolean
-        Try
-            Dim doc As XmlDocument = aRTContext.XmlHelpers.CreateDocFromXML(aXml, False)
-            ReadElement(aRTContext, aRTContext.XmlHelpers.SelectSingleNode(doc.DocumentElement, "//DtmDeviceType", Nothing, True))
-            Return True
-        Catch ex As Exception
-            aRTContext.LogErrorMessage(GetType(CRTDtmInit).Name & ": " & aRTContext.GetRuntimeDictionaryMessage("xml_read_error") & " " & ex.Message)
-            Return False
-        End Try
+        Return aRTContext.XmlHelpers.ReadElement(aXml, "//DtmDeviceType", True, aRTContext, GetType(CRTDtmInit), _
+                                                 Sub(node As XmlNode) ReadElement(aRTContext, node))
     End Function
 
     Friend Sub ReadElement(ByVal aRTContext As CRTContext, ByVal aNode As XmlNode)
@@ -310,18 +304,11 @@ Public Class CRTFdtVersionInfo
     ''' Reads &lt;FDT&gt;&lt;FDTVersion major minor release build/&gt;&lt;/FDT&gt;.
     ''' </summary>
     Public Function ReadXML(ByVal aXml As String, ByVal aRTContext As CRTContext) As Boolean
-        Try
-            Dim doc As XmlDocument = aRTContext.XmlHelpers.CreateDocFromXML(aXml, False)
-            Dim node As XmlNode = aRTContext.XmlHelpers.SelectSingleNode(doc.DocumentElement, "//FDTVersion", Nothing, True)
-            With aRTContext.XmlHelpers
-                m_FrameFdtVersion = New FdtVersion(String.Join(".", .ReadAttribute("major", node, Nothing, True), .ReadAttribute("minor", node, Nothing, True), _
-                                                           .ReadAttribute("release", node, Nothing, True), .ReadAttribute("build", node, Nothing, True)))
-            End With
-            Return True
-        Catch ex As Exception
-            aRTContext.LogErrorMessage(GetType(CRTFdtVersionInfo).Name & ": " & aRTContext.GetRuntimeDictionaryMessage("xml_read_error") & " " & ex.Message)
-            Return False
-        End Try
+        With aRTContext.XmlHelpers
+            Return .ReadElement(aXml, "//FDTVersion", True, aRTContext, GetType(CRTFdtVersionInfo), _
+                                Sub(node As XmlNode) m_FrameFdtVersion = New FdtVersion(String.Join(".", .ReadAttribute("major", node, Nothing, True), .ReadAttribute("minor", node, Nothing, True), _
+                                                                                                    .ReadAttribute("release", node, Nothing, True), .ReadAttribute("build", node, Nothing, True))))
+        End With
     End Function
 
 End Class
@@ -389,18 +376,13 @@ Public Class CRTOperationPhase
     ''' the element means all phases.
     ''' </summary>
     Public Function ReadXML(ByVal aXml As String, ByVal aRTContext As CRTContext) As Boolean
-        Try
-            Dim doc As XmlDocument = aRTContext.XmlHelpers.CreateDocFromXML(aXml, False)
-            Dim node As XmlNode = aRTContext.XmlHelpers.SelectSingleNode(doc.DocumentElement, "//OperationPhase", Nothing, False)
-            m_OperationPhase = RTDtmOperationPhase.fpdAll
-            If node IsNot Nothing Then
-                m_OperationPhase = CType([Enum].Parse(GetType(RTDtmOperationPhase), "fpd" & aRTContext.XmlHelpers.ReadAttribute("phase", node, Nothing, True), True), RTDtmOperationPhase)
-            End If
-            Return True
-        Catch ex As Exception
-            aRTContext.LogErrorMessage(GetType(CRTOperationPhase).Name & ": " & aRTContext.GetRuntimeDictionaryMessage("xml_read_error") & " " & ex.Message)
-            Return False
-        End Try
+        Return aRTContext.XmlHelpers.ReadElement(aXml, "//OperationPhase", False, aRTContext, GetType(CRTOperationPhase), _
+                                                 Sub(node As XmlNode)
+                                                     m_OperationPhase = RTDtmOperationPhase.fpdAll
+                                                     If node IsNot Nothing Then
+                                                         m_OperationPhase = CType([Enum].Parse(GetType(RTDtmOperationPhase), "fpd" & aRTContext.XmlHelpers.ReadAttribute("phase", node, Nothing, True), True), RTDtmOperationPhase)
+                                                     End If
+                                                 End Sub)
     End Function
 
 End Class
@@ -423,15 +405,8 @@ Public Class CRTSystemGuiLabel
     ''' Reads &lt;FDT&gt;&lt;SystemGuiLabel label="..."/&gt;&lt;/FDT&gt;.
     ''' </summary>
     Public Function ReadXML(ByVal aXml As String, ByVal aRTContext As CRTContext) As Boolean
-        Try
-            Dim doc As XmlDocument = aRTContext.XmlHelpers.CreateDocFromXML(aXml, False)
-            Dim node As XmlNode = aRTContext.XmlHelpers.SelectSingleNode(doc.DocumentElement, "//SystemGuiLabel", Nothing, True)
-            m_strSystemGuiLabel = aRTContext.XmlHelpers.ReadAttribute("label", node, Nothing, True)
-            Return True
-        Catch ex As Exception
-            aRTContext.LogErrorMessage(GetType(CRTSystemGuiLabel).Name & ": " & aRTContext.GetRuntimeDictionaryMessage("xml_read_error") & " " & ex.Message)
-            Return False
-        End Try
+        Return aRTContext.XmlHelpers.ReadElement(aXml, "//SystemGuiLabel", True, aRTContext, GetType(CRTSystemGuiLabel), _
+                                                 Sub(node As XmlNode) m_strSystemGuiLabel = aRTContext.XmlHelpers.ReadAttribute("label", node, Nothing, True))
     End Function
 
 End Class

@@ -127,6 +127,21 @@ Public Class CRTXmlHelpers
         Return attribute.Value
     End Function
 
+    ''' <summary>
+    ''' Reads the element aXPath of the FDT document aXml with aRead (Nothing for a missing
+    ''' optional element). A document that cannot be read is logged under aReader's name and
+    ''' gives False.
+    ''' </summary>
+    Public Function ReadElement(ByVal aXml As String, ByVal aXPath As String, ByVal abRequired As Boolean, ByVal aRTContext As CRTContext, ByVal aReader As Type, ByVal aRead As Action(Of XmlNode)) As Boolean
+        Try
+            aRead(SelectSingleNode(CreateDocFromXML(aXml, False).DocumentElement, aXPath, Nothing, abRequired))
+            Return True
+        Catch ex As Exception
+            aRTContext.LogErrorMessage(aReader.Name & ": " & aRTContext.GetRuntimeDictionaryMessage("xml_read_error") & " " & ex.Message)
+            Return False
+        End Try
+    End Function
+
 #End Region
 
 #Region "XML forms"
