@@ -34,7 +34,7 @@ namespace ConversionPlugin.Tests
         public void ShiftedLayout_IsRefusedByTheContractsValidation()
         {
             IArgument[] shifted = Rig.BuildArguments().Where(a => a.Id != "10003").Concat(new[] { new ValueArgument("x", "x", null) }).ToArray();
-            var context = new HmiContractContext(shifted, new FakeEnvironment(), null);
+            var context = new HmiContractContext(shifted, Rig.UnitEnvironment(), null);
 
             var error = Assert.Throws<ValidationException>(() => new HartHmiContract(context));
             Assert.Contains("RawValue_0", error.Message);

@@ -11,23 +11,27 @@ namespace HmiCore.Tests
 {
     /// <summary>
     /// Test double of a device: it holds values by CommunicationId and answers reads and writes
-    /// with Answer, at once or (Async) from another thread.
+    /// with Answer, at once, (Async) from another thread or, while Hold is set, when Release is
+    /// called.
     /// </summary>
-    internal class FakeDevice : IDeviceAccess, IOnlineAccess, IDeviceConnectionState, IDeviceCommunication
+    internal class FakeDevice : IDeviceAccess, IOnlineAccess, IOfflineAccess, IDeviceConnectionState, IDeviceCommunication
     {
         public Dictionary<string, string> Values = new Dictionary<string, string>();
         public RequestStatus Answer = RequestStatus.Success;
         public bool Async;
+        public bool Hold;
+        private readonly Queue<Action> held = new Queue<Action>();
 
         public bool Online { get; set; } = true;
 
-        public IOfflineAccess OfflineAccess => null;
+        public IOfflineAccess OfflineAccess => this;
         public IOnlineAccess OnlineAccess => this;
         public IDeviceInfo DeviceInfo => null;
         public IDeviceConnectionState ConnectionState => this;
         public IDeviceCommunication DeviceCommunication => this;
 
         public event EventHandler<DeviceConnectionStateChangedEventArgs> DeviceConnectionStateChaged { add { } remove { } }
+        public event EventHandler<DataModelUpdatedEventArgs> DataModelUpdatedFromExternalSource { add { } remove { } }
         public event EventHandler<PluginEventArgs> StagedTransactionsChanged { add { } remove { } }
         public event EventHandler<PluginEventArgs> CommunicationStarted { add { } remove { } }
         public event EventHandler<PluginEventArgs> CommunicationEnded { add { } remove { } }
@@ -52,9 +56,21 @@ namespace HmiCore.Tests
             this.Reply(() => operationCompletedCallback(new ArgumentResult[0], this.Answer));
         }
 
+        public void Release()
+        {
+            while (this.held.Count > 0)
+            {
+                this.held.Dequeue()();
+            }
+        }
+
         private void Reply(Action answer)
         {
-            if (this.Async)
+            if (this.Hold)
+            {
+                this.held.Enqueue(answer);
+            }
+            else if (this.Async)
             {
                 Task.Run(answer);
             }
@@ -64,6 +80,8 @@ namespace HmiCore.Tests
             }
         }
 
+        public void WriteDataToDataModel(IEnumerable<IArgument> updatedArguments) => throw new NotSupportedException();
+        public void ReadDataFromDataModel(IEnumerable<IArgument> argumentsToRead, ReadRequestCompleted operationCompletedCallback) => throw new NotSupportedException();
         public void StageWrite(IEnumerable<IArgument> argumentsToWrite, WriteRequestCompleted operationCompletedCallback, string pluginId, StagingOptions stagingOptions) => throw new NotSupportedException();
         public void CommitStagedTransactions(string pluginId) => throw new NotSupportedException();
         public void DiscardTransactions(string pluginId, bool allowNotifications = true) => throw new NotSupportedException();
