@@ -64,14 +64,14 @@ Public Class DtmRuntimeTests
         Assert.True(frame.WaitFor("download:D1:True"))
         Assert.Equal(New Byte() {33, &H42, &HA0, 0, 0}, frame.Memory(130))
 
-        Dim stream As New CMemStream()
+        Dim data As New IO.MemoryStream()
         Assert.Equal(1, CType(dtm, UCOMIPersistStreamInit).IsDirty())
-        CType(dtm, UCOMIPersistStreamInit).Save(stream, True)
+        CType(dtm, UCOMIPersistStreamInit).Save(New CComStream(data), True)
         Assert.Equal(0, CType(dtm, UCOMIPersistStreamInit).IsDirty())
 
         Dim loaded As New CTestDtm()
-        stream.Data.Position = 0
-        CType(loaded, UCOMIPersistStreamInit).Load(stream)
+        data.Position = 0
+        CType(loaded, UCOMIPersistStreamInit).Load(New CComStream(data))
         Assert.True(CType(loaded, IDtm).Environment("TT1", frame))
         Assert.True(CType(loaded, IDtm).Config(USER_XML))
         Assert.Equal(parameters.GetParameters(""), CType(loaded, IDtmParameter).GetParameters(""))
@@ -104,7 +104,7 @@ Public Class DtmRuntimeTests
         Assert.Throws(Of InvalidOperationException)(Sub() persist.InitNew())
         Assert.True(idtm.Environment("TT1", frame))
         Assert.False(idtm.Config(USER_XML))
-        Assert.Throws(Of InvalidOperationException)(Sub() persist.Save(New CMemStream(), True))
+        Assert.Throws(Of InvalidOperationException)(Sub() persist.Save(New CComStream(New IO.MemoryStream()), True))
         Assert.False(idtm.InitNew(DeviceTypeXml(999)))
         Assert.True(idtm.InitNew(DeviceTypeXml(201)))
         Assert.False(idtm.SetCommunication(frame))

@@ -1,7 +1,6 @@
 Option Strict On
 Option Explicit On
 
-Imports System.Runtime.InteropServices
 Imports System.Text.RegularExpressions
 Imports System.Threading
 Imports Jigfdt.Fdt100
@@ -153,44 +152,6 @@ Public Class CFrame
     Public Sub Abort(ByVal communicationReference As String) Implements IFdtCommunication.Abort
     End Sub
 End Class
-
-#Disable Warning BC40000
-''' <summary>
-''' A COM stream in memory, as the frame hands it to IPersistStreamInit.
-''' </summary>
-Public Class CMemStream
-    Implements UCOMIStream
-
-    Public Data As New IO.MemoryStream()
-
-    Public Sub Read(ByVal pv() As Byte, ByVal cb As Integer, ByVal pcbRead As IntPtr) Implements UCOMIStream.Read
-        Data.Read(pv, 0, cb)
-    End Sub
-    Public Sub Write(ByVal pv() As Byte, ByVal cb As Integer, ByVal pcbWritten As IntPtr) Implements UCOMIStream.Write
-        Data.Write(pv, 0, cb)
-    End Sub
-    Public Sub Seek(ByVal dlibMove As Long, ByVal dwOrigin As Integer, ByVal plibNewPosition As IntPtr) Implements UCOMIStream.Seek
-        Data.Seek(dlibMove, CType(dwOrigin, IO.SeekOrigin))
-    End Sub
-    Public Sub SetSize(ByVal libNewSize As Long) Implements UCOMIStream.SetSize
-    End Sub
-    Public Sub CopyTo(ByVal pstm As UCOMIStream, ByVal cb As Long, ByVal pcbRead As IntPtr, ByVal pcbWritten As IntPtr) Implements UCOMIStream.CopyTo
-    End Sub
-    Public Sub Commit(ByVal grfCommitFlags As Integer) Implements UCOMIStream.Commit
-    End Sub
-    Public Sub Revert() Implements UCOMIStream.Revert
-    End Sub
-    Public Sub LockRegion(ByVal libOffset As Long, ByVal cb As Long, ByVal dwLockType As Integer) Implements UCOMIStream.LockRegion
-    End Sub
-    Public Sub UnlockRegion(ByVal libOffset As Long, ByVal cb As Long, ByVal dwLockType As Integer) Implements UCOMIStream.UnlockRegion
-    End Sub
-    Public Sub Stat(ByRef pstatstg As STATSTG, ByVal grfStatFlag As Integer) Implements UCOMIStream.Stat
-    End Sub
-    Public Sub Clone(ByRef ppstm As UCOMIStream) Implements UCOMIStream.Clone
-        ppstm = Nothing
-    End Sub
-End Class
-#Enable Warning BC40000
 
 ''' <summary>
 ''' An object for any interface: String members give their method name, interface members a
