@@ -20,13 +20,16 @@ Public Class CDeviceDtm
 
     ''' <summary>
     ''' Binds the context to this DTM, reads the settings of the installation folder and traces
-    ''' the system information. The derived DTM creates the data model (Create).
+    ''' the system information (gathered only when tracing is on). The derived DTM creates the
+    ''' data model (Create).
     ''' </summary>
     Public Sub New(ByVal aContext As CDtmContext, ByVal aInstallationPath As String)
         MyBase.New(aContext)
         aContext.DtmInterface = Me
         aContext.Initialize(aInstallationPath)
-        Tracer.ReportMessage(New SystemInformationSummary(Me.GetType().Assembly).Retrieve(), ITracer.RTSeverity.Information, True)
+        If Tracer.TraceService IsNot Nothing AndAlso Tracer.TraceService.Enabled Then
+            Tracer.ReportMessage(New SystemInformationSummary(Me.GetType().Assembly).Retrieve(), ITracer.RTSeverity.Information, True)
+        End If
     End Sub
 
     ''' <summary>
