@@ -104,7 +104,7 @@ namespace Common.Translation
             }
             return text;
         }
-        public string GetText(string key, string defaultText = "")
+        public virtual string GetText(string key, string defaultText = "")
         {
             string result = GetText(CurrentLanguage, key, defaultText);
             // Fallback to English happens only when the result is empty. With the default "" a
@@ -116,6 +116,11 @@ namespace Common.Translation
             }
             return result;
         }
+
+        /// <summary>
+        /// The text of a key, as GetText gives it (a view binds TextTable[key]).
+        /// </summary>
+        public string this[string key] => GetText(key);
 
         public event LanguageChangedHandler LanguageChanged;
 

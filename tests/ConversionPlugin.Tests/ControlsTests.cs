@@ -1,6 +1,8 @@
 using System.Collections.Generic;
+using Common.Translation;
 using HMI.Controls.WPF.Containers.ParametersControl.Controls;
 using HMI.Controls.WPF.Containers.ParametersControl.Interfaces;
+using HMI.Controls.WPF.Containers.Wizard;
 using HMI.Core.Infrastructure;
 using HMI.Core.Infrastructure.Interfaces;
 using Xunit;
@@ -8,8 +10,8 @@ using Xunit;
 namespace ConversionPlugin.Tests
 {
     /// <summary>
-    /// 031's parameter controls, as far as they run without WPF: the context menu's actions and the
-    /// bit list.
+    /// 031's parameter controls and wizard, as far as they run without WPF: the context menu's
+    /// actions, the bit list and the texts of the wizard and of the detached window.
     /// </summary>
     public class ControlsTests
     {
@@ -80,6 +82,20 @@ namespace ConversionPlugin.Tests
 
             Assert.Equal(2, notifier.Changes.Count);
             Assert.Equal("6", control.ToUpdateDtmArgument().Value);
+        }
+
+        /// <summary>
+        /// The wizard's button tooltips and the detached window's captions (bound as TextTable[key])
+        /// are texts of the plug-in.
+        /// </summary>
+        [Fact]
+        public void WizardAndDetachedWindow_TakeTheirTextsFromThePlugin()
+        {
+            var wizard = new WizardViewModel();
+            wizard.InitializeLanguage(Rig.Texts());
+
+            Assert.Equal(("Next step", "Previous step", "Start again"), (wizard.NextButtonTooltip, wizard.PreviousButtonTooltip, wizard.RestartButtonTooltip));
+            Assert.Equal("Back into the main window", ((TextTable)Rig.Texts())["HMI.Controls.WPF.Wizard.ReattachTooltip"]);
         }
     }
 }

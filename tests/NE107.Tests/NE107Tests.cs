@@ -1,9 +1,11 @@
 using System.Collections.Generic;
 using System.Linq;
+using Common.Translation;
 using HMI.Core.Infrastructure;
 using HMI.Core.Infrastructure.DeviceAccess;
 using HMI.Core.Infrastructure.Enumerations;
 using HMI.Core.Infrastructure.Interfaces.StateMachine;
+using HMI.Runtime.Utils.Infrastructure;
 using NE107.Business.Bus;
 using NE107.Business.Configuration;
 using NE107.Business.Mapping;
@@ -176,6 +178,16 @@ namespace NE107.Tests
             config.StateMachine.Run();
             Assert.Equal(new[] { "Failure", "Check", "Maintenance" }, Labels(info.GetRaisedCategories()));
             Assert.Equal(new[] { "Sensor", "Electronics" }, info.GetRaisedGroups().Select(g => g.Label));
+        }
+
+        /// <summary>
+        /// The mapping's notification takes the captions of its buttons from the plug-in's texts.
+        /// </summary>
+        [Fact]
+        public void MappingNotification_FindsItsButtonCaptionsInThePluginTexts()
+        {
+            var texts = new TextTable("eng", AssemblyResourcesResolver.GetAssemblyStreamResources("NE107StatusHandlingPlugin"));
+            Assert.Equal(("Yes", "No"), (texts.GetText("HMI.Controls.WPF.Notification.YesButtonText"), texts.GetText("HMI.Controls.WPF.Notification.NoButtonText")));
         }
     }
 }

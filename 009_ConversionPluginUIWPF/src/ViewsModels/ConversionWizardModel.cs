@@ -40,6 +40,7 @@ namespace ConversionPlugin.UI.WPF.ViewsModels
             pageModels.AddLast(this.conversionPageModel);
 
             this.LoadSteps(pageModels);
+            this.InitializeLanguage(business.TextTable);
 
             // Unsubscribed in Close; without that the device keeps this model alive.
             this.business.Device.BusyChanged += Device_BusyChanged;

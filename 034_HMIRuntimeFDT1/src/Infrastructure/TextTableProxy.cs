@@ -32,6 +32,11 @@ namespace HMI.Runtime.FDT1.Infrastructure
             return SafeCall.GetValue(() => textTable.GetText(key, defaultText), "GetText", "Cannot get text!");
         }
 
+        /// <summary>
+        /// The text of a key, as GetText gives it (a view binds TextTable[key]).
+        /// </summary>
+        public string this[string key] => GetText(key);
+
         public void LoadFromResources(Stream[] streams)
         {
             SafeCall.Execute(() => textTable.LoadFromResources(streams), "LoadFromResources", "Cannot load texts!");
