@@ -23,12 +23,12 @@ namespace HMI.Controls.WPF.Containers.NotificationContainer
         private void UserControlDefinedInXAML_Loaded(object sender, RoutedEventArgs e)
         {
             // The wrapped view inherits this control's view model as its data context; it is given
-            // back the placeholder's own data context here.
+            // back the placeholder's own data context here. A placeholder may wrap no view.
             var notificationPlaceholder = UIUtils.FindAncestor<NotificationContainerPlaceholder>(sender as FrameworkElement);
 
             if (notificationPlaceholder != null)
             {
-                if (notificationPlaceholder.ViewContent.DataContext is NotificationContainerViewModel)
+                if (notificationPlaceholder.ViewContent?.DataContext is NotificationContainerViewModel)
                 {
                     notificationPlaceholder.ViewContent.DataContext = notificationPlaceholder.DataContext;
                 }
