@@ -1,7 +1,7 @@
 // Stand-in for an FDI frame and its device model (a host program and a device, not rebuilt): the frame activates the
 // UIP of an assembly, keeps its trace lines and shows progress as a number; the device model answers the Begin/End
 // read, write, browse, lock and subscribe calls from nodes and attributes held in memory (one node store serves both
-// the online and the offline view).
+// the online and the offline view). Started (Fdi.exe), the frame shows 033's UIP online in a window.
 using System;
 using System.Collections.Generic;
 using System.Globalization;
@@ -30,6 +30,18 @@ namespace Fdi.Frame.Host
 
         /// <summary>The percentage of the progress on show, or null when none is.</summary>
         public int? Progress { get; private set; }
+
+        /// <summary>Activates the UIP of 033 (ConfigUip) on a device and shows it.</summary>
+        [STAThread]
+        public static void Main()
+        {
+            Show(new Frame().ActivateUip(Assembly.Load("HMI.Runtime.FDI"), new Device(), Context.Online));
+        }
+
+        private static void Show(IDtmUiFunction uip)
+        {
+            new System.Windows.Application().Run(new System.Windows.Window { Title = "FDI Frame", Content = uip });
+        }
 
         /// <summary>Creates the concrete UIP activation class of the assembly and hands it the device.</summary>
         public IDtmUiFunction ActivateUip(Assembly uipAssembly, IDeviceAccess deviceAccess, Context context)
