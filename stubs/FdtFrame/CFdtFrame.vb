@@ -194,8 +194,9 @@ Public Class CFdtFrame
     End Property
 
     ''' <summary>
-    ''' Opens the function in the DTM's GUI control, shown in a window of its own; the window
-    ''' closes when the control agrees. Nothing when the DTM has no control for the function.
+    ''' Opens the function in the DTM's GUI control, sited in a window of its own before Init as
+    ''' a frame sites an ActiveX control; the window closes when the control agrees. Nothing when
+    ''' the DTM has no control for the function.
     ''' </summary>
     Public Function OpenFunction(ByVal aFunctionId As String) As Form
         Dim functionCall As String = "<FDT><FunctionCall functionId=""" & aFunctionId & """/></FDT>"
@@ -205,17 +206,17 @@ Public Class CFdtFrame
             Return Nothing
         End If
         Dim control As IDtmActiveXControl = CType(CreateObject(progId), IDtmActiveXControl)
-        If Not Logged("Init " & progId & " " & aFunctionId, control.Init(CType(m_Dtm, IDtm), functionCall)) Then
-            CType(control, Control).Dispose()
-            Return Nothing
-        End If
         Dim window As New Form With {.Text = aFunctionId & " - " & SYSTEM_TAG}
         Dim activeX As Control = CType(control, Control)
         window.ClientSize = activeX.Size
         activeX.Dock = DockStyle.Fill
         window.Controls.Add(activeX)
-        AddHandler window.FormClosing, Sub(sender As Object, e As FormClosingEventArgs) e.Cancel = Not control.PrepareToRelease()
         window.Show()
+        If Not Logged("Init " & progId & " " & aFunctionId, control.Init(CType(m_Dtm, IDtm), functionCall)) Then
+            window.Dispose()
+            Return Nothing
+        End If
+        AddHandler window.FormClosing, Sub(sender As Object, e As FormClosingEventArgs) e.Cancel = Not control.PrepareToRelease()
         Return window
     End Function
 

@@ -88,13 +88,12 @@ namespace Fdt1Runtime.Tests
 
     /// <summary>
     /// Stands for the device behind the DTM's communication: it answers reads and writes of the
-    /// items it holds from another thread (once Answering is set), and an unknown item with the
-    /// error event. It counts the requests that are open at the same time.
+    /// items it holds from another thread, and an unknown item with the error event. It counts
+    /// the requests that are open at the same time.
     /// </summary>
     public class Device : ICommunication
     {
         public readonly ConcurrentDictionary<string, string> Values = new ConcurrentDictionary<string, string>();
-        public readonly ManualResetEventSlim Answering = new ManualResetEventSlim(true);
         public int Opened, Closed, MostOpenRequests;
         private int openRequests;
 
@@ -128,7 +127,6 @@ namespace Fdt1Runtime.Tests
             MostOpenRequests = Math.Max(MostOpenRequests, Interlocked.Increment(ref openRequests));
             ThreadPool.QueueUserWorkItem(state =>
             {
-                Answering.Wait();
                 Thread.Sleep(5);
                 Interlocked.Decrement(ref openRequests);
                 foreach (string item in items)

@@ -170,14 +170,12 @@ namespace Fdt1Runtime.Tests
             IContext context = ((TestPlugin)((FdtPluginHolder)holder).PluginControl).Context;
             IDeviceCommunication communication = context.DeviceAccess.OnlineAccess.DeviceCommunication;
 
-            device.Answering.Reset();
             var done = new CountdownEvent(3);
             var values = new List<string>();
             foreach (IArgument argument in new[] { context.Arguments[0], context.Arguments[1], context.Arguments[0] })
             {
                 communication.ReadAsync(new[] { argument }, (r, s) => { lock (values) values.Add((string)r.Single().Data.Value); done.Signal(); }, 0);
             }
-            device.Answering.Set();
             Assert.True(done.Wait(5000));
             Assert.Equal(new[] { "1.5", "7", "1.5" }, values);
             Assert.Equal(1, device.MostOpenRequests);

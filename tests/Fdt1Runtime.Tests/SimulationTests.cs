@@ -44,10 +44,10 @@ namespace Fdt1Runtime.Tests
         }
 
         /// <summary>
-        /// Opens the screen of the block in a window; the device answers once Answering is set. Its OUT
-        /// value is 33.3 where the arguments say otherwise.
+        /// Opens the screen of the block in a window. The device's OUT value is 33.3 where the
+        /// arguments say otherwise; it lacks the item named by missingItem.
         /// </summary>
-        private Control Open(int blockType)
+        private Control Open(int blockType, string missingItem = "")
         {
             var block = Blocks[blockType];
             var arguments = new List<IFunctionArgument>
@@ -64,7 +64,7 @@ namespace Fdt1Runtime.Tests
                 device.Values["P" + i] = block.Values[i];
             }
             device.Values[blockType == 0 ? "P6" : "P1"] = "33.3";
-            device.Answering.Reset();
+            device.Values.TryRemove(missingItem, out string missing);
 
             IExternGUIControl holder = Fdt1PluginLoader.LoadPlugin(arguments.ToArray(), env);
             form = new Form { Width = 900, Height = 700 };
@@ -107,7 +107,6 @@ namespace Fdt1Runtime.Tests
             foreach (int blockType in Blocks.Keys)
             {
                 Control screen = Open(blockType);
-                device.Answering.Set();
                 Fdt1RuntimeTests.WaitFor(() => Shows(screen, "tbx_OutValue", "33.3"));
                 Assert.Equal("Write to device", Find<Button>(screen, "btn_WriteToDevice").Text);
                 form.Close();
@@ -118,7 +117,6 @@ namespace Fdt1Runtime.Tests
         public void AnalogInput_WritesTheTargetModeAndSimulationValuesAndReadsThemBack()
         {
             Control screen = Open(0);
-            device.Answering.Set();
             var simulationValue = Find<TextBox>(screen, "tbx_SimValue");
             Fdt1RuntimeTests.WaitFor(() => Shows(screen, "tbx_OutValue", "33.3"));
 
@@ -143,9 +141,7 @@ namespace Fdt1Runtime.Tests
         [Fact]
         public void Screen_ShowsTheDeviceErrorThroughTheEnvironment()
         {
-            Control screen = Open(2);
-            device.Values.TryRemove("P1", out string value);
-            device.Answering.Set();
+            Control screen = Open(2, "P1");
 
             Fdt1RuntimeTests.WaitFor(() => env.Messages.Count == 1);
             Assert.Equal("Simulation: Unable to read the simulation values from the device.", env.Messages[0]);

@@ -31,17 +31,6 @@ Public Class ProfibusSimulationTests
         box.DataBindings("SelectedIndex").WriteValue()
     End Sub
 
-    ''' <summary>
-    ''' Opens the function; the device answers once the frame shows the screen, as a device does
-    ''' after its response time (the view model drops a result that comes before its control has
-    ''' a window handle).
-    ''' </summary>
-    Private Shared Function Open(ByVal a_Rig As FrameRig, ByVal a_FunctionId As String) As Control
-        SyncLock a_Rig.Device.Commands
-            Return a_Rig.Open(a_FunctionId)
-        End SyncLock
-    End Function
-
     <Fact>
     Public Sub ProfibusSimulationsReadAndWriteTheDevice()
         Using rig As New FrameRig("ha45d601_1_00.CDtmMain", "ha45d601")
@@ -49,7 +38,7 @@ Public Class ProfibusSimulationTests
             rig.Device.Commands(163) = {16, 8, 8}
             rig.Device.Commands(160)(15) = 16
             Array.Copy(FrameRig.Float(33.5F), 0, rig.Device.Commands(160), 9, 4)
-            Dim ai As Control = Open(rig, "SIM_AI")
+            Dim ai As Control = rig.Open("SIM_AI")
             Assert.IsType(Of HMI.Runtime.FDT1.Fdt1PluginHolder)(ai)
             Assert.True(FrameRig.WaitFor(Function() Shows(ai, "tbx_OutValue") = "33.5"))
             Assert.Equal({"Manual", "Manual", "degC"}, {Shows(ai, "cbx_ActualMode"), Shows(ai, "cbx_TargetMode"), Shows(ai, "lbl_U1")})
@@ -69,9 +58,9 @@ Public Class ProfibusSimulationTests
             ' The totalizer and the analog output read their blocks.
             rig.Device.Commands(161) = FrameRig.Float(1300.5F).Concat(rig.Device.Commands(161).Skip(4)).ToArray()
             rig.Device.Commands(162) = FrameRig.Float(62.5F).Concat(rig.Device.Commands(162).Skip(4)).ToArray()
-            Dim tot As Control = Open(rig, "SIM_TOT")
+            Dim tot As Control = rig.Open("SIM_TOT")
             Assert.True(FrameRig.WaitFor(Function() Shows(tot, "tbx_OutValue") = "1300.5"))
-            Dim ao As Control = Open(rig, "SIM_AO")
+            Dim ao As Control = rig.Open("SIM_AO")
             Assert.True(FrameRig.WaitFor(Function() Shows(ao, "tbx_OutValue") = "62.5"))
             Assert.Empty(rig.Messages)
 

@@ -232,10 +232,23 @@ namespace Simulation.UI.WinForms.ViewModels
         /// </summary>
         protected void ReadSimulationData()
         {
+            // OnReadDone handles an answer only through the control's window, so a read asked
+            // for before the host has shown the control starts when the control loads.
+            if (!this.Control.IsHandleCreated)
+            {
+                EventHandler loaded = null;
+                loaded = delegate
+                {
+                    this.Control.Load -= loaded;
+                    this.ReadSimulationData();
+                };
+                this.Control.Load += loaded;
+                return;
+            }
+
             // This can be called from either thread. On the UI thread the disable runs at once.
             // Otherwise it is queued with BeginInvoke before the read starts, so it runs ahead of
-            // the enable that OnReadDone queues. Without a handle nothing is disabled, but the
-            // read is still requested.
+            // the enable that OnReadDone queues.
             if (!this.Control.InvokeRequired)
             {
                 this.EnableUI(false);
