@@ -44,16 +44,21 @@ Public Class ProfibusSimulationTests
             Assert.Equal({"Manual", "Manual", "degC"}, {Shows(ai, "cbx_ActualMode"), Shows(ai, "cbx_TargetMode"), Shows(ai, "lbl_U1")})
 
             ' Target mode automatic and the simulation values are written; the mode is read back.
-            FrameRig.Find(Of TextBox)(ai, "tbx_SimValue").Text = "42"
+            FrameRig.Find(Of TextBox)(ai, "tbx_SimValue").Text = "42.5"
             FrameRig.Find(Of TextBox)(ai, "tbx_SimValue").DataBindings("Text").WriteValue()
             Choose(ai, "cbx_TargetMode", 0)
             Choose(ai, "cbx_SimEnabled", 1)
             rig.Device.Commands(163)(0) = 8
             FrameRig.Find(Of Button)(ai, "btn_WriteToDevice").PerformClick()
             Assert.True(FrameRig.WaitFor(Function() Shows(ai, "cbx_ActualMode") = "Auto" AndAlso FrameRig.Find(Of Button)(ai, "btn_WriteToDevice").Enabled))
-            Assert.Equal(FrameRig.Float(42), rig.Device.Commands(160).Take(4))
+            Assert.Equal(FrameRig.Float(42.5), rig.Device.Commands(160).Take(4))
             Assert.Equal({1, 8}, {rig.Device.Commands(160)(6), rig.Device.Commands(160)(15)})
-            Assert.Equal("42.0", Shows(ai, "tbx_SimValue"))
+            Assert.Equal("42.5", Shows(ai, "tbx_SimValue"))
+
+            ' The fractional simulation value is the function's argument when it opens again.
+            ai.FindForm().Close()
+            ai = rig.Open("SIM_AI")
+            Assert.True(FrameRig.WaitFor(Function() Shows(ai, "tbx_SimValue") = "42.5" AndAlso ai.Enabled))
 
             ' The totalizer and the analog output read their blocks.
             rig.Device.Commands(161) = FrameRig.Float(1300.5F).Concat(rig.Device.Commands(161).Skip(4)).ToArray()

@@ -400,8 +400,7 @@ namespace Simulation.UI.WinForms.Views
                     aiInitializationData.initialDataSet.simulationEnabled = int.Parse(context.Arguments[ParamAiSimulationEnabled].Value);
                     aiInitializationData.initialDataSet.simulationQuality = int.Parse(context.Arguments[ParamAiSimulationQuality].Value);
                     aiInitializationData.initialDataSet.simulationStatus = int.Parse(context.Arguments[ParamAiSimulationStatus].Value);
-                    // The text must be a whole number here; "12.5" throws FormatException.
-                    aiInitializationData.initialDataSet.simulationValue = int.Parse(context.Arguments[ParamAiSimulationValue].Value);
+                    aiInitializationData.initialDataSet.simulationValue = double.Parse(context.Arguments[ParamAiSimulationValue].Value);
                     aiInitializationData.initialDataSet.targetMode = int.Parse(context.Arguments[ParamAiTargetMode].Value);
 
                     // The presentation is held as a Control so Start can dock it. The interface
