@@ -11,7 +11,7 @@ Imports MIDETRA.DTM.Global.Tracing
 <System.Runtime.InteropServices.ComVisible(False)> _
 Public MustInherit Class CRTContext
 
-    Private m_Tracer As CMethodTracer
+    Private m_Tracer As CRTMethodTracer
     Private m_XmlHelpers As CRTXmlHelpers
     Private m_Translator As CRTTranslator
     Private m_FDTContainer As CRTFDTContainer
@@ -36,7 +36,7 @@ Public MustInherit Class CRTContext
     Private Shared m_nInvokeIdCounter As Integer = 0
 
     Public Sub New()
-        m_Tracer = New CMethodTracer(Nothing)
+        m_Tracer = New CRTMethodTracer(Nothing)
         m_XmlHelpers = New CRTXmlHelpers()
         m_Translator = New CRTTranslator(Me)
         m_FDTContainer = New CRTFDTContainer(Me)
@@ -69,7 +69,7 @@ Public MustInherit Class CRTContext
 
 #Region "Runtime objects"
 
-    Public ReadOnly Property Tracer() As CMethodTracer
+    Public ReadOnly Property Tracer() As CRTMethodTracer
         Get
             Return m_Tracer
         End Get

@@ -28,9 +28,31 @@ Public MustInherit Class CRTInterfaceWrapper
         End Get
     End Property
 
-    Public ReadOnly Property Tracer() As CMethodTracer
+    Public ReadOnly Property Tracer() As CRTMethodTracer
         Get
             Return m_RTContext.Tracer
+        End Get
+    End Property
+
+End Class
+
+''' <summary>
+''' The runtime's method tracer: CurrentMethod is the method that asks for it, the one that an
+''' FDT interface method enters and reports as (the tracer's own CurrentMethod is the method
+''' entered last, none before the first).
+''' </summary>
+<System.Runtime.InteropServices.ComVisible(False)> _
+Public Class CRTMethodTracer
+    Inherits CMethodTracer
+
+    Public Sub New(ByVal aTraceService As ITracer)
+        MyBase.New(aTraceService)
+    End Sub
+
+    Public Shadows ReadOnly Property CurrentMethod() As Reflection.MethodBase
+        <System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)> _
+        Get
+            Return New StackFrame(1).GetMethod()
         End Get
     End Property
 

@@ -96,6 +96,26 @@ Public Class HartDtmTests
     End Sub
 
     <Fact>
+    Public Sub TracedDtmRunsFromTheFrameAndTracesTheFdtCalls()
+        Dim output As New IO.StringWriter()
+        Dim listener As New Diagnostics.TextWriterTraceListener(output)
+        Trace.Listeners.Add(listener)
+        Try
+            Dim frame As New CFdtFrame()
+            frame.Channel.Device.Load(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ha45d601.txt"))
+            Assert.True(frame.Start("HartDtm.Tests.CTracedDtm", "ha45d601"))
+            Assert.True(frame.Connect() AndAlso frame.Upload())
+            Assert.True(Logged(frame, "Upload finished: True"))
+            Assert.Equal("HA45D601", ValueOf(frame.Dtm, "TAG"))
+        Finally
+            Trace.Listeners.Remove(listener)
+        End Try
+        For Each method As String In {"IPersistStreamInit_InitNew()", "IDtmInformation_GetInformation()", "IDtm_InitNew(deviceType=", "IDtm_GetFunctions(OperationState=", "IDtmOnlineParameter_UploadRequest(InvokeId=", "IDtmParameter_GetParameters(parameterPath="}
+            Assert.Contains("entering method CRTDtmInterface." & method, output.ToString())
+        Next
+    End Sub
+
+    <Fact>
     Public Sub MaintenanceWindowFollowsItsParameter()
         Dim frame As New CFdtFrame()
         Assert.True(frame.Start("ha45d601_1_00.CDtmMain", "ha45d601"))

@@ -91,3 +91,23 @@ Public Class CExpiredDtm
         MyBase.New(AppDomain.CurrentDomain.BaseDirectory, Date.Today.AddDays(-1))
     End Sub
 End Class
+
+''' <summary>
+''' The ha45d601 DTM main object installed with the DTM's data in a folder whose DTMConfig.xml
+''' switches tracing on (destination Trace, level Debug).
+''' </summary>
+Public Class CTracedDtm
+    Inherits JALDETO.DtmMainPrototypes.CDtmMainPrototypeHART
+
+    Public Sub New()
+        MyBase.New(TracedFolder())
+    End Sub
+
+    Private Shared Function TracedFolder() As String
+        Dim folder As String = IO.Path.Combine(IO.Path.GetTempPath(), "TracedDtm" & Guid.NewGuid().ToString("N"))
+        My.Computer.FileSystem.CopyDirectory(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "XMLData"), IO.Path.Combine(folder, "XMLData"))
+        IO.File.WriteAllText(IO.Path.Combine(folder, "DTMConfig.xml"), _
+            "<config><section name=""Trace""><entry name=""Destination"" value=""Trace""/><entry name=""Level"" value=""Debug""/></section></config>")
+        Return folder
+    End Function
+End Class
