@@ -118,11 +118,19 @@ Public Class HartDtmTests
     <Fact>
     Public Sub MaintenanceWindowFollowsItsParameter()
         Dim frame As New CFdtFrame()
+        frame.Channel.Device.Load(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ha45d601.txt"))
         Assert.True(frame.Start("ha45d601_1_00.CDtmMain", "ha45d601"))
         Dim parameters As IDtmParameter = CType(frame.Dtm, IDtmParameter)
         parameters.SetParameters("", "<FDT><DtmParameter><Variable name=""MAINT_WND"" value=""1""/></DtmParameter></FDT>")
         Dim window As Form = Application.OpenForms.OfType(Of JALDETO.MaintenanceWindow.CMaintenanceWnd)().Single()
         Assert.True(window.Visible)
+        ' The communication log takes the upload's responses on the window's thread.
+        Dim log As DataGridView = CType(window.Controls.Find("fg1", True).Single(), DataGridView)
+        Dim threads As New List(Of Threading.Thread)
+        AddHandler log.RowsAdded, Sub() threads.Add(Threading.Thread.CurrentThread)
+        Assert.True(frame.Connect() AndAlso frame.Upload())
+        Assert.True(Logged(frame, "Upload finished: True") AndAlso WaitFor(Function() threads.Count > 10))
+        Assert.All(threads, Sub(t) Assert.Same(Threading.Thread.CurrentThread, t))
         parameters.SetParameters("", "<FDT><DtmParameter><Variable name=""MAINT_WND"" value=""0""/></DtmParameter></FDT>")
         Assert.False(window.Visible)
     End Sub

@@ -42,10 +42,15 @@ Public Class CMaintenanceWnd
     End Sub
 
     ''' <summary>
-    ''' Each entry is stamped at the moment of the call. Transaction requests are logged only while
+    ''' Each entry is stamped when the window takes it: on its own thread, the DTM's communication
+    ''' events come on the runtime's threads. Transaction requests are logged only while
     ''' the checkbox is ticked, and other senders are ignored.
     ''' </summary>
     Public Sub DisplayInfo(ByVal src As MMaintenanceWindowEnums.MaintenanceMsgSender, ByVal Info As String)
+        If InvokeRequired Then
+            BeginInvoke(New Action(Of MMaintenanceWindowEnums.MaintenanceMsgSender, String)(AddressOf DisplayInfo), src, Info)
+            Return
+        End If
         Select Case src
             Case MMaintenanceWindowEnums.MaintenanceMsgSender.mmsOnConnectResponse
                 Dim InfoStr As String() = New String() {Date.Now.ToShortDateString, Date.Now.ToLongTimeString, "OnConnectResponse", Info}
