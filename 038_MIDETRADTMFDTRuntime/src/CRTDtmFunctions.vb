@@ -192,11 +192,13 @@ Public Class CRTFunctionManager
 
     ''' <summary>
     ''' Starts the function's linked method after the current frame call; the frame gets
-    ''' OnInvokedFunctionFinished. False for a function without link.
+    ''' OnInvokedFunctionFinished. False for a function without link, and for one that is not
+    ''' available in the DTM's state (GetFunctions does not list it) or not enabled.
     ''' </summary>
     Public Function RequestInvokeFunction(ByVal aInvokeId As String, ByVal aFunctionCall As CRTFunctionCall) As Boolean
         Dim fct As CRTDtmFunctions.CRTFunction = DtmFunctions.Lookup(aFunctionCall.FunctionId)
-        If fct Is Nothing OrElse fct.Link = "" OrElse (fct.Flags And CRTDtmFunctions.RTFunctionStatusFlags.fsfEnabled) = 0 Then
+        Dim ready As CRTDtmFunctions.RTFunctionStatusFlags = CRTDtmFunctions.RTFunctionStatusFlags.fsfAvailable Or CRTDtmFunctions.RTFunctionStatusFlags.fsfEnabled
+        If fct Is Nothing OrElse fct.Link = "" OrElse (fct.Flags And ready) <> ready Then
             Return False
         End If
         SyncLock m_PendingInvokes

@@ -45,6 +45,7 @@ Public Class HartDtmTests
 
         ' DEVICE_CHECK is an online-only function (DTM_FUNCTION_STATE 2 in _TREE).
         Assert.DoesNotContain("DEVICE_CHECK", frame.FunctionIds)
+        Assert.False(frame.InvokeFunction("DEVICE_CHECK"))
         Dim window As Form = frame.OpenFunction("TAG_EDITOR")
         Dim editor As TextBox = CType(window.Controls(0).Controls(0), TextBox)
         Assert.IsType(Of ha45d601_1_00.CDtmGUIControl)(window.Controls(0))
