@@ -60,11 +60,12 @@ Public Class CDtmContext
     End Function
 
     ''' <summary>
-    ''' An environment whose communication reads and writes the DTM's parameters.
+    ''' An environment whose communication reads and writes the DTM's parameters; it has none
+    ''' while the frame has not set the DTM's communication (the device is not connected).
     ''' </summary>
     Public Overrides Function CreateAppEnvironment() As IAppEnvironment
         Dim environment As New CDtmAppEnvironment(Me)
-        environment.SetCommunication(New CDtmCommunication(Me))
+        If Communicator.FdtCommunication IsNot Nothing Then environment.SetCommunication(New CDtmCommunication(Me))
         environment.SetDatabaseProvider(New CDtmDatabaseProvider(Me))
         Return environment
     End Function

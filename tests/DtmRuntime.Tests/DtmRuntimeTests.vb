@@ -81,9 +81,9 @@ Public Class DtmRuntimeTests
     Public Sub PrivateFunctionCommunicationReadsItemsFromTheDevice()
         Dim frame As New CFrame()
         Dim dtm As CDeviceDtm = StartNew(New CTestDtm(), frame, 201)
-        Dim communication As MIDETRA.DTM.PrivateFunctions.ICommunication = dtm.RTContext.CreateAppEnvironment().Communication
-        Assert.False(communication.openConnection(MIDETRA.DTM.PrivateFunctions.TValidateType.DefaultValidation))
+        Assert.Null(dtm.RTContext.CreateAppEnvironment().Communication)
         Assert.True(CType(dtm, IDtm).SetCommunication(frame))
+        Dim communication As MIDETRA.DTM.PrivateFunctions.ICommunication = dtm.RTContext.CreateAppEnvironment().Communication
         frame.Memory(130) = New Byte() {32, &H43, &H7A, 0, 0}
         Dim values As New Concurrent.BlockingCollection(Of String)
         AddHandler communication.ReadAsyncEvent, Sub(args As MIDETRA.DTM.PrivateFunctions.IReadItemEventArgs) values.Add(args.Item & "=" & args.Value)

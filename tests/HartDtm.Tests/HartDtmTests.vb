@@ -86,6 +86,10 @@ Public Class HartDtmTests
         frame.Channel.Device.Commands(150) = New Byte() {19}.Concat(Float(12.5)).ToArray()
         Assert.True(frame.Start("IPAQX530_HART_FDT12.DtmMain", "ha45B900"))
         Assert.Equal("Fabrikam DTM Version", CloseMessageBox(AddressOf frame.About))
+        ' Opened before Connect, the function shows that the device is not connected.
+        Dim session As Form = Nothing
+        Assert.Equal("", CloseMessageBox(Sub() session = frame.OpenFunction("EDIT_SESSION_RESET")))
+        Assert.False(session.Controls(0).Controls(0).Enabled)
         Assert.True(frame.Connect())
         Assert.True(frame.Upload())
         Assert.True(Logged(frame, "Upload finished: True"))
