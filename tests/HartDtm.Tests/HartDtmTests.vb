@@ -69,6 +69,8 @@ Public Class HartDtmTests
         Assert.True(frame.Download())
         Assert.True(Logged(frame, "Download finished: True"))
         Assert.Equal(Float(80), device.Commands(140).Skip(5).ToArray())
+        ' The commands of the device functions (simulation, calibration, PB-counter reset, write protection, password) are not sent.
+        Assert.DoesNotContain(device.Commands.Keys, Function(command) {143, 147, 149, 152, 154}.Contains(command))
         Assert.NotEqual("", ValueOf(frame.Dtm, "LAST_DOWNLOAD"))
 
         Dim file As String = IO.Path.GetTempFileName()
@@ -95,9 +97,12 @@ Public Class HartDtmTests
         Assert.True(Logged(frame, "Upload finished: True"))
         Assert.Equal("12.5", ValueOf(frame.Dtm, "PV_URV"))
         Assert.True(CType(frame.Dtm, IDtmParameter).SetParameters("", "<FDT><DtmParameter><Variable name=""PV_UNIT"" value=""17""/></DtmParameter></FDT>"))
+        ' The download sends no device-function command: not the edit session, write protection or the refused password.
+        frame.Channel.Device.ResponseCodes(164) = 16
         Assert.True(frame.Download())
         Assert.True(Logged(frame, "Download finished: True"))
         Assert.Equal(17, frame.Channel.Device.Commands(150)(0))
+        Assert.False(frame.Channel.Device.Commands.ContainsKey(161) OrElse frame.Channel.Device.Commands.ContainsKey(162))
     End Sub
 
     <Fact>

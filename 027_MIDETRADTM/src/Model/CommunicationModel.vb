@@ -177,6 +177,11 @@ Namespace Model.CommunicationModel
         Public Address As String
         Public IsRead As Boolean
         Public IsWrite As Boolean
+        ''' <summary>
+        ''' The command runs a device function: only the private function whose arguments are its
+        ''' parameters writes it, a download does not.
+        ''' </summary>
+        Public FunctionOnly As Boolean
         Public Items As New List(Of CCommandItem)
 
         Public Function Contains(ByVal aParameterName As String) As Boolean
@@ -191,7 +196,8 @@ Namespace Model.CommunicationModel
 
     ''' <summary>
     ''' The commands of a device, from a command table with the columns ID, Address, Direction
-    ''' (Read, Write or ReadWrite) and Items (";"-separated Parameter:Type, see CCommandDataType).
+    ''' (Read, Write or ReadWrite), Items (";"-separated Parameter:Type, see CCommandDataType) and
+    ''' FunctionOnly ("true" for a command that runs a device function).
     ''' </summary>
     <System.Runtime.InteropServices.ComVisible(False)> _
     Public Class CTrovisCommunicationModule
@@ -214,7 +220,8 @@ Namespace Model.CommunicationModel
             For Each row As DataRow In aDatabase.Table.Rows
                 Dim direction As String = GetItem(row, "Direction")
                 Dim command As New CCommand With {.Name = GetItem(row, "ID"), .Address = GetItem(row, "Address"), _
-                                                  .IsRead = direction.StartsWith("Read"), .IsWrite = direction.EndsWith("Write")}
+                                                  .IsRead = direction.StartsWith("Read"), .IsWrite = direction.EndsWith("Write"), _
+                                                  .FunctionOnly = GetItem(row, "FunctionOnly") = "true"}
                 For Each item As String In GetItem(row, "Items").Split(New Char() {";"c}, StringSplitOptions.RemoveEmptyEntries)
                     Dim separator As Integer = item.IndexOf(":"c)
                     command.Items.Add(New CCommandItem With {.ParameterName = item.Substring(0, separator), .DataType = CCommandDataType.Parse(item.Substring(separator + 1))})

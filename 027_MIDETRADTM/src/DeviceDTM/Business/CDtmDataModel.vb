@@ -201,12 +201,15 @@ Namespace DeviceDTM.Business
             Return m_RTContext.Communicator.ExecuteTransactions(aInvokeId, transactions, aDone)
         End Function
 
+        ''' <summary>
+        ''' A download leaves out the parameters of the commands that run a device function.
+        ''' </summary>
         Public Function TriggerUpDownload(ByVal aInvokeId As String, ByVal aPath As String, ByVal abDownload As Boolean) As Boolean Implements IRTDataModel.TriggerUpDownload
             If m_OnlineTransactionState <> IRTOnlineParameters.RTOnlineTransactionState.ooaNone Then Return False
             Dim names As New List(Of String)
             Dim parameters As IRTParameterList = GetParameterList(aPath)
             For i As Integer = 0 To parameters.Count - 1
-                names.Add(parameters.Item(i).Name)
+                If Not (abDownload AndAlso IsFunctionOnly(parameters.Item(i).Name)) Then names.Add(parameters.Item(i).Name)
             Next
             m_OnlineTransactionState = If(abDownload, IRTOnlineParameters.RTOnlineTransactionState.ooaDownload, IRTOnlineParameters.RTOnlineTransactionState.ooaUpload)
             m_strTransferInvokeId = aInvokeId
@@ -215,6 +218,13 @@ Namespace DeviceDTM.Business
                 Return False
             End If
             Return True
+        End Function
+
+        ''' <summary>
+        ''' True for a parameter of a command that runs a device function.
+        ''' </summary>
+        Private Function IsFunctionOnly(ByVal aName As String) As Boolean
+            Return MainServer.CommunicationModule IsNot Nothing AndAlso MainServer.CommunicationModule.Commands.Exists(Function(c As CCommand) c.FunctionOnly AndAlso c.Contains(aName))
         End Function
 
         Private Sub UpDownloadDone(ByVal aInvokeId As String, ByVal abSuccess As Boolean)
