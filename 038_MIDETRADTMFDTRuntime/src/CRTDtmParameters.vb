@@ -86,7 +86,7 @@ End Class
 
 ''' <summary>
 ''' Diagnosis of the data set: Compare checks the data set against the snapshot taken by
-''' InitCompare.
+''' InitCompare; OnlineCompare checks it against the device.
 ''' </summary>
 <System.Runtime.InteropServices.ComVisible(False)> _
 Public Class CRTDiagnosis
@@ -126,17 +126,56 @@ Public Class CRTDiagnosis
     End Function
 
     ''' <summary>
-    ''' Comparing with the device is not supported by the generic runtime: "".
+    ''' The device's values of the data set's parameters (the upload's commands), read without
+    ''' changing the data set; Nothing when the device cannot be read. It waits for the answers:
+    ''' the frame's channel answers every request, a failed one with a communication error.
     ''' </summary>
-    Public Function OnlineCompare() As String
-        Return String.Empty
+    Private Function ReadDeviceValues() As IDictionary(Of String, Object)
+        Dim values As New Dictionary(Of String, Object)
+        Dim finished As New Threading.ManualResetEvent(False)
+        Dim bSuccess As Boolean = False
+        If Not m_RTContext.DataModel.ReadDeviceValues(CRTContext.CreateInvokeId(), values, Sub(invokeId As String, abSuccess As Boolean)
+                                                                                                  bSuccess = abSuccess
+                                                                                                  finished.Set()
+                                                                                              End Sub) Then Return Nothing
+        finished.WaitOne()
+        Return If(bSuccess, values, Nothing)
     End Function
 
     ''' <summary>
-    ''' Reading the device status is not supported by the generic runtime: "".
+    ''' Compares the device with the data set: &lt;FDT&gt;&lt;OnlineCompare result="equal" or
+    ''' "different"&gt;&lt;Variable name value/&gt;...&lt;/OnlineCompare&gt;&lt;/FDT&gt;, a Variable with
+    ''' the device's value for each parameter that differs; "" when the device cannot be read.
+    ''' </summary>
+    Public Function OnlineCompare() As String
+        Dim deviceValues As IDictionary(Of String, Object) = ReadDeviceValues()
+        If deviceValues Is Nothing Then Return String.Empty
+        Dim parameters As IRTParameterList = m_RTContext.DataModel.GetParameterList()
+        Dim different As List(Of String) = (From entry In deviceValues Where Not Object.Equals(entry.Value, parameters.Lookup(entry.Key).Value) Select entry.Key).ToList()
+        Return CRTXmlWriter.Write(Sub(w As XmlWriter)
+                                      w.WriteStartElement("OnlineCompare")
+                                      w.WriteAttributeString("result", If(different.Count = 0, "equal", "different"))
+                                      For Each name As String In different
+                                          w.WriteStartElement("Variable")
+                                          w.WriteAttributeString("name", name)
+                                          w.WriteAttributeString("value", Convert.ToString(deviceValues(name), Globalization.CultureInfo.InvariantCulture))
+                                          w.WriteEndElement()
+                                      Next
+                                      w.WriteEndElement()
+                                  End Sub)
+    End Function
+
+    ''' <summary>
+    ''' Reads the device as OnlineCompare does and gives the status that its last response
+    ''' carried: &lt;FDT&gt;&lt;DeviceStatus value/&gt;&lt;/FDT&gt;; "" when the device cannot be read.
     ''' </summary>
     Public Function ReadDeviceStatus() As String
-        Return String.Empty
+        If ReadDeviceValues() Is Nothing Then Return String.Empty
+        Return CRTXmlWriter.Write(Sub(w As XmlWriter)
+                                      w.WriteStartElement("DeviceStatus")
+                                      w.WriteAttributeString("value", m_RTContext.Communicator.LastResponse.DeviceStatus.ToString())
+                                      w.WriteEndElement()
+                                  End Sub)
     End Function
 
 End Class

@@ -40,6 +40,11 @@ Public Interface IRTDataModel
     ''' </summary>
     Function TransferParameters(ByVal aInvokeId As String, ByVal aNames As IList(Of String), ByVal abDownload As Boolean, ByVal aDone As CRTCommunicator.DTransactionsDone) As Boolean
     ''' <summary>
+    ''' Reads the device's values of all parameters with the upload's commands into aValues (by
+    ''' name), the data set unchanged; aDone gets the result. False when the reading cannot start.
+    ''' </summary>
+    Function ReadDeviceValues(ByVal aInvokeId As String, ByVal aValues As IDictionary(Of String, Object), ByVal aDone As CRTCommunicator.DTransactionsDone) As Boolean
+    ''' <summary>
     ''' Starts the upload or download of the parameters below aPath; the frame gets
     ''' OnUploadFinished / OnDownloadFinished.
     ''' </summary>

@@ -3,7 +3,7 @@
 ' class is looked up in the assemblies of the frame's folder), hands it the frame as container
 ' and a HART channel with the device stand-in behind it, runs InitNew and Config, lists the
 ' DTM's functions and opens one in the DTM's GUI control (or has the DTM run it), and asks the
-' DTM to connect, upload, download, save and load its data.
+' DTM to connect, upload, download, compare its data with the device, save and load its data.
 '
 '     FdtFrame.exe <DTM ProgId or type name> [device type name] [device data file]
 Imports System.IO
@@ -58,6 +58,8 @@ Public Class CFdtFrame
         AddButton("Connect", AddressOf Connect)
         AddButton("Upload", AddressOf Upload)
         AddButton("Download", AddressOf Download)
+        AddButton("Compare", Sub() Compare())
+        AddButton("Device status", Sub() DeviceStatus())
         AddButton("Save...", Sub() WithFileDialog(New SaveFileDialog(), AddressOf SaveData))
         AddButton("Load...", Sub() WithFileDialog(New OpenFileDialog(), AddressOf LoadData))
     End Sub
@@ -104,6 +106,11 @@ Public Class CFdtFrame
     Private Function Logged(ByVal aCall As String, ByVal abResult As Boolean) As Boolean
         Log(aCall & ": " & abResult.ToString())
         Return abResult
+    End Function
+
+    Private Function Logged(ByVal aCall As String, ByVal aResult As String) As String
+        Log(aCall & ": " & aResult)
+        Return aResult
     End Function
 
     Private Function NextInvokeId() As String
@@ -248,6 +255,17 @@ Public Class CFdtFrame
 
     Public Function Download() As Boolean
         Return Logged("DownloadRequest", CType(m_Dtm, IDtmOnlineParameter).DownloadRequest(NextInvokeId(), ""))
+    End Function
+
+    ''' <summary>
+    ''' The DTM compares its data set with the device (IDtmOnlineDiagnosis); its answer, logged.
+    ''' </summary>
+    Public Function Compare() As String
+        Return Logged("Compare", CType(m_Dtm, IDtmOnlineDiagnosis).Compare())
+    End Function
+
+    Public Function DeviceStatus() As String
+        Return Logged("GetDeviceStatus", CType(m_Dtm, IDtmOnlineDiagnosis).GetDeviceStatus())
     End Function
 
     Public Sub SaveData(ByVal aFileName As String)

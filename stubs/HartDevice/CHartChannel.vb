@@ -55,7 +55,7 @@ Public Class CHartChannel
         Dim responseCode As Byte = m_Device.Transaction(command, CHartDevice.HexToBytes(If(data Is Nothing, "", data.GetAttribute("byteArray"))), response)
         Dim callback As IFdtCommunicationEvents = m_Callback
         Answer(Sub() callback.OnTransactionResponse(invokeId, FDT_HEAD & "<hart:TransactionResponse communicationReference=""" & COMMUNICATION_REFERENCE & """ commandNumber=""" & command & _
-                                                    """ responseCode=""" & responseCode & """><fdt:CommunicationData byteArray=""" & BitConverter.ToString(response).Replace("-", "") & """/></hart:TransactionResponse></FDT>"))
+                                                    """ responseCode=""" & responseCode & """ deviceStatus=""" & m_Device.Status & """><fdt:CommunicationData byteArray=""" & BitConverter.ToString(response).Replace("-", "") & """/></hart:TransactionResponse></FDT>"))
         Return True
     End Function
 

@@ -22,6 +22,12 @@ Public Class CHartDevice
     Public ReadOnly ResponseCodes As New Dictionary(Of Integer, Byte)
 
     ''' <summary>
+    ''' The field device status that the device sends with every response (e.g. &amp;H40
+    ''' configuration changed).
+    ''' </summary>
+    Public Status As Byte
+
+    ''' <summary>
     ''' Runs a command; returns the response code, aResponse the response data.
     ''' </summary>
     Public Function Transaction(ByVal aCommand As Integer, ByVal aData As Byte(), ByRef aResponse As Byte()) As Byte

@@ -61,6 +61,13 @@ Public Class HartDtmTests
         Assert.Equal("250", ValueOf(frame.Dtm, "PV_URV"))
         Assert.Equal("TT-101", ValueOf(frame.Dtm, "TAG"))
         Assert.NotEqual("", ValueOf(frame.Dtm, "LAST_UPLOAD"))
+        ' The DTM compares its data set with the device, leaving the data set as it is, and reads the device's status.
+        Assert.Contains("<OnlineCompare result=""equal"" />", frame.Compare())
+        Array.Copy(Float(300), 0, device.Commands(140), 5, 4)
+        Assert.Contains("<OnlineCompare result=""different""><Variable name=""PV_URV"" value=""300"" /></OnlineCompare>", frame.Compare())
+        Assert.Equal("250", ValueOf(frame.Dtm, "PV_URV"))
+        device.Status = &H40
+        Assert.Contains("<DeviceStatus value=""64"" />", frame.DeviceStatus())
         Assert.Contains("DEVICE_CHECK", frame.FunctionIds)
         Assert.True(frame.InvokeFunction("DEVICE_CHECK"))
         Assert.True(Logged(frame, "Function finished: True"))

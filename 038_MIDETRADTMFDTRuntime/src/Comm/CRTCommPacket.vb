@@ -43,6 +43,10 @@ Namespace Comm
         Public SystemTag As String
         Public CommData As CRTByteStream
         Public ErrorInfo As RTFdtCommErrorInfo
+        ''' <summary>
+        ''' The device's status that a response carries (HART: the field device status).
+        ''' </summary>
+        Public DeviceStatus As Byte
 
         Public Property SchemaCommType() As RTCommSchemaType
             Get

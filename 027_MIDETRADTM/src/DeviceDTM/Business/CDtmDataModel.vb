@@ -190,11 +190,24 @@ Namespace DeviceDTM.Business
         ''' Runs the read (or write) commands that carry any of the named parameters.
         ''' </summary>
         Public Function TransferParameters(ByVal aInvokeId As String, ByVal aNames As IList(Of String), ByVal abDownload As Boolean, ByVal aDone As CRTCommunicator.DTransactionsDone) As Boolean Implements IRTDataModel.TransferParameters
+            Return Transfer(aInvokeId, aNames, abDownload, Nothing, aDone)
+        End Function
+
+        Public Function ReadDeviceValues(ByVal aInvokeId As String, ByVal aValues As IDictionary(Of String, Object), ByVal aDone As CRTCommunicator.DTransactionsDone) As Boolean Implements IRTDataModel.ReadDeviceValues
+            Return Transfer(aInvokeId, (From parameter As CDtmParameter In MainServer.Parameters Select parameter.Name).ToList(), False, aValues, aDone)
+        End Function
+
+        ''' <summary>
+        ''' A read puts the device's values into aValues when it is given, else into the parameters.
+        ''' </summary>
+        Private Function Transfer(ByVal aInvokeId As String, ByVal aNames As IList(Of String), ByVal abDownload As Boolean, ByVal aValues As IDictionary(Of String, Object), ByVal aDone As CRTCommunicator.DTransactionsDone) As Boolean
             If MainServer.CommunicationModule Is Nothing Then Return False
             Dim transactions As New List(Of IRTCommTransaction)
             For Each command As CCommand In MainServer.CommunicationModule.Commands
                 If If(abDownload, command.IsWrite, command.IsRead) AndAlso command.Items.Exists(Function(i As CCommandItem) aNames.Contains(i.ParameterName)) Then
-                    transactions.Add(m_ProtocolFactory.CreateCommandObject(command, abDownload, m_RTContext, Nothing))
+                    Dim transaction As CDtmCommand = m_ProtocolFactory.CreateCommandObject(command, abDownload, m_RTContext, Nothing)
+                    transaction.DeviceValues = aValues
+                    transactions.Add(transaction)
                 End If
             Next
             If transactions.Count = 0 Then Return False
@@ -396,6 +409,12 @@ Namespace DeviceDTM.Business
         Private m_SuspendedCommandList As CCommandList
 
         ''' <summary>
+        ''' Where a read puts the device's values (by parameter name) instead of into the
+        ''' parameters; Nothing for an upload.
+        ''' </summary>
+        Public DeviceValues As IDictionary(Of String, Object)
+
+        ''' <summary>
         ''' aSuspendedCommandList: commands that wait for this one, or Nothing.
         ''' </summary>
         Public Sub New(ByVal aCommand As CCommand, ByVal bDownload As Boolean, ByVal aRTContext As CRTContext, ByVal aSuspendedCommandList As CCommandList)
@@ -465,7 +484,7 @@ Namespace DeviceDTM.Business
                 Dim parameter As CDtmParameter = server.GetParameter(item.ParameterName)
                 Dim value As Object = parameter.ParseValue(item.DataType.Decode(aData, offset, size))
                 If value Is Nothing Then Return False
-                parameter.Value = value
+                If DeviceValues Is Nothing Then parameter.Value = value Else DeviceValues(item.ParameterName) = value
                 offset += size
             Next
             Return True

@@ -20,7 +20,6 @@ Namespace FDT.Comm_HART
         Public ShortAddress As Byte
         Public CommandNumber As Byte
         Public ResponseCode As Byte
-        Public DeviceStatus As Byte
 
         Public Overrides Sub Clear()
             MyBase.Clear()
