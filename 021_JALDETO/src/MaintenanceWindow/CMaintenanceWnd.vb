@@ -42,8 +42,8 @@ Public Class CMaintenanceWnd
     End Sub
 
     ''' <summary>
-    ''' Each entry is stamped when the window takes it: on its own thread, the DTM's communication
-    ''' events come on the runtime's threads. Transaction requests are logged only while
+    ''' Each entry is stamped when the window takes it, on its own thread (the DTM's communication
+    ''' events come on the runtime's threads). Transaction requests are logged only while
     ''' the checkbox is ticked, and other senders are ignored.
     ''' </summary>
     Public Sub DisplayInfo(ByVal src As MMaintenanceWindowEnums.MaintenanceMsgSender, ByVal Info As String)
