@@ -33,7 +33,7 @@ Public Class CDtmGUIControl
     <System.Runtime.InteropServices.ComRegisterFunction()> _
     Public Overloads Shared Sub RegisterFunction(ByVal t As Type)
         ' This runs at COM registration and registers the type under the HART protocol.
-        Runtime.CRTRegisterServices.Register(t, Runtime.CRTRegisterServices.RTCommProtocolId.Hart)
+        Runtime.CRTRegisterServices.Register(t, Runtime.CRTRegisterServices.RTCommProtocolId.KCommProHart)
     End Sub
     <System.Runtime.InteropServices.ComUnregisterFunction()> _
     Public Overloads Shared Sub UnregisterFunction(ByVal t As Type)

@@ -15,6 +15,13 @@ Public Interface ITracer
         Information
         Warning
         Critical
+        ' The names that the runtime (rts), the device business (tsc) and the DTM prototypes use.
+        Info = Information
+        tscNone = Information
+        rtsImportant = Warning
+        tscMinorError = Warning
+        rtsError = Critical
+        tscError = Critical
     End Enum
 
     Sub TraceMessage(ByVal aMessage As String, ByVal aSeverity As RTSeverity, ByVal aSource As String, ByVal preserveNewLines As Boolean)

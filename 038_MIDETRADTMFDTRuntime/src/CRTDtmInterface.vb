@@ -708,7 +708,7 @@ Partial Public MustInherit Class CRTDtmInterface
             If FdtState = RTDtmFdtState.dfsZombie Then
                 ' restart the call queue
                 m_InQueue = New CRTCallQueue(True)
-                Tracer.ReportMessage(NOTSUPPORTED_TRANSITION_FROM_ZOMBIE, ITracer.RTSeverity.Warning)
+                Tracer.ReportMessage(NOTSUPPORTED_TRANSITION_FROM_ZOMBIE, ITracer.RTSeverity.rtsImportant)
             End If
 
             ' Forces GetSizeMax to measure the new data.
@@ -739,7 +739,7 @@ Partial Public MustInherit Class CRTDtmInterface
             If FdtState = RTDtmFdtState.dfsZombie Then
                 ' restart the call queue
                 m_InQueue = New CRTCallQueue(True)
-                Tracer.ReportMessage(NOTSUPPORTED_TRANSITION_FROM_ZOMBIE, ITracer.RTSeverity.Warning)
+                Tracer.ReportMessage(NOTSUPPORTED_TRANSITION_FROM_ZOMBIE, ITracer.RTSeverity.rtsImportant)
             End If
 
             ' keep the data until the environment is set
@@ -849,7 +849,7 @@ Partial Public MustInherit Class CRTDtmInterface
         Try
             ' Configuration is only possible from Running.
             If FdtState <> RTDtmFdtState.dfsRunning Then
-                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.Warning)
+                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.rtsImportant)
                 Return Config
             End If
 
@@ -891,14 +891,14 @@ Partial Public MustInherit Class CRTDtmInterface
             ' Only valid after IPersistStreamInit.InitNew or Load.
             If (FdtState <> RTDtmFdtState.dfsNewCreated) AndAlso _
                (FdtState <> RTDtmFdtState.dfsExistingCreated) Then
-                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.Warning)
+                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.rtsImportant)
                 Return bEnvironment
             End If
 
             ' The container must also implement IDtmEvents.
             If (SystemTag = "") OrElse (container Is Nothing) OrElse _
                Not (TypeOf (container) Is IDtmEvents) Then
-                Tracer.ReportMessage(INVALID_ARGUMENTS_IN_FDT_CALL, ITracer.RTSeverity.Critical)
+                Tracer.ReportMessage(INVALID_ARGUMENTS_IN_FDT_CALL, ITracer.RTSeverity.rtsError)
                 Return bEnvironment
             End If
 
@@ -933,7 +933,7 @@ Partial Public MustInherit Class CRTDtmInterface
                (FdtState <> RTDtmFdtState.dfsOnline) AndAlso _
                (FdtState <> RTDtmFdtState.dfsGoingOnline) AndAlso _
                (FdtState <> RTDtmFdtState.dfsCommunicationSet) Then
-                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.Warning)
+                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.rtsImportant)
                 Return Functions
             End If
 
@@ -970,7 +970,7 @@ Partial Public MustInherit Class CRTDtmInterface
         Try
             ' Only reachable through Environment after IPersistStreamInit.InitNew.
             If (FdtState <> RTDtmFdtState.dfsNewEnabled) Then
-                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.Warning)
+                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.rtsImportant)
                 Return Success
             End If
 
@@ -1027,7 +1027,7 @@ Partial Public MustInherit Class CRTDtmInterface
                (FdtState <> RTDtmFdtState.dfsOnline) AndAlso _
                (FdtState <> RTDtmFdtState.dfsGoingOnline) AndAlso _
                (FdtState <> RTDtmFdtState.dfsCommunicationSet) Then
-                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.Warning)
+                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.rtsImportant)
                 Return bResult
             End If
 
@@ -1060,7 +1060,7 @@ Partial Public MustInherit Class CRTDtmInterface
         Try
             ' Deletion is only announced from Configured.
             If (FdtState <> RTDtmFdtState.dfsConfigured) Then
-                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.Warning)
+                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.rtsImportant)
                 Return bOK
             End If
 
@@ -1096,14 +1096,14 @@ Partial Public MustInherit Class CRTDtmInterface
             If (FdtState <> RTDtmFdtState.dfsNewEnabled) AndAlso _
                (FdtState <> RTDtmFdtState.dfsConfigured) AndAlso _
                (FdtState <> RTDtmFdtState.dfsDestroyed) Then
-                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.Warning)
+                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.rtsImportant)
                 Return PreparedToRelease
             End If
 
 
             ' Refused while a user dialog is open. The frame gets False and has to call again.
             If RTContext.FDTContainer.IsUserDialogInvoked Then
-                Tracer.ReportMessage(RELEASE_BLOCKED_BY_USERDIALOG, ITracer.RTSeverity.Warning)
+                Tracer.ReportMessage(RELEASE_BLOCKED_BY_USERDIALOG, ITracer.RTSeverity.rtsImportant)
                 Return PreparedToRelease
             End If
 
@@ -1140,7 +1140,7 @@ Partial Public MustInherit Class CRTDtmInterface
                (FdtState <> RTDtmFdtState.dfsOnline) AndAlso _
                (FdtState <> RTDtmFdtState.dfsGoingOnline) AndAlso _
                (FdtState <> RTDtmFdtState.dfsCommunicationSet) Then
-                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.Warning)
+                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.rtsImportant)
                 Return PreparedToReleaseCommunication
             End If
 
@@ -1182,7 +1182,7 @@ Partial Public MustInherit Class CRTDtmInterface
                (FdtState <> RTDtmFdtState.dfsOnline) AndAlso _
                (FdtState <> RTDtmFdtState.dfsGoingOnline) AndAlso _
                (FdtState <> RTDtmFdtState.dfsCommunicationSet) Then
-                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.Warning)
+                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.rtsImportant)
                 Return bData
             End If
 
@@ -1206,7 +1206,7 @@ Partial Public MustInherit Class CRTDtmInterface
         Try
             ' Only valid from CommunicationSet, that is, not online.
             If FdtState <> RTDtmFdtState.dfsCommunicationSet Then
-                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.Warning)
+                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.rtsImportant)
                 Return bReleased
             End If
 
@@ -1247,7 +1247,7 @@ Partial Public MustInherit Class CRTDtmInterface
         Dim bCommunicationIsSet As Boolean = False
         Try
             If FdtState <> RTDtmFdtState.dfsConfigured Then
-                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.Warning)
+                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.rtsImportant)
                 Return bCommunicationIsSet
             End If
 
@@ -1289,7 +1289,7 @@ Partial Public MustInherit Class CRTDtmInterface
                 Case RTDtmFdtState.dfsRunning, RTDtmFdtState.dfsConfigured, RTDtmFdtState.dfsCommunicationSet, RTDtmFdtState.dfsNewEnabled
                     ' transition is possible
                 Case Else
-                    Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.Warning)
+                    Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.rtsImportant)
                     Return bLanguage
             End Select
 
@@ -1410,7 +1410,7 @@ Partial Public MustInherit Class CRTDtmInterface
         Try
             If (FdtState <> RTDtmFdtState.dfsNewCreated) AndAlso _
                (FdtState <> RTDtmFdtState.dfsExistingCreated) Then
-                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.Warning)
+                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.rtsImportant)
                 Return bEnvironment
             End If
 
@@ -1420,7 +1420,7 @@ Partial Public MustInherit Class CRTDtmInterface
                Not (TypeOf (container) Is IDtmEvents) OrElse _
                Not (TypeOf (container) Is IDtmEvents2) OrElse _
                (frameInfo = "") Then
-                Tracer.ReportMessage(INVALID_ARGUMENTS_IN_FDT_CALL, ITracer.RTSeverity.Critical)
+                Tracer.ReportMessage(INVALID_ARGUMENTS_IN_FDT_CALL, ITracer.RTSeverity.rtsError)
                 Return bEnvironment
             End If
 
@@ -1453,7 +1453,7 @@ Partial Public MustInherit Class CRTDtmInterface
                (FdtState = RTDtmFdtState.dfsExistingCreated) OrElse _
                (FdtState = RTDtmFdtState.dfsDestroyed) OrElse _
                (FdtState = RTDtmFdtState.dfsZombie) Then
-                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.Warning)
+                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.rtsImportant)
                 Return Config
             End If
 
@@ -1489,7 +1489,7 @@ Partial Public MustInherit Class CRTDtmInterface
                (FdtState = RTDtmFdtState.dfsDestroyed) OrElse _
                (FdtState = RTDtmFdtState.dfsZombie) OrElse _
                (FdtState = RTDtmFdtState.dfsNewEnabled) Then
-                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.Warning)
+                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.rtsImportant)
                 Return sActiveXGuid
             End If
 
@@ -1533,7 +1533,7 @@ Partial Public MustInherit Class CRTDtmInterface
                (FdtState = RTDtmFdtState.dfsDestroyed) OrElse _
                (FdtState = RTDtmFdtState.dfsZombie) OrElse _
                (FdtState = RTDtmFdtState.dfsNewEnabled) Then
-                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.Warning)
+                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.rtsImportant)
                 Return sActiveXProgId
             End If
 
@@ -1578,7 +1578,7 @@ Partial Public MustInherit Class CRTDtmInterface
                (FdtState = RTDtmFdtState.dfsNewEnabled) OrElse _
                (FdtState = RTDtmFdtState.dfsDestroyed) OrElse _
                (FdtState = RTDtmFdtState.dfsZombie) Then
-                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.Warning)
+                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.rtsImportant)
                 Return channelCollection
             End If
 
@@ -1634,7 +1634,7 @@ Partial Public MustInherit Class CRTDtmInterface
                (FdtState <> RTDtmFdtState.dfsOnline) AndAlso _
                (FdtState <> RTDtmFdtState.dfsGoingOnline) AndAlso _
                (FdtState <> RTDtmFdtState.dfsCommunicationSet) Then
-                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.Warning)
+                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.rtsImportant)
                 Return Documentation
             End If
 
@@ -1695,7 +1695,7 @@ Partial Public MustInherit Class CRTDtmInterface
                (FdtState <> RTDtmFdtState.dfsOnline) AndAlso _
                (FdtState <> RTDtmFdtState.dfsGoingOnline) AndAlso _
                (FdtState <> RTDtmFdtState.dfsCommunicationSet) Then
-                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.Warning)
+                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.rtsImportant)
                 Return bResult
             End If
 
@@ -1731,7 +1731,7 @@ Partial Public MustInherit Class CRTDtmInterface
                (FdtState <> RTDtmFdtState.dfsOnline) AndAlso _
                (FdtState <> RTDtmFdtState.dfsGoingOnline) AndAlso _
                (FdtState <> RTDtmFdtState.dfsCommunicationSet) Then
-                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.Warning)
+                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.rtsImportant)
                 Return bInit
             End If
 
@@ -1770,7 +1770,7 @@ Partial Public MustInherit Class CRTDtmInterface
                (FdtState <> RTDtmFdtState.dfsOnline) AndAlso _
                (FdtState <> RTDtmFdtState.dfsGoingOnline) AndAlso _
                (FdtState <> RTDtmFdtState.dfsCommunicationSet) Then
-                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.Warning)
+                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.rtsImportant)
                 Return bRelease
             End If
 
@@ -1805,7 +1805,7 @@ Partial Public MustInherit Class CRTDtmInterface
                (FdtState <> RTDtmFdtState.dfsOnline) AndAlso _
                (FdtState <> RTDtmFdtState.dfsGoingOnline) AndAlso _
                (FdtState <> RTDtmFdtState.dfsCommunicationSet) Then
-                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.Warning)
+                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.rtsImportant)
                 Return bVerify
             End If
 
@@ -1837,7 +1837,7 @@ Partial Public MustInherit Class CRTDtmInterface
             ' Requires a state in which communication requests are permitted, which
             ' FdtCommRequestPermitted decides.
             If Not FdtCommRequestPermitted() Then
-                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.Warning)
+                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.rtsImportant)
                 Return bComp
             End If
 
@@ -1873,7 +1873,7 @@ Partial Public MustInherit Class CRTDtmInterface
         Dim bDeviceData As String = String.Empty
         Try
             If Not FdtCommRequestPermitted() Then
-                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.Warning)
+                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.rtsImportant)
                 Return bDeviceData
             End If
 
@@ -1905,7 +1905,7 @@ Partial Public MustInherit Class CRTDtmInterface
                (FdtState = RTDtmFdtState.dfsExistingCreated) OrElse _
                (FdtState = RTDtmFdtState.dfsDestroyed) OrElse _
                (FdtState = RTDtmFdtState.dfsZombie) Then
-                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.Warning)
+                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.rtsImportant)
                 Return bInfo
             End If
 
@@ -1933,7 +1933,7 @@ Partial Public MustInherit Class CRTDtmInterface
                (FdtState = RTDtmFdtState.dfsExistingCreated) OrElse _
                (FdtState = RTDtmFdtState.dfsDestroyed) OrElse _
                (FdtState = RTDtmFdtState.dfsZombie) Then
-                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.Warning)
+                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.rtsImportant)
                 Return bData
             End If
 
@@ -2005,7 +2005,7 @@ Partial Public MustInherit Class CRTDtmInterface
             If (FdtState <> RTDtmFdtState.dfsOnline) AndAlso _
                (FdtState <> RTDtmFdtState.dfsGoingOnline) AndAlso _
                (FdtState <> RTDtmFdtState.dfsCommunicationSet) Then
-                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.Warning)
+                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.rtsImportant)
                 Return cancel
             End If
 
@@ -2033,7 +2033,7 @@ Partial Public MustInherit Class CRTDtmInterface
         m_InQueue.LockQueue()
         Try
             If Not FdtCommRequestPermitted() Then
-                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.Warning)
+                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.rtsImportant)
                 Return bRequest
             End If
 
@@ -2072,7 +2072,7 @@ Partial Public MustInherit Class CRTDtmInterface
         m_InQueue.LockQueue()
         Try
             If Not FdtCommRequestPermitted() Then
-                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.Warning)
+                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.rtsImportant)
                 Return bRequest
             End If
 
@@ -2116,7 +2116,7 @@ Partial Public MustInherit Class CRTDtmInterface
                (FdtState <> RTDtmFdtState.dfsOnline) AndAlso _
                (FdtState <> RTDtmFdtState.dfsGoingOnline) AndAlso _
                (FdtState <> RTDtmFdtState.dfsCommunicationSet) Then
-                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.Warning)
+                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.rtsImportant)
                 Return Parameters
             End If
 
@@ -2169,7 +2169,7 @@ Partial Public MustInherit Class CRTDtmInterface
                (FdtState <> RTDtmFdtState.dfsOnline) AndAlso _
                (FdtState <> RTDtmFdtState.dfsGoingOnline) AndAlso _
                (FdtState <> RTDtmFdtState.dfsCommunicationSet) Then
-                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.Warning)
+                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.rtsImportant)
                 Return paramChanged
             End If
 
@@ -2244,7 +2244,7 @@ Partial Public MustInherit Class CRTDtmInterface
                (FdtState <> RTDtmFdtState.dfsOnline) AndAlso _
                (FdtState <> RTDtmFdtState.dfsGoingOnline) AndAlso _
                (FdtState <> RTDtmFdtState.dfsCommunicationSet) Then
-                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.Warning)
+                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.rtsImportant)
                 Return itemList
             End If
 
@@ -2274,7 +2274,7 @@ Partial Public MustInherit Class CRTDtmInterface
                (FdtState <> RTDtmFdtState.dfsOnline) AndAlso _
                (FdtState <> RTDtmFdtState.dfsGoingOnline) AndAlso _
                (FdtState <> RTDtmFdtState.dfsCommunicationSet) Then
-                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.Warning)
+                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.rtsImportant)
                 Return itemList
             End If
 
@@ -2315,7 +2315,7 @@ Partial Public MustInherit Class CRTDtmInterface
                (FdtState <> RTDtmFdtState.dfsOnline) AndAlso _
                (FdtState <> RTDtmFdtState.dfsGoingOnline) AndAlso _
                (FdtState <> RTDtmFdtState.dfsCommunicationSet) Then
-                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.Warning)
+                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.rtsImportant)
                 Return resultItemList
             End If
 
@@ -2377,7 +2377,7 @@ Partial Public MustInherit Class CRTDtmInterface
                (FdtState <> RTDtmFdtState.dfsOnline) AndAlso _
                (FdtState <> RTDtmFdtState.dfsGoingOnline) AndAlso _
                (FdtState <> RTDtmFdtState.dfsCommunicationSet) Then
-                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.Warning)
+                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.rtsImportant)
                 Exit Sub
             End If
 
@@ -2403,7 +2403,7 @@ Partial Public MustInherit Class CRTDtmInterface
         m_InQueue.LockQueue()
         Try
             If Not FdtCommRequestPermitted() Then
-                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.Warning)
+                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.rtsImportant)
                 Exit Sub
             End If
 
@@ -2441,7 +2441,7 @@ Partial Public MustInherit Class CRTDtmInterface
         m_InQueue.LockQueue()
         Try
             If Not FdtCommRequestPermitted() Then
-                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.Warning)
+                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.rtsImportant)
                 Exit Sub
             End If
 
@@ -2492,7 +2492,7 @@ Partial Public MustInherit Class CRTDtmInterface
                (FdtState <> RTDtmFdtState.dfsOnline) AndAlso _
                (FdtState <> RTDtmFdtState.dfsGoingOnline) AndAlso _
                (FdtState <> RTDtmFdtState.dfsCommunicationSet) Then
-                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.Warning)
+                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.rtsImportant)
                 Return cancelled
             End If
 
@@ -2522,7 +2522,7 @@ Partial Public MustInherit Class CRTDtmInterface
                (FdtState <> RTDtmFdtState.dfsOnline) AndAlso _
                (FdtState <> RTDtmFdtState.dfsGoingOnline) AndAlso _
                (FdtState <> RTDtmFdtState.dfsCommunicationSet) Then
-                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.Warning)
+                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.rtsImportant)
                 Exit Sub
             End If
 
@@ -2547,7 +2547,7 @@ Partial Public MustInherit Class CRTDtmInterface
                (FdtState <> RTDtmFdtState.dfsOnline) AndAlso _
                (FdtState <> RTDtmFdtState.dfsGoingOnline) AndAlso _
                (FdtState <> RTDtmFdtState.dfsCommunicationSet) Then
-                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.Warning)
+                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.rtsImportant)
                 Exit Sub
             End If
 
@@ -2569,7 +2569,7 @@ Partial Public MustInherit Class CRTDtmInterface
                (FdtState <> RTDtmFdtState.dfsOnline) AndAlso _
                (FdtState <> RTDtmFdtState.dfsGoingOnline) AndAlso _
                (FdtState <> RTDtmFdtState.dfsCommunicationSet) Then
-                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.Warning)
+                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.rtsImportant)
                 Exit Sub
             End If
 
@@ -2591,7 +2591,7 @@ Partial Public MustInherit Class CRTDtmInterface
                (FdtState <> RTDtmFdtState.dfsOnline) AndAlso _
                (FdtState <> RTDtmFdtState.dfsGoingOnline) AndAlso _
                (FdtState <> RTDtmFdtState.dfsCommunicationSet) Then
-                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.Warning)
+                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.rtsImportant)
                 Exit Sub
             End If
 
@@ -2622,7 +2622,7 @@ Partial Public MustInherit Class CRTDtmInterface
                (FdtState <> RTDtmFdtState.dfsOnline) AndAlso _
                (FdtState <> RTDtmFdtState.dfsGoingOnline) AndAlso _
                (FdtState <> RTDtmFdtState.dfsCommunicationSet) Then
-                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.Warning)
+                Tracer.ReportMessage(INVALID_IN_FDT_CALL, ITracer.RTSeverity.rtsImportant)
                 Exit Sub
             End If
 

@@ -17,6 +17,9 @@ Public Class CRTRegisterServices
         Hart
         Profibus
         Foundation
+        ' The names that the DTMs' registration uses.
+        KCommProHart = Hart
+        COP_HART = Hart
     End Enum
 
     Public Const DTM_CATEGORY As String = "{036D1490-387B-11D4-86E1-00E0987270B9}"

@@ -51,7 +51,7 @@ namespace VALMERIA.HART.FDT12
         public static void RegisterFunction(Type t)
         {
             // Runs during COM registration and registers this control for the HART protocol.
-            CRTRegisterServices.Register(t, CRTRegisterServices.RTCommProtocolId.Hart);
+            CRTRegisterServices.Register(t, CRTRegisterServices.RTCommProtocolId.COP_HART);
         }
 
         [ComUnregisterFunction]

@@ -2,9 +2,11 @@ Option Strict Off
 Option Explicit On
 
 Imports MIDETRA.DTM.PrivateFunctions
+Imports JALDETO.UIXControls
 Imports JALDETO.Methods
 Imports System.Windows.Forms
 Imports System.Diagnostics
+Imports MIDETRA.DTM.Images
 
 Namespace Methods
 ''' <summary>

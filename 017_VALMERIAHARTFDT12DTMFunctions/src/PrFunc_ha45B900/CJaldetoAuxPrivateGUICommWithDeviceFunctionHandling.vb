@@ -1,3 +1,4 @@
+Imports JALDETO.DTM.PrFunc
 Imports JALDETO.GUI
 Imports System.Windows.Forms
 

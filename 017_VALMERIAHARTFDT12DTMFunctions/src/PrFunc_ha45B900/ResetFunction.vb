@@ -3,6 +3,7 @@ Option Explicit On
 Option Infer Off
 
 Imports MIDETRA.DTM.PrivateFunctions
+Imports JALDETO.VALMERIA.HART.FDT12.DTMFunctions
 Imports JALDETO.GUI
 
 Namespace PrFunc_ha45B900

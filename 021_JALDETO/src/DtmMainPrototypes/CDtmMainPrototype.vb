@@ -479,7 +479,7 @@ Namespace DtmMainPrototypes
                             m_pMaintenanceWnd = New CMaintenanceWnd
                             m_pMaintenanceWnd.Init("Vendor = " & RTContext.DtmDeviceInfo.DeviceVendor & ",  Device Name = " & RTContext.DtmDeviceInfo.DeviceName, RTContext.XmlHelpers.AppPath)
                             m_pMaintenanceWnd.Show()
-                            RTContext.Tracer.ReportMessage("Maintenance window opened", ITracer.RTSeverity.Information)
+                            RTContext.Tracer.ReportMessage("Maintenance window opened", ITracer.RTSeverity.Info)
                         End If
                     Case Else
                         If m_pMaintenanceWnd Is Nothing Then
@@ -487,7 +487,7 @@ Namespace DtmMainPrototypes
                             m_pMaintenanceWnd.ExternalCloseRequest()
                             m_pMaintenanceWnd = Nothing
                             SetDbValue(m_MaintWdwId, 0)
-                            RTContext.Tracer.ReportMessage("Maintenance window closed", ITracer.RTSeverity.Information)
+                            RTContext.Tracer.ReportMessage("Maintenance window closed", ITracer.RTSeverity.Info)
                         End If
                 End Select
             End If

@@ -185,7 +185,7 @@ Public Class CProfibusDtmDataModel
                 ' only traced.
                 If Not lBMCPSlave.AddModuleType(lPBModuleCode.ID, lPBModuleCode.HexCode, lPBModuleCode.TypeD) Then
                     RTContext.Tracer.ReportMessage(String.Format("Cannot add BMCP data code of entry {0}", lPBModuleCode.ID), _
-                                                      ITracer.RTSeverity.Critical, False)
+                                                      ITracer.RTSeverity.tscError, False)
                 End If
             Next
 
@@ -195,7 +195,7 @@ Public Class CProfibusDtmDataModel
                 ' assume it holds aBMCPString.
                 If Not lBMCPSlave.SetBMCP(aBMCPString) Then
                     RTContext.Tracer.ReportMessage(String.Format("Cannot initialize BMCP object from invalid string '{0}'", aBMCPString), _
-                                                      ITracer.RTSeverity.Critical, False)
+                                                      ITracer.RTSeverity.tscError, False)
                 End If
             Else
                 ' Initialize BMCP with cfg data defaults while reading file
@@ -204,7 +204,7 @@ Public Class CProfibusDtmDataModel
                 For Each lID As String In lMandatoryDefaultIDs
                     If lChannelModule.BMCPDefaults.Item(lID) Is Nothing Then
                         RTContext.Tracer.ReportMessage(String.Format("Mandatory BMCP default code entry {0} not defined", lID), _
-                                                          ITracer.RTSeverity.Critical, False)
+                                                          ITracer.RTSeverity.tscError, False)
                     End If
                 Next
 
@@ -282,7 +282,7 @@ Public Class CProfibusDtmDataModel
 
                         Case Else
                             RTContext.Tracer.ReportMessage(String.Format("Unknown BMCP default code {0}", lPBBMCPDefault.ID), _
-                                                              ITracer.RTSeverity.Critical, False)
+                                                              ITracer.RTSeverity.tscError, False)
                     End Select
                 Next
 
@@ -299,20 +299,20 @@ Public Class CProfibusDtmDataModel
                                 lModuleSlotNumber += 1
                             Else
                                 RTContext.Tracer.ReportMessage(String.Format("Cannot add BMCP cfg data default of entry {0}", lPBModuleDefault.ID), _
-                                                               ITracer.RTSeverity.Critical, False)
+                                                               ITracer.RTSeverity.tscError, False)
                             End If
                         Else
                             RTContext.Tracer.ReportMessage(String.Format("Unknown module type Id {0}", lPBModuleDefault.ModuleTypeID), _
-                                                           ITracer.RTSeverity.Critical, False)
+                                                           ITracer.RTSeverity.tscError, False)
                         End If
                     Next
                 Else
-                    RTContext.Tracer.ReportMessage("No cfg data defaults defined", ITracer.RTSeverity.Warning, False)
+                    RTContext.Tracer.ReportMessage("No cfg data defaults defined", ITracer.RTSeverity.tscMinorError, False)
                 End If
             End If
         Else
 
-            RTContext.Tracer.ReportMessage("No valid channel database found", ITracer.RTSeverity.Warning, False)
+            RTContext.Tracer.ReportMessage("No valid channel database found", ITracer.RTSeverity.tscMinorError, False)
         End If
 
         ' An object is always returned, even without a channel database. In that case it has no
@@ -362,7 +362,7 @@ Public Class CProfibusDtmDataModel
             If lDataType = CRTChannelElement.eDataType.eDTUNSPECIFIED Then
                 Me.RTContext.Tracer.ReportMessage(String.Format("Not supported datatype {0} in channel {1}", _
                                                               lProfibusDataAttr.DeviceType.ToString(), lChannelName), _
-                                                 ITracer.RTSeverity.Warning, False)
+                                                 ITracer.RTSeverity.tscMinorError, False)
                 Return False
             End If
 
@@ -381,7 +381,7 @@ Public Class CProfibusDtmDataModel
             If lHardBitLen < 0 AndAlso lBitLen < 0 Then
                 Me.RTContext.Tracer.ReportMessage(String.Format("BitLength of variable data type {0} not configured in channel {1}", _
                                                               lProfibusDataAttr.DeviceType.ToString(), lChannelName), _
-                                                 ITracer.RTSeverity.Warning, False)
+                                                 ITracer.RTSeverity.tscMinorError, False)
                 Return False
             End If
 
@@ -393,7 +393,7 @@ Public Class CProfibusDtmDataModel
             ElseIf lHardBitLen >= 0 AndAlso lHardBitLen <> lBitLen Then
                 Me.RTContext.Tracer.ReportMessage(String.Format("Configured BitLength of channel {0} doesn't match data type length", _
                                                                 lChannelName), _
-                                                  ITracer.RTSeverity.Warning, False)
+                                                  ITracer.RTSeverity.tscMinorError, False)
                 Return False
             End If
 
@@ -402,7 +402,7 @@ Public Class CProfibusDtmDataModel
             If Me.Channels.ContainsKey(lChannelName) Then
                 Me.RTContext.Tracer.ReportMessage(String.Format("Channel '{0}' already registered. Check unambiguousness of channel definitions.", _
                                                                 lChannelName), _
-                                                  ITracer.RTSeverity.Warning, False)
+                                                  ITracer.RTSeverity.tscMinorError, False)
                 Return False
             End If
 
@@ -472,13 +472,13 @@ Public Class CProfibusDtmDataModel
                 Next
 
                 Dim lChannelNames() As String = CType(lCreatedChannels.ToArray(GetType(String)), String())
-                Me.RTContext.Tracer.ReportMessage(String.Format("Created data model channels: {0}", String.Join(",", lChannelNames)), ITracer.RTSeverity.Information, False)
+                Me.RTContext.Tracer.ReportMessage(String.Format("Created data model channels: {0}", String.Join(",", lChannelNames)), ITracer.RTSeverity.tscNone, False)
             End If
         Else
             ' The address is reset so that a reconfiguration without a BMCP parameter does not
             ' keep using a stale address.
             m_BMCPParamAddress = "" ' Initialize in case of reading config file
-            Me.RTContext.Tracer.ReportMessage("BMCP parameter not found. Could not create channel objects.", ITracer.RTSeverity.Warning, False)
+            Me.RTContext.Tracer.ReportMessage("BMCP parameter not found. Could not create channel objects.", ITracer.RTSeverity.tscMinorError, False)
         End If
 
     End Sub
@@ -518,7 +518,7 @@ Public Class CProfibusDtmDataModel
                         If String.Compare(lActualModuleTypeID, lModuleTypeID, True) <> 0 Then
                             If Me.RTContext.DtmInterface.FdtState <> CRTDtmInterface.RTDtmFdtState.dfsConfigured Then
                                 Me.RTContext.Tracer.ReportMessage("BMCP may be changed in configured-state only.", _
-                                                           ITracer.RTSeverity.Warning, False)
+                                                           ITracer.RTSeverity.tscMinorError, False)
                                 ' Leaving here drops every slot change already made to lBMCPSlave
                                 ' in this loop. The BMCP parameter is written only at the end, so
                                 ' nothing partial is stored.
@@ -532,7 +532,7 @@ Public Class CProfibusDtmDataModel
                                 lDtmChannel.ChannelParameter.FDTChannelElement.ProtectedByChannelAssignment Then
                                     Me.RTContext.Tracer.ReportMessage(String.Format("Cannot change module type of slot {0} because associated channel '{1}' is protected.", _
                                                                                     lModuleSlot.ToString(), lModelChannel.Name), _
-                                                                      ITracer.RTSeverity.Warning, False)
+                                                                      ITracer.RTSeverity.tscMinorError, False)
                                     ' Clearing the id skips only this slot. The remaining slots
                                     ' are still compared and may still produce a new BMCP.
                                     lModuleTypeID = ""
@@ -547,18 +547,18 @@ Public Class CProfibusDtmDataModel
                                     lNewBMCP = True 'ModuleTypeID correctly set
                                 Else
                                     Me.RTContext.Tracer.ReportMessage(String.Format("Cannot set module type id '{0}' to the BMCP.", lModuleTypeID), _
-                                                                      ITracer.RTSeverity.Warning, False)
+                                                                      ITracer.RTSeverity.tscMinorError, False)
                                 End If
                             End If
                         End If
                     Else
                         Me.RTContext.Tracer.ReportMessage(String.Format("Unknown module type description '{0}'.", lModuleTypeDescr), _
-                                                          ITracer.RTSeverity.Warning, False)
+                                                          ITracer.RTSeverity.tscMinorError, False)
                     End If
 
                 ElseIf lActualModuleTypeID.Length = 0 Then ' BMCP module is empty and parameter doesn't exists
                     Me.RTContext.Tracer.ReportMessage(String.Format("Module slot No. {0} is not defined in BMCP.", lModuleSlot.ToString), _
-                                                      ITracer.RTSeverity.Warning, False)
+                                                      ITracer.RTSeverity.tscMinorError, False)
                 End If
             Next
 
@@ -570,7 +570,7 @@ Public Class CProfibusDtmDataModel
                 ' would treat it as a BMCP change and run UpdateParametersfromBMCP on the value
                 ' just produced.
                 Me.RefreshDynamicDependencyBuffer(lBMCPParam)
-                Me.RTContext.Tracer.ReportMessage(String.Format("New BMCP '{0}' created.", lBMCPParam.Value), ITracer.RTSeverity.Information, False)
+                Me.RTContext.Tracer.ReportMessage(String.Format("New BMCP '{0}' created.", lBMCPParam.Value), ITracer.RTSeverity.tscNone, False)
             End If
         End If
     End Sub
@@ -618,12 +618,12 @@ Public Class CProfibusDtmDataModel
                             Me.RefreshDynamicDependencyBuffer(lPBModuleParam)
                         Else
                             Me.RTContext.Tracer.ReportMessage(String.Format("BMCP configuration error: No Module Type Id {0} not defined in DPVO database.", lBMCPModuleTypeId), _
-                                                          ITracer.RTSeverity.Warning, False)
+                                                          ITracer.RTSeverity.tscMinorError, False)
                         End If
                     End If
                 Else
                     Me.RTContext.Tracer.ReportMessage(String.Format("BMCP configuration error: No defaults for module {0} in DPVO database found.", lModuleSlot.ToString), _
-                                                          ITracer.RTSeverity.Warning, False)
+                                                          ITracer.RTSeverity.tscMinorError, False)
                 End If
             End While
         End If
@@ -644,11 +644,11 @@ Public Class CProfibusDtmDataModel
         If aNewValue <> aRTBmcpPar.Value.ToString() Then
 
             If Not LANTAVIA.DTM.Comm_PB.BMCP.CSlaveBMCP.IsValidBMCP(aNewValue) Then
-                Me.RTContext.Tracer.ReportMessage("Empty or invalid BMCP rejected.", ITracer.RTSeverity.Critical, False)
+                Me.RTContext.Tracer.ReportMessage("Empty or invalid BMCP rejected.", ITracer.RTSeverity.tscError, False)
                 lResult = False
             ElseIf Me.RTContext.DtmInterface.FdtState <> CRTDtmInterface.RTDtmFdtState.dfsConfigured Then
                 Me.RTContext.Tracer.ReportMessage("BMCP may be changed in configured-state only.", _
-                                                  ITracer.RTSeverity.Warning, False)
+                                                  ITracer.RTSeverity.tscMinorError, False)
                 lResult = False
             Else
 
@@ -670,9 +670,9 @@ Public Class CProfibusDtmDataModel
                 If lResult Then
                     aRTBmcpPar.Value = aNewValue
                     Me.RefreshDynamicDependencyBuffer(aRTBmcpPar)
-                    Me.RTContext.Tracer.ReportMessage(String.Format("BMCP updated from frame. New value='{0}'", aNewValue), ITracer.RTSeverity.Information, False)
+                    Me.RTContext.Tracer.ReportMessage(String.Format("BMCP updated from frame. New value='{0}'", aNewValue), ITracer.RTSeverity.tscNone, False)
                 Else
-                    Me.RTContext.Tracer.ReportMessage("Changing BMCP modules via SetParameters is not legal.", ITracer.RTSeverity.Critical, False)
+                    Me.RTContext.Tracer.ReportMessage("Changing BMCP modules via SetParameters is not legal.", ITracer.RTSeverity.tscError, False)
                 End If
             End If
         End If
@@ -726,7 +726,7 @@ Public Class CProfibusDtmDataModel
                             Dim lDTMChannel As CDtmChannel = DirectCast(Me.Channels(lModelChannel.ChannelName), CDtmChannel)
                             If lDTMChannel IsNot Nothing Then
                                 lDTMChannel.Active = True
-                                Me.RTContext.Tracer.ReportMessage(String.Format("Activate channel {0}.", lModelChannel.ToString), ITracer.RTSeverity.Information, False)
+                                Me.RTContext.Tracer.ReportMessage(String.Format("Activate channel {0}.", lModelChannel.ToString), ITracer.RTSeverity.tscNone, False)
 
                                 'Set the process image positions
                                 With CType(lDTMChannel.ChannelParameter, CProfibusChannelParameter).FDTChannelElement
@@ -749,7 +749,7 @@ Public Class CProfibusDtmDataModel
                     Next
                 Else
                     Me.RTContext.Tracer.ReportMessage(String.Format("BMCP configuration error: No defaults for module {0} in DPVO database found.", lModuleSlot.ToString), _
-                                                 ITracer.RTSeverity.Warning, False)
+                                                 ITracer.RTSeverity.tscMinorError, False)
                 End If
             End While
 
@@ -859,7 +859,7 @@ Public Class CProfibusDtmDataModel
                 ' But it is no error in database read process.
                 If lBMCPString <> "" Then
                     Me.RTContext.Tracer.ReportMessage(String.Format("BMCP parameter default value '{0}' is not valid. Module defaults from channel database are used.", lBMCPString), _
-                                                      ITracer.RTSeverity.Critical, False)
+                                                      ITracer.RTSeverity.tscError, False)
                 End If
 
                 'Initialize the defaults like in Step7
@@ -869,7 +869,7 @@ Public Class CProfibusDtmDataModel
                 lBMCPParam.Value = lBMCPString
             End If
 
-            Me.RTContext.Tracer.ReportMessage(String.Format("Default BMCP '{0}' used.", lBMCPString), ITracer.RTSeverity.Information, False)
+            Me.RTContext.Tracer.ReportMessage(String.Format("Default BMCP '{0}' used.", lBMCPString), ITracer.RTSeverity.tscNone, False)
         End If
 
         'Initialize the paramters from the BMCP. Must be done after all parameters are created.
