@@ -107,23 +107,44 @@ Public Class CRTDtmFunctions
 End Class
 
 ''' <summary>
+''' A document of the frame that gives one value in one attribute of one element, e.g.
+''' &lt;FDT&gt;&lt;FunctionCall functionId="..."/&gt;&lt;/FDT&gt;.
+''' </summary>
+<System.Runtime.InteropServices.ComVisible(False)> _
+Public MustInherit Class CRTAttributeDocument
+
+    Private ReadOnly m_strElement As String
+    Private ReadOnly m_strAttribute As String
+    Protected m_strValue As String = ""
+
+    Protected Sub New(ByVal aElement As String, ByVal aAttribute As String)
+        m_strElement = aElement
+        m_strAttribute = aAttribute
+    End Sub
+
+    Public Function ReadXML(ByVal aXml As String, ByVal aRTContext As CRTContext) As Boolean
+        Return aRTContext.XmlHelpers.ReadElement(aXml, "//" & m_strElement, True, aRTContext, [GetType](), _
+                                                 Sub(node As XmlNode) m_strValue = aRTContext.XmlHelpers.ReadAttribute(m_strAttribute, node, Nothing, True))
+    End Function
+
+End Class
+
+''' <summary>
 ''' A function call of the frame: &lt;FDT&gt;&lt;FunctionCall functionId="..."/&gt;&lt;/FDT&gt;.
 ''' </summary>
 <System.Runtime.InteropServices.ComVisible(False)> _
 Public Class CRTFunctionCall
+    Inherits CRTAttributeDocument
 
-    Private m_strFunctionId As String = ""
+    Public Sub New()
+        MyBase.New("FunctionCall", "functionId")
+    End Sub
 
     Public ReadOnly Property FunctionId() As String
         Get
-            Return m_strFunctionId
+            Return m_strValue
         End Get
     End Property
-
-    Public Function ReadXML(ByVal aXml As String, ByVal aRTContext As CRTContext) As Boolean
-        Return aRTContext.XmlHelpers.ReadElement(aXml, "//FunctionCall", True, aRTContext, GetType(CRTFunctionCall), _
-                                                 Sub(node As XmlNode) m_strFunctionId = aRTContext.XmlHelpers.ReadAttribute("functionId", node, Nothing, True))
-    End Function
 
 End Class
 

@@ -392,22 +392,20 @@ End Class
 ''' </summary>
 <System.Runtime.InteropServices.ComVisible(False)> _
 Public Class CRTSystemGuiLabel
-
-    Private m_strSystemGuiLabel As String = ""
-
-    Public ReadOnly Property SystemGuiLabel() As String
-        Get
-            Return m_strSystemGuiLabel
-        End Get
-    End Property
+    Inherits CRTAttributeDocument
 
     ''' <summary>
     ''' Reads &lt;FDT&gt;&lt;SystemGuiLabel label="..."/&gt;&lt;/FDT&gt;.
     ''' </summary>
-    Public Function ReadXML(ByVal aXml As String, ByVal aRTContext As CRTContext) As Boolean
-        Return aRTContext.XmlHelpers.ReadElement(aXml, "//SystemGuiLabel", True, aRTContext, GetType(CRTSystemGuiLabel), _
-                                                 Sub(node As XmlNode) m_strSystemGuiLabel = aRTContext.XmlHelpers.ReadAttribute("label", node, Nothing, True))
-    End Function
+    Public Sub New()
+        MyBase.New("SystemGuiLabel", "label")
+    End Sub
+
+    Public ReadOnly Property SystemGuiLabel() As String
+        Get
+            Return m_strValue
+        End Get
+    End Property
 
 End Class
 
