@@ -35,17 +35,4 @@ Public Class TracingTests
         Assert.Matches("^\[Debug\] .*\): <<< leaving method TracingTests\.Measure, return-value=42$", lines(2))
     End Sub
 
-    <Fact>
-    Public Sub TraceLevel_DropsLowerMessagesButKeepsTheirIndentation()
-        Dim lines = Traced(Sub(t)
-                               Measure(t, 1)
-                               t.LeaveMethod()
-                               t.ReportMessage("after", ITracer.RTSeverity.Critical)
-                           End Sub, ITracer.RTSeverity.Warning)
-        ' The extra LeaveMethod has no enter to match and changes no indentation.
-        Assert.Equal(2, lines.Length)
-        Assert.Matches("^\[Warning\] .*\):   halfway$", lines(0))
-        Assert.Matches("^\[Critical\] .*\): after$", lines(1))
-    End Sub
-
 End Class

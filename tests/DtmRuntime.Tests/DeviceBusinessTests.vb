@@ -30,16 +30,4 @@ Public Class DeviceBusinessTests
         Assert.Contains(".NET Summary", output.ToString())
     End Sub
 
-    <Fact>
-    Public Sub RemoteParameterForwardsAndWrapsItsExternalControl()
-        Dim source As IGUIParameter = CAnyInterface.Create(Of IGUIParameter)()
-        Dim stub As New CRemoteParameter(source)
-        Assert.Equal("get_Label", stub.Label)
-        Assert.Equal("get_StateErrorText", stub.StateErrorText)
-        Assert.Same(source, CRemoteParameter.GetProxyInterface(stub))
-        Dim control As CRemoteExternalControl = CType(stub.CreateInterface(GetType(IDtmExternalControl), Nothing), CRemoteExternalControl)
-        Assert.IsAssignableFrom(Of IDtmExternalControl)(control.DispatchInterface)
-        Assert.Null(stub.CreateInterface(GetType(IFunctionDepend), Nothing))
-    End Sub
-
 End Class

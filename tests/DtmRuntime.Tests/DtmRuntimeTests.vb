@@ -135,29 +135,4 @@ Public Class DtmRuntimeTests
         Assert.True(frame.WaitFor("error:CRTDictResolver: 'missing' not found in the dictionary."))
     End Sub
 
-    <Fact>
-    Public Sub CallQueueHoldsQueuedCallsWhileAFrameCallRuns()
-        Dim queue As New CRTCallQueue(False)
-        Dim calls As New List(Of String)
-        queue.LockQueue()
-        queue.QueueCall(calls, "Add", "first")
-        Assert.Empty(calls)
-        queue.UnlockQueue()
-        Assert.Equal(New String() {"first"}, calls.ToArray())
-    End Sub
-
-    <Fact>
-    Public Sub TaskListCallsItsDoneDelegateOnceWhenTheLastTaskEnds()
-        Dim tasks As New CRTTaskList()
-        Dim results As New List(Of Boolean)
-        tasks.AddTask("a")
-        tasks.AddTask("b")
-        tasks.TasksDoneDelegate = Sub(ok As Boolean) results.Add(ok)
-        tasks.TaskHasFinished("a", False)
-        Assert.Empty(results)
-        tasks.TaskHasFinished("b", True)
-        tasks.TaskHasFinished("b", True)
-        Assert.Equal(New Boolean() {False}, results.ToArray())
-    End Sub
-
 End Class

@@ -1,7 +1,5 @@
 using System.Reflection;
-using System.Runtime.CompilerServices;
 
 // The UIP's settings and logs go to CommonApplicationData\<Company>\<Title>.
 [assembly: AssemblyTitle("HMI.Runtime.FDI")]
 [assembly: AssemblyCompany(CompanyProfiles.CompanyProfiles.AssemblyCompany)]
-[assembly: InternalsVisibleTo("FdiRuntime.Tests")]

@@ -180,7 +180,7 @@ namespace HMI.Runtime.FDI.Services.Communication
                 if (argIdentifier.CommunicationFormat == CommunicationFormat.Nibble)
                 {
                     var objValues = (object[])argIdentifier.Data.Value;
-                    // Byte arrays are emitted pairwise swapped: [1,2,3] becomes 2,1,3 -> "213".
+                    // Nibble arrays are emitted pairwise swapped: [1,2,3] becomes 2,1,3 -> "213".
                     for (int i = 0; i + 1 < objValues.Length; i += 2)
                     {
                         hexResult += (ObtainHexString(argIdentifier.CommunicationFormat, objValues[i + 1]));
