@@ -59,6 +59,33 @@ Public Class FrameTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub MeasuredValues2ShowAndReadTheValuesOnTheScreensThread()
+        Using rig As New FrameRig("ha45d601_1_00.CDtmMain", "ha45d601")
+            ' The selectors are answered before the screen has a window.
+            Dim values2 As Control = rig.Open("GDC_MV2")
+            rig.Device.Commands(142) = FrameRig.Float(22.5F).Concat({CByte(1)}).Concat(FrameRig.Float(8)).ToArray()
+            Assert.True(FrameRig.WaitFor(Function() Texts(values2, "tbx_Value").SequenceEqual({"22.5", "8.00"})))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub UploadWhileMeasuredValuesAreReadLeavesTheFrameRunning()
+        Using rig As New FrameRig("ha45d601_1_00.CDtmMain", "ha45d601")
+            rig.Open("GDC_MV")
+            ' Clicks on Upload while the screen reads; a blocked frame thread is interrupted.
+            Dim frameThread As Threading.Thread = Threading.Thread.CurrentThread
+            Using watchdog As New Threading.Timer(Sub(state) frameThread.Interrupt(), Nothing, 20000, Threading.Timeout.Infinite)
+                For click As Integer = 1 To 40
+                    rig.Frame.Upload()
+                    Application.DoEvents()
+                    Threading.Thread.Sleep(100)
+                Next
+            End Using
+            Assert.True(rig.Frame.Events.LastIndexOf("Upload finished: True") > rig.Frame.Events.IndexOf("Upload finished: True"))
+        End Using
+    End Sub
+
     Private Shared Sub [Next](ByVal a_Wizard As Control)
         Dim bar As CJaldetoProgressBar = FrameRig.Find(Of CJaldetoProgressBar)(a_Wizard, "CJaldetoProgressBar1")
         Assert.True(FrameRig.WaitFor(Function() bar.NextButtonEnabled))

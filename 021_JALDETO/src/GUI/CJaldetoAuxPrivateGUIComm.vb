@@ -7,7 +7,8 @@ Namespace GUI
     ''' transferred under its CommunicationItem; a read sets the argument's Value. A failed item
     ''' raises CommTransactionsFinishedWithError; once no transferred item is outstanding,
     ''' CommTransactionsFinished is raised, also after failures. Unless ShowErrorDlg is cleared,
-    ''' a failed item is also shown to the user.
+    ''' a failed item is also shown to the user. The answers are handled on the thread that sends
+    ''' the requests (the screen's), also before the screen has a window.
     ''' </summary>
     <CLSCompliant(False)> _
     Public Class CJaldetoAuxPrivateGUIComm
@@ -16,9 +17,6 @@ Namespace GUI
         Public Event CommTransactionsFinished()
         Public Event CommTransactionsFinishedWithError(ByVal a_args As ICommunicationItemEventArgs)
 
-        Private Delegate Sub ItemEvent(ByVal a_args As ICommunicationItemEventArgs)
-        Private Delegate Sub ReadItemEvent(ByVal a_args As IReadItemEventArgs)
-
         Private m_Communication As ICommunication
         Private m_ShowErrorDlg As Boolean = True
         ''' <summary>
@@ -26,6 +24,11 @@ Namespace GUI
         ''' </summary>
         Private m_PendingReads As New Dictionary(Of String, List(Of IFunctionArgument))
         Private m_PendingWrites As New Dictionary(Of String, List(Of IFunctionArgument))
+        ''' <summary>
+        ''' The answers that wait for the screen's thread, and whether one is being handled there.
+        ''' </summary>
+        Private m_Answers As New Queue(Of Action)
+        Private m_HandlingAnswers As Boolean = False
 
         Public Sub New()
             MyBase.New()
@@ -120,9 +123,39 @@ Namespace GUI
                 CheckTransactionsFinished()
                 Return Nothing
             End If
+            If Not IsHandleCreated Then CreateHandle()
             m_Communication.openConnection(TValidateType.DefaultValidation)
             Return items.ToArray()
         End Function
+
+        ''' <summary>
+        ''' Hands an answer that comes on another thread to the screen's thread. The answers are
+        ''' handled there in their order, one after the other: none while another one is handled
+        ''' (e.g. while it shows a message), and the communication's thread never waits for them.
+        ''' </summary>
+        Private Sub HandOver(ByVal a_Answer As Action)
+            SyncLock m_Answers
+                m_Answers.Enqueue(a_Answer)
+            End SyncLock
+            BeginInvoke(New MethodInvoker(AddressOf HandleAnswers))
+        End Sub
+
+        Private Sub HandleAnswers()
+            If m_HandlingAnswers Then Return
+            m_HandlingAnswers = True
+            Try
+                Do
+                    Dim answer As Action
+                    SyncLock m_Answers
+                        If m_Answers.Count = 0 Then Exit Do
+                        answer = m_Answers.Dequeue()
+                    End SyncLock
+                    answer()
+                Loop
+            Finally
+                m_HandlingAnswers = False
+            End Try
+        End Sub
 
         Private Sub CheckTransactionsFinished()
             If m_PendingReads.Count = 0 AndAlso m_PendingWrites.Count = 0 Then
@@ -132,7 +165,7 @@ Namespace GUI
 
         Protected Overridable Sub ICommunication_ReadAsyncEvent(ByVal a_args As IReadItemEventArgs)
             If InvokeRequired Then
-                Invoke(New ReadItemEvent(AddressOf ICommunication_ReadAsyncEvent), New Object() {a_args})
+                HandOver(Sub() ICommunication_ReadAsyncEvent(a_args))
                 Return
             End If
             Dim args As List(Of IFunctionArgument) = Nothing
@@ -146,7 +179,7 @@ Namespace GUI
 
         Protected Overridable Sub ICommunication_WriteAsyncEvent(ByVal a_args As ICommunicationItemEventArgs)
             If InvokeRequired Then
-                Invoke(New ItemEvent(AddressOf ICommunication_WriteAsyncEvent), New Object() {a_args})
+                HandOver(Sub() ICommunication_WriteAsyncEvent(a_args))
                 Return
             End If
             If Not m_PendingWrites.Remove(a_args.Item) Then Return
@@ -155,7 +188,7 @@ Namespace GUI
 
         Protected Overridable Sub ICommunication_ErrorAsyncEvent(ByVal a_args As ICommunicationItemEventArgs)
             If InvokeRequired Then
-                Invoke(New ItemEvent(AddressOf ICommunication_ErrorAsyncEvent), New Object() {a_args})
+                HandOver(Sub() ICommunication_ErrorAsyncEvent(a_args))
                 Return
             End If
             If Not m_PendingReads.Remove(a_args.Item) AndAlso Not m_PendingWrites.Remove(a_args.Item) Then Return
