@@ -71,6 +71,10 @@ Public Class CDtmCommunication
 
     Private m_RTContext As CRTContext
     Private m_bError As Boolean = False
+    ''' <summary>
+    ''' The invoke ids of the function's transfers that have not finished.
+    ''' </summary>
+    Private m_Transfers As New List(Of String)
 
     Public Sub New(ByVal aRTContext As CRTContext)
         m_RTContext = aRTContext
@@ -117,18 +121,32 @@ Public Class CDtmCommunication
         Transfer(aItems, True)
     End Sub
 
+    ''' <summary>
+    ''' Aborts the function's own transfers: those that wait are not sent, and none of them
+    ''' reports its result. The DTM stays online.
+    ''' </summary>
     Public Sub abortAllAsync() Implements ICommunication.abortAllAsync
-        m_RTContext.Communicator.AbortCommunication()
+        SyncLock m_Transfers
+            m_RTContext.Communicator.CancelJobs(m_Transfers)
+            m_Transfers.Clear()
+        End SyncLock
     End Sub
 
     Private Sub Transfer(ByVal aItems As String(), ByVal abWrite As Boolean)
-        Dim done As New CRTCommunicator.DTransactionsDone(Sub(invokeId As String, ok As Boolean) Finished(aItems, abWrite, ok))
-        If Not m_RTContext.DataModel.TransferParameters(CRTContext.CreateInvokeId(), aItems, abWrite, done) Then
-            Finished(aItems, abWrite, False)
+        Dim invokeId As String = CRTContext.CreateInvokeId()
+        SyncLock m_Transfers
+            m_Transfers.Add(invokeId)
+        End SyncLock
+        Dim done As New CRTCommunicator.DTransactionsDone(Sub(id As String, ok As Boolean) Finished(id, aItems, abWrite, ok))
+        If Not m_RTContext.DataModel.TransferParameters(invokeId, aItems, abWrite, done) Then
+            Finished(invokeId, aItems, abWrite, False)
         End If
     End Sub
 
-    Private Sub Finished(ByVal aItems As String(), ByVal abWrite As Boolean, ByVal abOk As Boolean)
+    Private Sub Finished(ByVal aInvokeId As String, ByVal aItems As String(), ByVal abWrite As Boolean, ByVal abOk As Boolean)
+        SyncLock m_Transfers
+            If Not m_Transfers.Remove(aInvokeId) Then Return
+        End SyncLock
         m_bError = Not abOk
         Dim parameters As IRTParameterList = m_RTContext.DataModel.GetParameterList()
         Dim response As MIDETRA.DTM.FDT.Comm_HART.CCommHartPacket = TryCast(m_RTContext.Communicator.LastResponse, MIDETRA.DTM.FDT.Comm_HART.CCommHartPacket)

@@ -146,6 +146,18 @@ Public Class CRTCommunicator
         GoOffline(Nothing)
     End Sub
 
+    ''' <summary>
+    ''' Drops the waiting jobs with the invoke ids; they are not sent and not reported. A running
+    ''' job runs on.
+    ''' </summary>
+    Public Sub CancelJobs(ByVal aInvokeIds As ICollection(Of String))
+        SyncLock m_Jobs
+            Dim kept As CRTCommJob() = m_Jobs.Where(Function(job As CRTCommJob) Not aInvokeIds.Contains(job.InvokeId)).ToArray()
+            m_Jobs.Clear()
+            Array.ForEach(kept, AddressOf m_Jobs.Enqueue)
+        End SyncLock
+    End Sub
+
 #Region "Frame responses (called by name through the DTM's call queue)"
 
     Public Sub OnConnectResponse(ByVal InvokeId As String, ByVal Response As String)

@@ -86,6 +86,20 @@ Public Class FrameTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub SimulationEndsItsTransfersAndLeavesTheDtmOnline()
+        Using rig As New FrameRig("ha45d601_1_00.CDtmMain", "ha45d601")
+            Dim simulation As Control = rig.Open("GDC_SIM")
+            Dim value As Control = FrameRig.Find(Of Control)(simulation, "CParameterControl")
+            FrameRig.Find(Of Button)(simulation, "SimulationButton").PerformClick()
+            Assert.True(FrameRig.WaitFor(Function() rig.Device.Commands.ContainsKey(143) AndAlso value.Enabled))
+            ' The next function reads on the same connection.
+            Dim counter As Control = rig.Open("GDC_PB")
+            Assert.True(FrameRig.WaitFor(Function() Entry(counter.Controls.OfType(Of CParameterControl)().Single()).Text = "42"))
+            Assert.Equal({"Online: True"}, rig.Frame.Events.Where(Function(e) e.StartsWith("Online")))
+        End Using
+    End Sub
+
     Private Shared Sub [Next](ByVal a_Wizard As Control)
         Dim bar As CJaldetoProgressBar = FrameRig.Find(Of CJaldetoProgressBar)(a_Wizard, "CJaldetoProgressBar1")
         Assert.True(FrameRig.WaitFor(Function() bar.NextButtonEnabled))

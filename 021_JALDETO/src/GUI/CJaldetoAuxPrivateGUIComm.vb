@@ -105,7 +105,8 @@ Namespace GUI
 
         ''' <summary>
         ''' Enters the arguments as waiting and opens the connection. Returns the items to send
-        ''' (each once), or Nothing when there is nothing to send: offline, or no argument with an
+        ''' (each once; also one that waits for an earlier request, which the screen may have
+        ''' aborted), or Nothing when there is nothing to send: offline, or no argument with an
         ''' item, in which case the transactions are finished at once if none is outstanding.
         ''' </summary>
         Private Function AddPending(ByVal a_Pending As Dictionary(Of String, List(Of IFunctionArgument)), ByVal a_args() As IFunctionArgument) As String()
@@ -113,10 +114,8 @@ Namespace GUI
             Dim items As New List(Of String)
             For Each arg As IFunctionArgument In a_args
                 If arg Is Nothing OrElse String.IsNullOrEmpty(arg.CommunicationItem) Then Continue For
-                If Not a_Pending.ContainsKey(arg.CommunicationItem) Then
-                    a_Pending.Add(arg.CommunicationItem, New List(Of IFunctionArgument))
-                    items.Add(arg.CommunicationItem)
-                End If
+                If Not a_Pending.ContainsKey(arg.CommunicationItem) Then a_Pending.Add(arg.CommunicationItem, New List(Of IFunctionArgument))
+                If Not items.Contains(arg.CommunicationItem) Then items.Add(arg.CommunicationItem)
                 a_Pending(arg.CommunicationItem).Add(arg)
             Next
             If items.Count = 0 Then
