@@ -165,6 +165,20 @@ Public Class FrameTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub SimulationShowsAndSendsTheTemperatureInThePVUnit()
+        Using rig As New FrameRig("ha45d601_1_00.CDtmMain", "ha45d601")
+            CType(rig.Frame.Dtm, Jigfdt.Fdt100.IDtmParameter).SetParameters("", "<FDT><DtmParameter><Variable name=""PV_UNIT"" value=""33""/></DtmParameter></FDT>")
+            Dim simulation As Control = rig.Open("GDC_SIM")
+            Dim value As CParameterControl = FrameRig.Find(Of CParameterControl)(simulation, "CParameterControl")
+            Assert.Equal({"68.0", "degF"}, {Entry(value).Text, value.Unit})
+            Entry(value).Text = "77"
+            FrameRig.Find(Of Button)(simulation, "SimulationButton").PerformClick()
+            Assert.True(FrameRig.WaitFor(Function() rig.Device.Commands.ContainsKey(143)))
+            Assert.Equal(FrameRig.Float(25), rig.Device.Commands(143))
+        End Using
+    End Sub
+
     ''' <summary>
     ''' Goes to step 1, chooses the action, enters the password and goes on to step 2.
     ''' </summary>

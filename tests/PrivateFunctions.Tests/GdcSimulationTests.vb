@@ -46,7 +46,7 @@ Public Class GdcSimulationTests
 
     <Fact>
     Public Sub Simulation2ShowsTheValueInTheUnitOfItsConversionAndRefusesAnInvalidOne()
-        m_Env.RawTables("UNIT_CONVERSION") = {{"UnitCode", "Factor"}, {"32", "1"}, {"33", "0.5"}}
+        m_Env.RawTables("UNIT_CONVERSION") = {{"UnitCode", "Factor", "Offset"}, {"32", "1", "0"}, {"33", "0.5", "0"}}
         Dim unit As New TestArgument("33", "PV_UNIT") With {.ID = "PV_UNIT"}
         Dim screen As IExternGUIControl = CMethods.GDCSimulation2(Args(unit, "False"), m_Env)
         Dim start As Button = Find(Of Button)(screen, "SimulationButton")

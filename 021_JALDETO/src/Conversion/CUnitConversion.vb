@@ -50,7 +50,7 @@ Namespace Conversion
         ''' Factor and offset of the unit, or Nothing when the table (row 0: the column names) has
         ''' no row for it.
         ''' </summary>
-        Private Shared Function UnitScale(ByVal a_Table(,) As String, ByVal a_UnitCode As Integer, ByVal a_WithOffset As Boolean) As Double()
+        Public Shared Function UnitScale(ByVal a_Table(,) As String, ByVal a_UnitCode As Integer, ByVal a_WithOffset As Boolean) As Double()
             Dim columns As New List(Of String)
             For column As Integer = 0 To a_Table.GetUpperBound(1)
                 columns.Add(a_Table(0, column))

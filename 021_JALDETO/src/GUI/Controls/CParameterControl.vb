@@ -7,8 +7,8 @@ Namespace GUI.Controls
     ''' <summary>
     ''' One parameter as caption, entry and unit (the caption takes Splitter1Pos, the unit
     ''' Splitter2Pos percent of the width). Value is the parameter's value as the device has it
-    ''' (numbers in invariant culture); a number is shown multiplied by the conversion factor and
-    ''' formatted by Edit (a C format such as "%.2f", or the negative number of decimals). An
+    ''' (numbers in invariant culture); a number is shown times the conversion factor plus the offset
+    ''' and formatted by Edit (a C format such as "%.2f", or the negative number of decimals). An
     ''' entry by the user that is valid becomes Value and raises DataChangedByUser; a number that
     ''' cannot be read sets DataState to ERROR.
     ''' </summary>
@@ -206,9 +206,10 @@ Namespace GUI.Controls
         End Property
 
         ''' <summary>
-        ''' The conversion factor becomes the result of the public shared function a_Function
-        ''' (a_args As IFunctionArgument(), a_env As IAppEnvironment) As Double of the library
-        ''' a_Dll beside DtmLib, called with a_args and AppEnv whenever the value is converted.
+        ''' The conversion factor and offset become the result of the public shared function
+        ''' a_Function(a_args As IFunctionArgument(), a_env As IAppEnvironment) As Double() of the
+        ''' library a_Dll beside DtmLib, called with a_args and AppEnv whenever the value is
+        ''' converted; a_args(0), a choice, is the unit of the shown value.
         ''' </summary>
         Public Sub SetConversionMethodInfo(ByVal a_Dll As String, ByVal a_Function As String, ByVal a_args() As IFunctionArgument)
             Dim library As [Assembly] = [Assembly].LoadFrom(Path.Combine(Path.GetDirectoryName(GetType(CParameterControl).Assembly.Location), a_Dll))
@@ -224,9 +225,15 @@ Namespace GUI.Controls
             Throw New MissingMethodException(a_Dll, a_Function)
         End Sub
 
-        Private Function ConversionFactor() As Double
-            If m_ConversionMethod Is Nothing Then Return m_Conversion
-            Return CDbl(m_ConversionMethod.Invoke(Nothing, New Object() {m_ConversionArgs, m_AppEnv}))
+        ''' <summary>
+        ''' Factor and offset from the device's value to the shown one; with a conversion method
+        ''' the unit shown is the text of its unit argument's choice.
+        ''' </summary>
+        Private Function ConversionScale() As Double()
+            If m_ConversionMethod Is Nothing Then Return New Double() {m_Conversion, 0}
+            Dim unit As String = Array.Find(If(m_ConversionArgs(0).RawDisplayList, New String() {}), Function(entry As String) entry.StartsWith(m_ConversionArgs(0).Value & ":"))
+            If unit IsNot Nothing Then Me.Unit = unit.Substring(unit.IndexOf(":"c) + 1)
+            Return CType(m_ConversionMethod.Invoke(Nothing, New Object() {m_ConversionArgs, m_AppEnv}), Double())
         End Function
 
         Private Function FormatNumber(ByVal a_Number As Double) As String
@@ -252,7 +259,8 @@ Namespace GUI.Controls
                     m_TextBox.MaxLength = Short.MaxValue
                     Dim number As Double
                     If Double.TryParse(m_Value, NumberStyles.Float, CultureInfo.InvariantCulture, number) Then
-                        m_TextBox.Text = FormatNumber(number * ConversionFactor())
+                        Dim scale() As Double = ConversionScale()
+                        m_TextBox.Text = FormatNumber(number * scale(0) + scale(1))
                     Else
                         m_TextBox.Text = m_Value
                     End If
@@ -273,7 +281,8 @@ Namespace GUI.Controls
                     m_DataState = e_DataState.ERROR
                     Return
                 End If
-                m_Value = (number / ConversionFactor()).ToString("R", CultureInfo.InvariantCulture)
+                Dim scale() As Double = ConversionScale()
+                m_Value = ((number - scale(1)) / scale(0)).ToString("R", CultureInfo.InvariantCulture)
             Else
                 m_Value = m_TextBox.Text
             End If
