@@ -71,7 +71,7 @@ Public Class CGDCTrendValues2
         m_JALDETOTrendValues.Enabled = m_Initial_Selectors_readout_finished
 
         ' When this readout finishes, CommTransactionsFinished fires and enables the viewer.
-        ReadFromDevice(m_ValidArgs)
+        ReadFromDevice(m_Selectors.Cast(Of MIDETRA.DTM.PrivateFunctions.IFunctionArgument)().ToArray())
     End Sub
 
     Public Overrides ReadOnly Property ExternControl() As System.Windows.Forms.Control

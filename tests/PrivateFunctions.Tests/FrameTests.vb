@@ -100,6 +100,16 @@ Public Class FrameTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub Trend2FollowsTheSensorTypeOfTheDevice()
+        Using rig As New FrameRig("ha45d601_1_00.CDtmMain", "ha45d601")
+            rig.Device.Commands(150) = {1}
+            Dim trend2 As Control = rig.Open("GDC_TREND2")
+            Assert.True(FrameRig.WaitFor(Function() Chart(trend2).Parent.Enabled))
+            Assert.Equal({"Temperature [degC]"}, Chart(trend2).GraphPane.CurveList.Select(Function(c) c.Label.Text))
+        End Using
+    End Sub
+
     Private Shared Sub [Next](ByVal a_Wizard As Control)
         Dim bar As CJaldetoProgressBar = FrameRig.Find(Of CJaldetoProgressBar)(a_Wizard, "CJaldetoProgressBar1")
         Assert.True(FrameRig.WaitFor(Function() bar.NextButtonEnabled))

@@ -56,6 +56,7 @@ Public Class GdcMeasuredValueTests
 
     <Fact>
     Public Sub TrendViewer2AsksBeforeItClosesDuringTheFirstReading()
+        m_Device.Store("SEL") = "2"
         m_Device.Store("PV") = "1"
         m_Device.Store("SV") = "2"
         m_Device.Hold = True
