@@ -109,8 +109,6 @@ Public Class CDtmFunctionArgument
     Implements IFunctionArgument
 
     Private m_Parameter As CDtmParameter
-    Private m_ParameterFlags As TParameterFlags = TParameterFlags.acVisible Or TParameterFlags.acReadable Or TParameterFlags.acWriteable
-    Private m_TreeItemFlags As TTreeItemFlags = TTreeItemFlags.tiVisible Or TTreeItemFlags.tiReadable Or TTreeItemFlags.tiWriteable
 
     Public Sub New(ByVal aParameter As CDtmParameter)
         m_Parameter = aParameter
@@ -202,22 +200,22 @@ Public Class CDtmFunctionArgument
 
     Public Property ParameterFlags() As TParameterFlags Implements IFunctionArgument.ParameterFlags
         Get
-            Dim flags As TParameterFlags = m_ParameterFlags
+            Dim flags As TParameterFlags = m_Parameter.ParameterFlags
             If m_Parameter.IsLocked Then flags = flags Or TParameterFlags.acLocked
             If m_Parameter.IsModified Then flags = flags Or TParameterFlags.acModified
             Return flags
         End Get
         Set(ByVal value As TParameterFlags)
-            m_ParameterFlags = value
+            m_Parameter.ParameterFlags = value
         End Set
     End Property
 
     Public Property TreeItemFlags() As TTreeItemFlags Implements IFunctionArgument.TreeItemFlags
         Get
-            Return m_TreeItemFlags
+            Return m_Parameter.TreeItemFlags
         End Get
         Set(ByVal value As TTreeItemFlags)
-            m_TreeItemFlags = value
+            m_Parameter.TreeItemFlags = value
         End Set
     End Property
 

@@ -189,6 +189,17 @@ Public Class FrameTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub ParameterValidationLeavesTheVisibilityWithTheDtmsParameters()
+        Using rig As New FrameRig("ha45d601_1_00.CDtmMain", "ha45d601")
+            CType(rig.Frame.Dtm, Jigfdt.Fdt100.IDtmParameter).SetParameters("", "<FDT><DtmParameter><Variable name=""SENSOR_TYPE"" value=""1""/></DtmParameter></FDT>")
+            Assert.True(rig.Invoke("GDC_VALIDATION"))
+            ' The arguments of the next function: the output current is hidden for a Pt100.
+            Dim args As IFunctionArgument() = CType(rig.Frame.Dtm, MIDETRA.DTM.DeviceDTM.Business.CDeviceDtm).RTContext.CreateFunctionArguments({"PV", "SV"})
+            Assert.Equal({True, False}, args.Select(Function(a) (a.TreeItemFlags And TTreeItemFlags.tiVisible) <> 0))
+        End Using
+    End Sub
+
     ''' <summary>
     ''' Goes to step 1, chooses the action, enters the password and goes on to step 2.
     ''' </summary>

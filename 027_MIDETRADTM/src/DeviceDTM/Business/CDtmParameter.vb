@@ -4,6 +4,7 @@ Option Explicit On
 Imports System.Globalization
 Imports MIDETRA.DTM.FDT.Runtime
 Imports MIDETRA.DTM.Model.DataModel
+Imports MIDETRA.DTM.PrivateFunctions
 
 Namespace DeviceDTM.Business
 
@@ -75,6 +76,13 @@ Namespace DeviceDTM.Business
         ''' How the value is shown: a C format such as "%.2f" (the _PARAM column Edit).
         ''' </summary>
         Public Property Edit() As String = ""
+
+        ''' <summary>
+        ''' The flags that the private functions give the parameter (e.g. the visibility that a
+        ''' validation computes), kept for the next function and the DTM.
+        ''' </summary>
+        Public Property ParameterFlags() As TParameterFlags = TParameterFlags.acVisible Or TParameterFlags.acReadable Or TParameterFlags.acWriteable
+        Public Property TreeItemFlags() As TTreeItemFlags = TTreeItemFlags.tiVisible Or TTreeItemFlags.tiReadable Or TTreeItemFlags.tiWriteable
 
         Public ReadOnly Property IsLocked() As Boolean
             Get
