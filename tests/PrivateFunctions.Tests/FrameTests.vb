@@ -200,6 +200,17 @@ Public Class FrameTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub VerifyDeviceRefusesAnotherDevice()
+        Using rig As New FrameRig("ha45d601_1_00.CDtmMain", "ha45d601")
+            rig.Device.Commands(0) = {&HFE, &H45, &HB9}
+            Dim count As Integer = rig.Frame.Events.Count
+            Assert.True(rig.Frame.Upload() AndAlso FrameRig.WaitFor(Function() rig.Frame.Events.Skip(count).Contains("Upload finished: True")))
+            Assert.False(rig.Invoke("VERIFY_DEVICE"))
+            Assert.Equal("Device type: The connected device is not the one of this DTM.", rig.Messages.Single())
+        End Using
+    End Sub
+
     ''' <summary>
     ''' Goes to step 1, chooses the action, enters the password and goes on to step 2.
     ''' </summary>
