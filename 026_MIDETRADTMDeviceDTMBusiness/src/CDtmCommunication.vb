@@ -60,7 +60,9 @@ Public Class CDtmCommunication
 
         Public ReadOnly Property ResponseCodeText() As String Implements ICommunicationItemEventArgs.ResponseCodeText
             Get
-                Return If(m_bOk, "", "Communication error")
+                If m_bOk Then Return ""
+                If m_ResponseCode.Length = 0 OrElse m_ResponseCode(0) = 0 Then Return "Communication error"
+                Return "The device refused it with response code " & m_ResponseCode(0)
             End Get
         End Property
     End Class

@@ -211,6 +211,27 @@ Public Class FrameTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub RefusedTransfersShowOneMessageAndScreensTheirTexts()
+        Using rig As New FrameRig("ha45d601_1_00.CDtmMain", "ha45d601")
+            ' The clock's six items come in one refused transfer.
+            rig.Device.ResponseCodes(151) = 16
+            rig.Open("GDC_RTC")
+            Assert.True(FrameRig.WaitFor(Function() rig.Messages.Count > 0))
+            rig.Device.ResponseCodes(146) = 16
+            Dim units As Control = rig.Open("HART_UNITS")
+            Dim bar As CJaldetoProgressBar = FrameRig.Find(Of CJaldetoProgressBar)(units, "CJaldetoProgressBar1")
+            Assert.True(bar.BackButton.Left < bar.NextButton.Left AndAlso bar.NextButton.Left < bar.CancelButton.Left)
+            [Next](units)
+            [Next](units)
+            Assert.True(FrameRig.WaitFor(Function() rig.Messages.Count > 1))
+            Assert.Equal(2, rig.Messages.Count)
+            Assert.All(rig.Messages, Sub(m) Assert.Contains("response code 16", m, StringComparison.OrdinalIgnoreCase))
+            Dim pane As GraphPane = Chart(rig.Open("GDC_TREND")).GraphPane
+            Assert.Equal({"Time [s]", "Value"}, {pane.XAxis.Title.Text, pane.YAxis.Title.Text})
+        End Using
+    End Sub
+
     ''' <summary>
     ''' Goes to step 1, chooses the action, enters the password and goes on to step 2.
     ''' </summary>

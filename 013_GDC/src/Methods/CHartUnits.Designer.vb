@@ -99,6 +99,7 @@ Partial Class CHartUnits
         Me.Caption = "Adaptation of the HART units"
         Me.Controls.Add(Me.Panel1)
         Me.Name = "CHartUnits"
+        Me.ShowErrorDlg = False
         Me.Size = New System.Drawing.Size(624, 344)
         Me.Steps = 2
         Me.TranslatorKey = "CAP_AdaptHartUnits"

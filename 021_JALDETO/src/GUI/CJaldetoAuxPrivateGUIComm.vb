@@ -7,7 +7,7 @@ Namespace GUI
     ''' transferred under its CommunicationItem; a read sets the argument's Value. A failed item
     ''' raises CommTransactionsFinishedWithError; once no transferred item is outstanding,
     ''' CommTransactionsFinished is raised, also after failures. Unless ShowErrorDlg is cleared,
-    ''' a failed item is also shown to the user. The answers are handled on the thread that sends
+    ''' a failed request is also shown to the user, once. The answers are handled on the thread that sends
     ''' the requests (the screen's), also before the screen has a window.
     ''' </summary>
     <CLSCompliant(False)> _
@@ -24,6 +24,10 @@ Namespace GUI
         ''' </summary>
         Private m_PendingReads As New Dictionary(Of String, List(Of IFunctionArgument))
         Private m_PendingWrites As New Dictionary(Of String, List(Of IFunctionArgument))
+        ''' <summary>
+        ''' The items of the request that sent each item last.
+        ''' </summary>
+        Private m_Requests As New Dictionary(Of String, String())
         ''' <summary>
         ''' The answers that wait for the screen's thread, and whether one is being handled there.
         ''' </summary>
@@ -74,6 +78,7 @@ Namespace GUI
             m_Communication = a_Communication
             m_PendingReads.Clear()
             m_PendingWrites.Clear()
+            m_Requests.Clear()
             If Not m_Communication Is Nothing Then
                 AddHandler m_Communication.ReadAsyncEvent, AddressOf ICommunication_ReadAsyncEvent
                 AddHandler m_Communication.WriteAsyncEvent, AddressOf ICommunication_WriteAsyncEvent
@@ -123,8 +128,12 @@ Namespace GUI
                 Return Nothing
             End If
             If Not IsHandleCreated Then CreateHandle()
+            Dim request As String() = items.ToArray()
+            For Each item As String In request
+                m_Requests(item) = request
+            Next
             m_Communication.openConnection(TValidateType.DefaultValidation)
-            Return items.ToArray()
+            Return request
         End Function
 
         ''' <summary>
@@ -191,8 +200,10 @@ Namespace GUI
                 Return
             End If
             If Not m_PendingReads.Remove(a_args.Item) AndAlso Not m_PendingWrites.Remove(a_args.Item) Then Return
-            If m_ShowErrorDlg Then
-                AppEnvironment.ShowMessage("Error reading/writing " & a_args.Item & ControlChars.NewLine & _
+            Dim request As String() = Nothing
+            If m_Requests.TryGetValue(a_args.Item, request) AndAlso m_ShowErrorDlg Then
+                Array.ForEach(request, Sub(item As String) m_Requests.Remove(item))
+                AppEnvironment.ShowMessage("Error reading/writing " & String.Join(", ", request) & ControlChars.NewLine & _
                                            "Error Message: " & a_args.ResponseCodeText, "Communication Error", _
                                            MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1)
             End If

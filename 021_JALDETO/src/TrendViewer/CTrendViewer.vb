@@ -40,6 +40,7 @@ Namespace TrendViewer
             Next
             m_RefreshTimer.Interval = REFRESH_INTERVAL
             m_RefreshTimer.Start()
+            SetLanguage(a_env.Language)
         End Sub
 
         Public Overrides Sub SetLanguage(ByVal a_strLanguage As String)

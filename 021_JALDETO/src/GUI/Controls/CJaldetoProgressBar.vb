@@ -27,7 +27,7 @@ Namespace GUI.Controls
             m_NextButton.TranslatorKey = "CAP_BtnNext"
             m_CancelButton.Text = "Cancel"
             m_CancelButton.TranslatorKey = "CAP_BtnCancel"
-            For Each button As CJaldetoButton In New CJaldetoButton() {m_CancelButton, m_NextButton, m_BackButton}
+            For Each button As CJaldetoButton In New CJaldetoButton() {m_BackButton, m_NextButton, m_CancelButton}
                 button.Dock = DockStyle.Right
                 button.Width = 90
                 Controls.Add(button)
