@@ -7,8 +7,8 @@ Namespace GUI
     ''' transferred under its CommunicationItem; a read sets the argument's Value. A failed item
     ''' raises CommTransactionsFinishedWithError; once no transferred item is outstanding,
     ''' CommTransactionsFinished is raised, also after failures. Unless ShowErrorDlg is cleared,
-    ''' a failed request is also shown to the user, once. The answers are handled on the thread that sends
-    ''' the requests (the screen's), also before the screen has a window.
+    ''' a failed request is also shown to the user, once. The answers are handled on the thread
+    ''' that sends the requests (the screen's), also before the screen has a window.
     ''' </summary>
     <CLSCompliant(False)> _
     Public Class CJaldetoAuxPrivateGUIComm
