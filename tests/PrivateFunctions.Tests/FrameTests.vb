@@ -59,6 +59,57 @@ Public Class FrameTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub MeasuredValues2ShowAndReadTheValuesOnTheScreensThread()
+        Using rig As New FrameRig("ha45d601_1_00.CDtmMain", "ha45d601")
+            ' The selectors are answered before the screen has a window.
+            Dim values2 As Control = rig.Open("GDC_MV2")
+            rig.Device.Commands(142) = FrameRig.Float(22.5F).Concat({CByte(1)}).Concat(FrameRig.Float(8)).ToArray()
+            Assert.True(FrameRig.WaitFor(Function() Texts(values2, "tbx_Value").SequenceEqual({"22.5", "8.00"})))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub UploadWhileMeasuredValuesAreReadLeavesTheFrameRunning()
+        Using rig As New FrameRig("ha45d601_1_00.CDtmMain", "ha45d601")
+            rig.Open("GDC_MV")
+            ' Clicks on Upload while the screen reads; a blocked frame thread is interrupted.
+            Dim frameThread As Threading.Thread = Threading.Thread.CurrentThread
+            Using watchdog As New Threading.Timer(Sub(state) frameThread.Interrupt(), Nothing, 20000, Threading.Timeout.Infinite)
+                For click As Integer = 1 To 40
+                    rig.Frame.Upload()
+                    Application.DoEvents()
+                    Threading.Thread.Sleep(100)
+                Next
+            End Using
+            Assert.True(rig.Frame.Events.LastIndexOf("Upload finished: True") > rig.Frame.Events.IndexOf("Upload finished: True"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SimulationEndsItsTransfersAndLeavesTheDtmOnline()
+        Using rig As New FrameRig("ha45d601_1_00.CDtmMain", "ha45d601")
+            Dim simulation As Control = rig.Open("GDC_SIM")
+            Dim value As Control = FrameRig.Find(Of Control)(simulation, "CParameterControl")
+            FrameRig.Find(Of Button)(simulation, "SimulationButton").PerformClick()
+            Assert.True(FrameRig.WaitFor(Function() rig.Device.Commands.ContainsKey(143) AndAlso value.Enabled))
+            ' The next function reads on the same connection.
+            Dim counter As Control = rig.Open("GDC_PB")
+            Assert.True(FrameRig.WaitFor(Function() Entry(counter.Controls.OfType(Of CParameterControl)().Single()).Text = "42"))
+            Assert.Equal({"Online: True"}, rig.Frame.Events.Where(Function(e) e.StartsWith("Online")))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Trend2FollowsTheSensorTypeOfTheDevice()
+        Using rig As New FrameRig("ha45d601_1_00.CDtmMain", "ha45d601")
+            rig.Device.Commands(150) = {1}
+            Dim trend2 As Control = rig.Open("GDC_TREND2")
+            Assert.True(FrameRig.WaitFor(Function() Chart(trend2).Parent.Enabled))
+            Assert.Equal({"Temperature [degC]"}, Chart(trend2).GraphPane.CurveList.Select(Function(c) c.Label.Text))
+        End Using
+    End Sub
+
     Private Shared Sub [Next](ByVal a_Wizard As Control)
         Dim bar As CJaldetoProgressBar = FrameRig.Find(Of CJaldetoProgressBar)(a_Wizard, "CJaldetoProgressBar1")
         Assert.True(FrameRig.WaitFor(Function() bar.NextButtonEnabled))
@@ -121,6 +172,63 @@ Public Class FrameTests
             Assert.True(rig.Invoke("GDC_R0"))
             Assert.Equal("100", rig.ValueOf("R0"))
             Assert.True(rig.Invoke("VERIFY_DEVICE"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SimulationShowsAndSendsTheTemperatureInThePVUnit()
+        Using rig As New FrameRig("ha45d601_1_00.CDtmMain", "ha45d601")
+            CType(rig.Frame.Dtm, Jigfdt.Fdt100.IDtmParameter).SetParameters("", "<FDT><DtmParameter><Variable name=""PV_UNIT"" value=""33""/></DtmParameter></FDT>")
+            Dim simulation As Control = rig.Open("GDC_SIM")
+            Dim value As CParameterControl = FrameRig.Find(Of CParameterControl)(simulation, "CParameterControl")
+            Assert.Equal({"68.0", "degF"}, {Entry(value).Text, value.Unit})
+            Entry(value).Text = "77"
+            FrameRig.Find(Of Button)(simulation, "SimulationButton").PerformClick()
+            Assert.True(FrameRig.WaitFor(Function() rig.Device.Commands.ContainsKey(143)))
+            Assert.Equal(FrameRig.Float(25), rig.Device.Commands(143))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ParameterValidationLeavesTheVisibilityWithTheDtmsParameters()
+        Using rig As New FrameRig("ha45d601_1_00.CDtmMain", "ha45d601")
+            CType(rig.Frame.Dtm, Jigfdt.Fdt100.IDtmParameter).SetParameters("", "<FDT><DtmParameter><Variable name=""SENSOR_TYPE"" value=""1""/></DtmParameter></FDT>")
+            Assert.True(rig.Invoke("GDC_VALIDATION"))
+            ' The arguments of the next function: the output current is hidden for a Pt100.
+            Dim args As IFunctionArgument() = CType(rig.Frame.Dtm, MIDETRA.DTM.DeviceDTM.Business.CDeviceDtm).RTContext.CreateFunctionArguments({"PV", "SV"})
+            Assert.Equal({True, False}, args.Select(Function(a) (a.TreeItemFlags And TTreeItemFlags.tiVisible) <> 0))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub VerifyDeviceRefusesAnotherDevice()
+        Using rig As New FrameRig("ha45d601_1_00.CDtmMain", "ha45d601")
+            rig.Device.Commands(0) = {&HFE, &H45, &HB9}
+            Dim count As Integer = rig.Frame.Events.Count
+            Assert.True(rig.Frame.Upload() AndAlso FrameRig.WaitFor(Function() rig.Frame.Events.Skip(count).Contains("Upload finished: True")))
+            Assert.False(rig.Invoke("VERIFY_DEVICE"))
+            Assert.Equal("Device type: The connected device is not the one of this DTM.", rig.Messages.Single())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub RefusedTransfersShowOneMessageAndScreensTheirTexts()
+        Using rig As New FrameRig("ha45d601_1_00.CDtmMain", "ha45d601")
+            ' The clock's six items come in one refused transfer.
+            rig.Device.ResponseCodes(151) = 16
+            rig.Open("GDC_RTC")
+            Assert.True(FrameRig.WaitFor(Function() rig.Messages.Count > 0))
+            rig.Device.ResponseCodes(146) = 16
+            Dim units As Control = rig.Open("HART_UNITS")
+            Dim bar As CJaldetoProgressBar = FrameRig.Find(Of CJaldetoProgressBar)(units, "CJaldetoProgressBar1")
+            Assert.True(bar.BackButton.Left < bar.NextButton.Left AndAlso bar.NextButton.Left < bar.CancelButton.Left)
+            [Next](units)
+            [Next](units)
+            Assert.True(FrameRig.WaitFor(Function() rig.Messages.Count > 1))
+            Assert.Equal(2, rig.Messages.Count)
+            Assert.All(rig.Messages, Sub(m) Assert.Contains("response code 16", m, StringComparison.OrdinalIgnoreCase))
+            Dim pane As GraphPane = Chart(rig.Open("GDC_TREND")).GraphPane
+            Assert.Equal({"Time [s]", "Value"}, {pane.XAxis.Title.Text, pane.YAxis.Title.Text})
         End Using
     End Sub
 
