@@ -6,29 +6,23 @@ Imports ZedGraph
 Namespace TrendViewer
     ''' <summary>
     ''' Plots the measured values (arguments as for CMeasurementValue) over time: while online it
-    ''' reads them from the device every REFRESH_INTERVAL milliseconds and adds each good reading
-    ''' to its value's curve, keeping the last MAX_POINTS.
+    ''' reads them from the device and adds each good reading to its value's curve, keeping the
+    ''' last MAX_POINTS.
     ''' </summary>
     <CLSCompliant(False)> _
     Public Class CTrendViewer
-        Inherits CJaldetoAuxPrivateGUIComm
+        Inherits CRefreshedMeasuredValues
 
-        Private Const REFRESH_INTERVAL As Integer = 1000
         Private Const MAX_POINTS As Integer = 600
         Private Const VALUE As Integer = 1
         Private Shared ReadOnly CURVE_COLORS As Color() = {Color.Blue, Color.Red, Color.Green, Color.DarkOrange, Color.Purple, Color.Brown}
 
-        Private m_Business As CMeasuredValuesBusiness
         Private m_Chart As New ZedGraphControl
         Private m_Curves As New List(Of RollingPointPairList)
         Private m_Start As DateTime = DateTime.Now
-        Private WithEvents m_RefreshTimer As New System.Windows.Forms.Timer
-        Private m_Reading As Boolean = False
-        Private m_ReadFailed As Boolean = False
 
         Public Sub New(ByVal a_args() As IFunctionArgument, ByVal a_env As IAppEnvironment)
             MyBase.New(a_args, a_env)
-            m_Business = New CMeasuredValuesBusiness(a_args)
             m_Chart.Dock = DockStyle.Fill
             m_Chart.GraphPane.Title.IsVisible = False
             Controls.Add(m_Chart)
@@ -38,8 +32,6 @@ Namespace TrendViewer
                 m_Chart.GraphPane.AddCurve(block(VALUE).Name & " [" & block(VALUE).Unit & "]", points, color, SymbolType.None)
                 m_Curves.Add(points)
             Next
-            m_RefreshTimer.Interval = REFRESH_INTERVAL
-            m_RefreshTimer.Start()
             SetLanguage(a_env.Language)
         End Sub
 
@@ -50,47 +42,16 @@ Namespace TrendViewer
             m_Chart.Invalidate()
         End Sub
 
-        Public Overrides Sub UpdateDataToExternalControl(ByVal a_parameters() As IFunctionArgument, ByVal a_env As IAppEnvironment)
-            MyBase.UpdateDataToExternalControl(a_parameters, a_env)
-            m_Business.SetArguments(a_parameters)
-        End Sub
-
-        Public Overrides Function Close() As Boolean
-            m_RefreshTimer.Stop()
-            Return MyBase.Close()
-        End Function
-
-        Protected Overrides Sub Dispose(ByVal disposing As Boolean)
-            If disposing Then m_RefreshTimer.Dispose()
-            MyBase.Dispose(disposing)
-        End Sub
-
         ''' <summary>
         ''' Adds the current values at the seconds since the viewer started.
         ''' </summary>
-        Private Sub AddReading()
+        Protected Overrides Sub ShowReading()
             Dim seconds As Double = (DateTime.Now - m_Start).TotalSeconds
             For i As Integer = 0 To Math.Min(m_Curves.Count, m_Business.MeasuredValues.Count) - 1
                 m_Curves(i).Add(seconds, m_Business.MeasuredValues(i)(VALUE).DoubleValue)
             Next
             m_Chart.AxisChange()
             m_Chart.Invalidate()
-        End Sub
-
-        Private Sub m_RefreshTimer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles m_RefreshTimer.Tick
-            If ICommunication Is Nothing OrElse m_Reading Then Return
-            m_Reading = True
-            m_ReadFailed = False
-            ReadFromDevice(m_Business.Arguments)
-        End Sub
-
-        Private Sub CTrendViewer_CommTransactionsFinishedWithError(ByVal a_args As ICommunicationItemEventArgs) Handles Me.CommTransactionsFinishedWithError
-            m_ReadFailed = True
-        End Sub
-
-        Private Sub CTrendViewer_CommTransactionsFinished() Handles Me.CommTransactionsFinished
-            m_Reading = False
-            If Not m_ReadFailed Then AddReading()
         End Sub
     End Class
 End Namespace
