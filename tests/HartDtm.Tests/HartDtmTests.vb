@@ -104,12 +104,14 @@ Public Class HartDtmTests
         Assert.True(Logged(frame, "Upload finished: True"))
         Assert.Equal("12.5", ValueOf(frame.Dtm, "PV_URV"))
         Assert.True(CType(frame.Dtm, IDtmParameter).SetParameters("", "<FDT><DtmParameter><Variable name=""PV_UNIT"" value=""17""/></DtmParameter></FDT>"))
-        ' The download sends no device-function command: not the edit session, write protection or the refused password.
+        ' The download sends no device-function command: not the edit session, write protection, the refused password,
+        ' the conversion table's write of pairs or its refused delete.
         frame.Channel.Device.ResponseCodes(164) = 16
+        frame.Channel.Device.ResponseCodes(136) = 9
         Assert.True(frame.Download())
         Assert.True(Logged(frame, "Download finished: True"))
         Assert.Equal(17, frame.Channel.Device.Commands(150)(0))
-        Assert.False(frame.Channel.Device.Commands.ContainsKey(161) OrElse frame.Channel.Device.Commands.ContainsKey(162))
+        Assert.False(frame.Channel.Device.Commands.ContainsKey(161) OrElse frame.Channel.Device.Commands.ContainsKey(162) OrElse frame.Channel.Device.Commands.ContainsKey(134))
     End Sub
 
     <Fact>
