@@ -160,7 +160,15 @@ namespace ConfigData.Business.LevelDevice.FF
             // online
             Task.Run(async () =>
             {
-                var result = await ReadOnline();
+                bool result;
+                try
+                {
+                    result = await ReadOnline();
+                }
+                catch (Exception)
+                {
+                    result = false;
+                }
                 if (!result)
                 {
                     ReadFailed();
