@@ -122,16 +122,17 @@ namespace ConversionChartTable.UI.WPF.ViewModels
         }
 
         /// <summary>
-        /// Restoring through the setters re-applies their range check, but the backed-up values
-        /// already passed it.
+        /// Restoring writes the backing fields directly, so a backed-up null value is restored too.
         /// </summary>
         public void CancelEdit()
         {
             if (this.inEdit)
             {
                 this.inEdit = false;
-                this.Unit = this.backupCopy.Unit;
-                this.ConvertedValue = this.backupCopy.ConvertedValue;
+                this.unit = this.backupCopy.unit;
+                this.convertedValue = this.backupCopy.convertedValue;
+                RaisePropertyChanged(nameof(this.Unit));
+                RaisePropertyChanged(nameof(this.ConvertedValue));
                 RaisePropertyChanged(nameof(this.IsValidItem));
             }
         }
