@@ -1149,8 +1149,10 @@ namespace ConversionChartTable.UI.WPF.ViewModels
                     writeFile = new StreamWriter(dlgSave.FileName);
                     writeFile.Write(this.ToCSV());
                 }
-                catch
+                catch (Exception ex)
                 {
+                    Logger.Error("Can not write file:", ex);
+                    this.ErrorMessage = ex.Message;
                 }
                 finally
                 {
@@ -1327,10 +1329,11 @@ namespace ConversionChartTable.UI.WPF.ViewModels
 
         private void EnforceMaxRowCount()
         {
-            // The table is kept at exactly MaxRowCount rows: empty rows are appended, then surplus
+            // The table is kept at exactly MaxRowCount rows when a limit other than the
+            // Int32.MaxValue default is set: empty rows are appended, then surplus
             // rows are dropped from the end. With MaxRowCount 10, 7 rows gain 3 empty rows and 12
             // rows lose the last 2.
-            while (this.TableRows.Count < this.MaxRowCount)
+            while (this.MaxRowCount != Int32.MaxValue && this.TableRows.Count < this.MaxRowCount)
             {
                 this.TableRows.Add(new ConversionChartTableItem(null, null));
             }
