@@ -34,7 +34,7 @@ namespace ConversionPlugin.Business.HART.States
 
       public bool CanMoveNext()
       {
-         return this.interval.Max - this.GetCount() > 0;
+         return this.interval.Max - this.StartIndex - this.GetCount() > 0;
       }
    }
 }
