@@ -74,6 +74,7 @@ namespace ConversionPlugin.UI.WPF.ViewsModels.Steps
             this.asAddAdditionalPoint = asAddAdditionalPoint;
             this.tableErrorTextProvider = new TableErrorTextProvider(this.TextTable);
             this.tableValidator = new TableValidator();
+            this.tableValidator.AsAddAdditionalPoint = asAddAdditionalPoint;
             this.InitChartTableModel();
 
             this.LoadChartTableModel(asAddAdditionalPoint);
@@ -396,9 +397,9 @@ namespace ConversionPlugin.UI.WPF.ViewsModels.Steps
             this.ConversionChartTableModel.HeaderLabel = this.TextTable.GetText("ConversionPlugin.View.ConversionPage.Headline");
 
             this.ConversionChartTableModel.SensorUnitClass = this.SensorUnitClasses.SelectedUnitClass.Name;
-            this.ConversionChartTableModel.SensorUnit = this.SensorUnitClasses.SelectedUnitClass?.SelectedUnit.Name;
+            this.ConversionChartTableModel.SensorUnit = this.SensorUnitClasses.SelectedUnitClass?.SelectedUnit?.Name;
             this.ConversionChartTableModel.ConversionUnitClass = this.OutputUnitClasses.SelectedUnitClass.Name;
-            this.ConversionChartTableModel.ConversionUnit = this.OutputUnitClasses.SelectedUnitClass?.SelectedUnit.Name;
+            this.ConversionChartTableModel.ConversionUnit = this.OutputUnitClasses.SelectedUnitClass?.SelectedUnit?.Name;
 
             // Tooltips are re-resolved from each item's resource key, so a language change updates
             // them without rebuilding the toolbar.
@@ -674,7 +675,7 @@ namespace ConversionPlugin.UI.WPF.ViewsModels.Steps
             {
                 this.Notification.ShowMessageWithTimeout(
                     this.TextTable.GetText("ConversionPlugin.View.ErrorMessage"),
-                    String.Format(this.TextTable.GetText("ConversionPlugin.View.NoSuchSensorUnit", sensorUnit)),
+                    String.Format(this.TextTable.GetText("ConversionPlugin.View.NoSuchSensorUnit"), sensorUnit),
                    eMessageType.Error);
                 return;
             }
@@ -704,7 +705,7 @@ namespace ConversionPlugin.UI.WPF.ViewsModels.Steps
             // goes through UnitConversion between the table's unit and the reported unit.
             additionalPoint.Length = sensorUnitItem == this.sensorUnit
         ? actualValue
-        : UnitConversion.ConvertActualValueInCustomUnit(actualValue, this.sensorUnit.Unit, sensorUnitItem.Unit);
+        : UnitConversion.ConvertActualValueInCustomUnit(actualValue, sensorUnitItem.Unit, this.sensorUnit.Unit);
 
             // A valid merged table is written at once, which then reads back; an invalid one is
             // discarded by re-reading the device table, so the grid never keeps an unsaved point.
