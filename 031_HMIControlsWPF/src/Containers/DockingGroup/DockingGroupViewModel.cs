@@ -226,9 +226,8 @@ namespace HMI.Controls.WPF.Containers.DockingGroup
 		{
 			if (!File.Exists( LayoutFilePath ) && !createIfEmpty)
 				return null;
-			// OpenOrCreate does not truncate, so a shorter layout written over a longer file keeps
-			// the old tail.
-			return new FileStream( LayoutFilePath, FileMode.OpenOrCreate, FileAccess.ReadWrite );
+			// When saving, the file is truncated so a shorter layout keeps no old tail.
+			return new FileStream( LayoutFilePath, createIfEmpty ? FileMode.Create : FileMode.OpenOrCreate, FileAccess.ReadWrite );
 		}
 
 		private void StoreEnvironmentSettings( Stream stream )
