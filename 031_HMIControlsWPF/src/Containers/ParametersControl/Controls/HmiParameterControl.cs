@@ -121,10 +121,12 @@ namespace HMI.Controls.WPF.Containers.ParametersControl.Controls
             else if (this.IsModified)
             {
                 this.IconState = ParameterIconState.Changed;
+                this.IsOutOfRange = false;
             }
             else
             {
                 this.IconState = ParameterIconState.None;
+                this.IsOutOfRange = false;
             }
             DisableChangeNotification = false;
         }
@@ -288,9 +290,9 @@ namespace HMI.Controls.WPF.Containers.ParametersControl.Controls
         public bool IsEnabled
         {
             get => isEnabled;
-            // Raises no change notification, so bindings only see the value present when they read
-            // it.
-            set => isEnabled = value;
+            // Raises a change notification when the value differs, so bindings follow the lock
+            // state.
+            set => SetProperty(ref isEnabled, value);
         }
 
         public bool IsHelpToolTipOpen
