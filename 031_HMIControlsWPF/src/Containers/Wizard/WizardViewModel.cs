@@ -141,7 +141,8 @@ namespace HMI.Controls.WPF.Containers.Wizard
                 {
                     currentNode = currentNode.Next;
                 }
-                this.CurrentStep = currentNode.Next.Value;
+                if (currentNode.Next != null)
+                    this.CurrentStep = currentNode.Next.Value;
             }
             else
             {
@@ -177,7 +178,8 @@ namespace HMI.Controls.WPF.Containers.Wizard
                 {
                     currentNode = currentNode.Previous;
                 }
-                this.CurrentStep = currentNode.Previous.Value;
+                if (currentNode.Previous != null)
+                    this.CurrentStep = currentNode.Previous.Value;
             }
         }
 
