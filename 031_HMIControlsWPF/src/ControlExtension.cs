@@ -86,18 +86,24 @@ namespace HMI.Controls.WPF
             if (!isEnabled)
             {
                 var adornerLayer = AdornerLayer.GetAdornerLayer(control);
-                adornerLayer?.Add(new DisabledAdorner(control));
+                if (adornerLayer != null && adornerLayer.GetAdorners(control)?.OfType<DisabledAdorner>().Any() != true)
+                {
+                    adornerLayer.Add(new DisabledAdorner(control));
+                }
             }
             else
             {
                 var adornerLayer = AdornerLayer.GetAdornerLayer(control);
 
-                // Removes the first adorner found on the control, taken to be the overlay.
-                var adorner = adornerLayer?.GetAdorners(control)?.FirstOrDefault();
+                // Removes every disabled overlay on the control, leaving other adorners in place.
+                var adorners = adornerLayer?.GetAdorners(control)?.OfType<DisabledAdorner>().ToArray();
 
-                if (adorner != null)
+                if (adorners != null)
                 {
-                    adornerLayer.Remove(adorner);
+                    foreach (var adorner in adorners)
+                    {
+                        adornerLayer.Remove(adorner);
+                    }
                 }
             }
         }
