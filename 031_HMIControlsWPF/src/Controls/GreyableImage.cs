@@ -25,6 +25,7 @@ namespace HMI.Controls.WPF.Controls
                 {
                     // Source must give an absolute URI string. Gray32Float drops alpha, so the
                     // original image serves as opacity mask to keep transparency.
+                    if (img.Source == null) return;
                     BitmapImage src = new BitmapImage(new Uri(img.Source.ToString()));
                     img.Source = new FormatConvertedBitmap(src, PixelFormats.Gray32Float, null, 0);
                     img.OpacityMask = new ImageBrush(src);
@@ -32,9 +33,10 @@ namespace HMI.Controls.WPF.Controls
                 }
                 else
                 {
-                    // Expects Source to still be the grey FormatConvertedBitmap; restores the
+                    // When Source is still the grey FormatConvertedBitmap, restores the
                     // reloaded bitmap.
-                    img.Source = ((FormatConvertedBitmap)img.Source).Source;
+                    FormatConvertedBitmap grey = img.Source as FormatConvertedBitmap;
+                    if (grey != null) img.Source = grey.Source;
                     img.OpacityMask = null;
                     img.Opacity = 1;
                 }
