@@ -237,8 +237,9 @@ namespace HMI.Runtime.FDI
                 // PluginHolders.
                 this.NotifyPluginLoaded(pluginHolder);
             }
-            catch (ArgumentException)
+            catch (ArgumentException ex)
             {
+                Core.Logger.Error("Loading plugin \"" + pluginIdentifier.PluginInterfaceName + "\" from assembly \"" + pluginIdentifier.PluginAssemblyName + "\" failed: " + ex);
             }
         }
 
