@@ -208,10 +208,13 @@ namespace HMI.Runtime.FDI.Infrastructure
         public DateTime TimeStamp { get; set; }
 
         /// <summary>
-        /// Explicit implementation with its own storage, separate from the public ArgumentType
-        /// property.
+        /// Explicit implementation that forwards to the public ArgumentType property.
         /// </summary>
-        ArgumentType IArgument.ArgumentType { get; set; }
+        ArgumentType IArgument.ArgumentType
+        {
+            get { return this.ArgumentType; }
+            set { this.ArgumentType = value; }
+        }
 
         public bool IsLocked { get; set; }
 
