@@ -35,6 +35,10 @@ namespace HMI.Runtime.FDI.Services.Communication
             this.progressPercentage = 0;
             this._uiDispatcher.InvokeAsync(() =>
             {
+                if (!this.isActive)
+                {
+                    return;
+                }
                 Fdi.Frame.Ui.CancelEventHandler cancel = new Fdi.Frame.Ui.CancelEventHandler(this.StopProgress);
                 this.progressBarUi = this.frame.FrameUi.ShowProgress(string.Empty, cancel);
                 // Ticks cycle 25, 50, 75, 100, then 0, every 200 ms.
@@ -57,6 +61,10 @@ namespace HMI.Runtime.FDI.Services.Communication
         {
             this._uiDispatcher.InvokeAsync(() =>
             {
+                if (this.progressBarUi == null)
+                {
+                    return;
+                }
                 // This is only used for mocking purposes
                 if (this.progressPercentage == 100)
                 {
@@ -68,7 +76,7 @@ namespace HMI.Runtime.FDI.Services.Communication
                 }
                 Logger.Debug("Update progress at : " + this.progressPercentage.ToString());
                 Fdi.ProgressInfo progressInformation = new Fdi.ProgressInfo(this.progressPercentage);
-                // Throws if a tick arrives after StopProgress cleared the progress UI.
+                // A tick arriving after StopProgress cleared the progress UI is ignored above.
                 this.progressBarUi.UpdateProgress(progressInformation);
             }, System.Windows.Threading.DispatcherPriority.Send);
         }
