@@ -57,22 +57,35 @@ namespace HMI.Runtime.FDI.Services.Communication.Online
             }
             else
             {
-                var index = 0;
-                for (var i = 0; i < TransactionArguments.Count; i++)
+                try
                 {
-                    // The status reported for an argument is the one from its first entry, which
-                    // is the value, or the first element for an array.
-                    var startIndex = index;
-                    ProcessReadDataResult(TransactionArguments[i], index);
-                    // Moves past this argument's entries. For example, an array of 3 takes 3 + 3 =
-                    // 6 entries, so the next argument starts 6 later.
-                    index = index + TransactionArguments[i].NumberOfSpecificers;
-                    ArgumentResult readResult = new ArgumentResult(TransactionArguments[i].Identifier.CommunicationId,
-                          TransactionArguments[i].Identifier.Data,
-                          FdiDataConverter.StatusCodeOk(_readResults[startIndex].StatusCode),
-                          TransactionArguments[i].Identifier.Label,
-                          _readResults[startIndex].InnerErrorInfo?.ErrorText?.Text);
-                    resultArguments.Add(readResult);
+                    var index = 0;
+                    for (var i = 0; i < TransactionArguments.Count; i++)
+                    {
+                        // The status reported for an argument is the one from its first entry, which
+                        // is the value, or the first element for an array.
+                        var startIndex = index;
+                        ProcessReadDataResult(TransactionArguments[i], index);
+                        // Moves past this argument's entries. For example, an array of 3 takes 3 + 3 =
+                        // 6 entries, so the next argument starts 6 later.
+                        index = index + TransactionArguments[i].NumberOfSpecificers;
+                        ArgumentResult readResult = new ArgumentResult(TransactionArguments[i].Identifier.CommunicationId,
+                              TransactionArguments[i].Identifier.Data,
+                              FdiDataConverter.StatusCodeOk(_readResults[startIndex].StatusCode),
+                              TransactionArguments[i].Identifier.Label,
+                              _readResults[startIndex].InnerErrorInfo?.ErrorText?.Text);
+                        resultArguments.Add(readResult);
+                    }
+                }
+                catch (Exception)
+                {
+                    hasError = true;
+                    resultArguments.Clear();
+                    foreach (var identifier in TransactionArguments)
+                    {
+                        ArgumentResult readResult = new ArgumentResult(identifier.Identifier.CommunicationId, null, false, "Device communication error", null);
+                        resultArguments.Add(readResult);
+                    }
                 }
             }
             OperationCompletedCallback?.Invoke(resultArguments, hasError ? RequestStatus.Failure : RequestStatus.Success);
