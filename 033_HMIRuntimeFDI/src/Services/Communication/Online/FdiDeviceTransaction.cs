@@ -188,6 +188,7 @@ namespace HMI.Runtime.FDI.Services.Communication.Online
                             // A single batched read covers all missing nodes. The options passed
                             // here are false, 0 and no callback or state.
                             readResults = FdiDeviceAccess.DeviceModel.EndRead(FdiDeviceAccess.DeviceModel.BeginRead(CreateReadNodeIdentifiers(), false, 0u, null, null));
+                            ProcessReadNodeIdentifiersResult(readResults);
                         }
                     }
                     catch (Exception)
@@ -202,8 +203,6 @@ namespace HMI.Runtime.FDI.Services.Communication.Online
                         FinishTransaction();
                         return;
                     }
-
-                    ProcessReadNodeIdentifiersResult(readResults);
 
                     // Runs only after the node attributes have been written back, so the subclass
                     // sees resolved descriptors.
@@ -298,7 +297,7 @@ namespace HMI.Runtime.FDI.Services.Communication.Online
                     break;
 
                 case NodeType.UNSIGNED_INTEGER:
-                    dataType = Fdi.DataTypes.DataType.EnumEntry;
+                    dataType = Fdi.DataTypes.DataType.Integer;
                     break;
 
                 case NodeType.FLOAT:
