@@ -221,6 +221,7 @@ namespace HMI.Runtime.FDI.Services.Communication.Online
                 // A failed write still falls through to the unlock, so a node locked above is
                 // always released.
                 retList = new FdiList<WriteResult>(new WriteResult(WriteFailedStatus, new InnerErrorInfo(new LocalizedText(innEx.Message, "en-US"))));
+                transactionArgument.NumberOfSpecificers = 1;
             }
 
             try
@@ -234,6 +235,7 @@ namespace HMI.Runtime.FDI.Services.Communication.Online
                 // An unlock failure replaces the write results, even successful ones. The argument
                 // is then reported as failed with a single unlock-failure result.
                 retList = new FdiList<WriteResult>(new WriteResult(UnlockFailedStatus, new InnerErrorInfo(new LocalizedText(innEx.Message, "en-US"))));
+                transactionArgument.NumberOfSpecificers = 1;
             }
             
             return retList;
@@ -487,7 +489,7 @@ namespace HMI.Runtime.FDI.Services.Communication.Online
                     {
                         // Elements are addressed by index below the parameter node. Example:
                         // element 2 of "P1" becomes "/ParameterSet/P1/2".
-                        var nodeSpecifier = new NodeSpecifier("/ParameterSet/" + transactionArgument.Identifier.CommunicationId + "/" + i.ToString(), true);
+                        var nodeSpecifier = new NodeSpecifier(ParameterSetPrefix + transactionArgument.Identifier.CommunicationId + "/" + i.ToString(), UseOnline);
                         retList.Add(new WriteSpecifier(nodeSpecifier, array[i]));
                     }
                 }
