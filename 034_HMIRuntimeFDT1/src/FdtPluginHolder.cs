@@ -291,7 +291,12 @@ namespace HMI.Runtime.FDT1 {
         /// <param name="functionId">Function id.</param>
         /// <param name="nodeId">Node id.</param>
         public void OpenFunction(string functionId, string nodeId) {
-            OpenDTMFunctionNodeRequestedEvent(this, new OpenDTMFunctionNodeRequestedEventArgs(functionId, nodeId));
+            var ev = OpenDTMFunctionNodeRequestedEvent;
+            if (ev != null) {
+                ev(this, new OpenDTMFunctionNodeRequestedEventArgs(functionId, nodeId));
+                return;
+            }
+            Logger.Info(String.Format("{0}:{1} - No handler found.", "FdtPluginHolder", "OpenFunction"));
         }
 
 
