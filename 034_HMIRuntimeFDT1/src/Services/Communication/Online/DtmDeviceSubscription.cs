@@ -121,7 +121,14 @@ namespace HMI.Runtime.FDT1.Services.Communication.Online
 
                 if (dataToPropagate.Count != 0)
                 {
-                    MonitoredDataChangedCallback(dataToPropagate, Id);
+                    try
+                    {
+                        MonitoredDataChangedCallback(dataToPropagate, Id);
+                    }
+                    finally
+                    {
+                        _isRequestInProgress = false;
+                    }
                 }
             }
 
