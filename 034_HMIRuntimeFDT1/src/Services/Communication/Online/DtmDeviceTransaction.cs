@@ -38,11 +38,13 @@ namespace HMI.Runtime.FDT1.Services.Communication.Online
             dtmCommunication.OperationError += OperationErrorEventHandler;
             dtmCommunication.ReadCompleted += ReadEventCompletedEventHandler;
             dtmCommunication.WriteOperationCompleted += WriteEventCompletedEventHandler;
+            // Created disarmed before the request is sent, so a synchronous completion disposes it.
+            expirationTimer = new Timer(OnTransactionExpired, this, Timeout.Infinite, Timeout.Infinite);
             if (SafeCall.GetValue(() => ExecuteTransaction(), "StartTransaction", "Failed to execute!"))
             {
-                // One-shot timer; ResetTimer pushes it back by the full timeout on each response,
-                // so the limit runs from the last reply, not the start.
-                expirationTimer = new Timer(OnTransactionExpired, this, expirationTimeOut, Timeout.Infinite);
+                // One-shot timer, armed only if still present; ResetTimer pushes it back by the full
+                // timeout on each response, so the limit runs from the last reply, not the start.
+                ResetTimer();
             }
             else
             {
