@@ -25,29 +25,36 @@ namespace HMI.Runtime.FDT1.Services.Communication.Online
         public void CreateReadTransaction(IList<DtmTransactionArgument> transactionArguments, ReadRequestCompleted readOperationCompletedCallback)
         {
             Logger.Info(string.Format("{0} : {1}", "DtmDeviceTransactionsHandler", "CreateReadTransaction"));
-            pendingDeviceTransactions.Enqueue(new DtmDeviceReadTransaction(transactionArguments, _deviceCommunication, readOperationCompletedCallback, this));
+            lock (pendingDeviceTransactions)
+                pendingDeviceTransactions.Enqueue(new DtmDeviceReadTransaction(transactionArguments, _deviceCommunication, readOperationCompletedCallback, this));
             PerformTransaction();
         }
 
         public void CreateWriteTransaction(IList<DtmTransactionArgument> transactionArguments, WriteRequestCompleted operationCompletedCallback)
         {
             Logger.Info(string.Format("{0} : {1}", "DtmDeviceTransactionsHandler", "CreateWriteTransaction"));
-            pendingDeviceTransactions.Enqueue(new DtmDeviceWriteTransaction(transactionArguments, _deviceCommunication, operationCompletedCallback, this));
+            lock (pendingDeviceTransactions)
+                pendingDeviceTransactions.Enqueue(new DtmDeviceWriteTransaction(transactionArguments, _deviceCommunication, operationCompletedCallback, this));
             PerformTransaction();
         }
 
         /// <summary>
         /// Starts the next transaction only when none is active. The queue and the active field
-        /// have no lock, yet timer threads and device callbacks reach this method.
+        /// are guarded by a lock on the queue, since timer threads and device callbacks reach this method.
         /// </summary>
         private void PerformTransaction()
         {
-            if ((activeDeviceTransaction != null) || (pendingDeviceTransactions.Count == 0))
-                return;
-            activeDeviceTransaction = pendingDeviceTransactions.Dequeue();
+            DtmDeviceTransaction nextTransaction;
+            lock (pendingDeviceTransactions)
+            {
+                if ((activeDeviceTransaction != null) || (pendingDeviceTransactions.Count == 0))
+                    return;
+                activeDeviceTransaction = pendingDeviceTransactions.Dequeue();
+                nextTransaction = activeDeviceTransaction;
+            }
             // StartTransaction can finish synchronously on a failed start, which calls
             // TransactionCompleted and so re-enters this method before it returns.
-            activeDeviceTransaction.StartTransaction();
+            nextTransaction.StartTransaction();
         }
 
         public void TransactionCompleted(bool success)
@@ -55,7 +62,8 @@ namespace HMI.Runtime.FDT1.Services.Communication.Online
             Logger.Info(string.Format("{0} : {1}", "DtmDeviceTransactionsHandler", "TransactionCompleted"));
             // The active transaction is cleared before the next one is taken, so the re-entrant
             // call can start it.
-            activeDeviceTransaction = null;
+            lock (pendingDeviceTransactions)
+                activeDeviceTransaction = null;
             PerformTransaction();
         }
     }
