@@ -304,7 +304,7 @@ namespace HMI.Runtime.FDT1.Remote
 
             activePlugin.PluginView.IsEnabled = !shouldLock;
 
-            return false;
+            return true;
         }
 
         /// <summary>
