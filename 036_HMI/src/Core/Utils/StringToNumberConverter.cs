@@ -78,15 +78,15 @@ namespace HMI.Core.Utils {
             {
                 try
                 {
-                    // Group separators are swapped before the decimal one. For example, with
-                    // current "." group and "," decimal, "1.234,5" first becomes "1,234,5" and
-                    // then "1,234.5".
+                    // Group separators are swapped on each side of the decimal one. For example, with
+                    // current "." group and "," decimal, "1.234,5" becomes "1,234" + "." + "5",
+                    // that is "1,234.5".
                     output = currentCultureStringNumber.Replace(currentCultureNumberGroupSeparator, invariantNumberGroupSeparator);
-                    // Only the last occurrence is replaced, because after the group swap the same
-                    // character may also stand for a group separator earlier in the string.
-                    int _tempVar = output.LastIndexOf(currentCultureNumberDecimalSeparator);
+                    // Only the last occurrence is replaced, and it is located in the original text,
+                    // because after the group swap the same character may also stand for a group separator.
+                    int _tempVar = currentCultureStringNumber.LastIndexOf(currentCultureNumberDecimalSeparator);
                     if (_tempVar >= 0)
-                        output = output.Remove(_tempVar, currentCultureNumberDecimalSeparator.Length).Insert(_tempVar, invariantDecimalSeparator);
+                        output = currentCultureStringNumber.Substring(0, _tempVar).Replace(currentCultureNumberGroupSeparator, invariantNumberGroupSeparator) + invariantDecimalSeparator + currentCultureStringNumber.Substring(_tempVar + currentCultureNumberDecimalSeparator.Length).Replace(currentCultureNumberGroupSeparator, invariantNumberGroupSeparator);
                 }
                 catch (Exception exc)
                 {
@@ -109,12 +109,12 @@ namespace HMI.Core.Utils {
             {
                 try
                 {
-                    // This is the reverse order of the conversion above. For example, going to a
-                    // "," decimal culture, "1,234.5" becomes "1.234.5" and then "1.234,5".
+                    // This mirrors the conversion above. For example, going to a
+                    // "," decimal culture, "1,234.5" becomes "1.234" + "," + "5", that is "1.234,5".
                     output = invariantStringNumber.Replace(invariantNumberGroupSeparator, currentCultureNumberGroupSeparator);
-                    int _tempVar = output.LastIndexOf(invariantDecimalSeparator);
+                    int _tempVar = invariantStringNumber.LastIndexOf(invariantDecimalSeparator);
                     if (_tempVar >= 0)
-                        output = output.Remove(_tempVar, invariantDecimalSeparator.Length).Insert(_tempVar, currentCultureNumberDecimalSeparator);
+                        output = invariantStringNumber.Substring(0, _tempVar).Replace(invariantNumberGroupSeparator, currentCultureNumberGroupSeparator) + currentCultureNumberDecimalSeparator + invariantStringNumber.Substring(_tempVar + invariantDecimalSeparator.Length).Replace(invariantNumberGroupSeparator, currentCultureNumberGroupSeparator);
                 }
                 catch (Exception exc)
                 {
