@@ -168,7 +168,7 @@ namespace MeasurementUnits.Tables
                             Name = "µS",
                             Value = "56",
                             Offset = 0.0,
-                            Factor = 0.00001,
+                            Factor = 0.000001,
                             NegativeValuesAllowed = false,
                         },
                         new MeasurementUnit()
@@ -184,7 +184,7 @@ namespace MeasurementUnits.Tables
                             Name = "mS",
                             Value = "247",
                             Offset = 0.0,
-                            Factor = 0.01,
+                            Factor = 0.001,
                             NegativeValuesAllowed = false,
                         },
                     },
@@ -596,7 +596,7 @@ namespace MeasurementUnits.Tables
                             Name = "W",
                             Value = "243",
                             Offset = 0.0,
-                            Factor = 1000,
+                            Factor = 1,
                             NegativeValuesAllowed = false,
                         },
                         new MeasurementUnit()
@@ -604,7 +604,7 @@ namespace MeasurementUnits.Tables
                             Name = "kW",
                             Value = "127",
                             Offset = 0.0,
-                            Factor = 1,
+                            Factor = 1000,
                             NegativeValuesAllowed = false,
                         },
                         new MeasurementUnit()
