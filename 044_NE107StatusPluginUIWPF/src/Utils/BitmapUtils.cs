@@ -71,6 +71,16 @@ namespace NE107StatusPlugin.UI.WPF.Utils
                     return PixelFormats.Bgra32;
                 case System.Drawing.Imaging.PixelFormat.Format32bppRgb:
                     return PixelFormats.Bgr32;
+                case System.Drawing.Imaging.PixelFormat.Format1bppIndexed:
+                    return PixelFormats.Indexed1;
+                case System.Drawing.Imaging.PixelFormat.Format4bppIndexed:
+                    return PixelFormats.Indexed4;
+                case System.Drawing.Imaging.PixelFormat.Format8bppIndexed:
+                    return PixelFormats.Indexed8;
+                case System.Drawing.Imaging.PixelFormat.Format16bppRgb555:
+                    return PixelFormats.Bgr555;
+                case System.Drawing.Imaging.PixelFormat.Format16bppRgb565:
+                    return PixelFormats.Bgr565;
             }
             return new System.Windows.Media.PixelFormat();
         }
