@@ -91,7 +91,13 @@ namespace NE107StatusPlugin.UI.WPF.ViewModels.Mapping
       InitialRead();
     }
 
-    public string StateText { get; private set; }
+    private string stateText;
+
+    public string StateText
+    {
+      get => stateText;
+      private set => SetProperty(ref stateText, value);
+    }
     
     public int OneCategoryLabelWidth => 30;
     
