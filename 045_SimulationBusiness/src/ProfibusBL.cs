@@ -38,8 +38,8 @@ namespace Simulation.Business
         private ProfibusBLDataTOT totToWrite; // Local functionblock copy for writing process
         /// <summary>
         /// Set from the requested target mode when a write starts. After the mode write it is
-        /// compared, as its ToString() text, against the block's target mode value before the
-        /// simulation values are written.
+        /// compared, as its ToString() text, against the actual mode read back from the device
+        /// before the simulation values are written.
         /// </summary>
         private int targetModeToValidate; // Validation value to check if writing process was successfull
 
@@ -232,21 +232,20 @@ namespace Simulation.Business
 
         /// <summary>
         /// Starts an asynchronous read of the block selected by simulationType, and the result
-        /// arrives through resultReadCallback. The callback is stored before the busy check so that
-        /// a rejected request still gets its failure reported to this caller. Int32.Parse throws if
+        /// arrives through resultReadCallback. The callback is stored only after the busy check, and
+        /// a rejected request gets its failure reported directly to its own callback. Int32.Parse throws if
         /// simulationType is not numeric text.
         /// </summary>
         public void ReadSimulationData(ReadSimulationDataResultCallback resultReadCallback)
         {
-            this.resultReadCallback = resultReadCallback;
             // A read or a write is still in progress, so this request fails immediately and the
-            // running one continues. The running operation will report through the callback that
-            // was just stored.
+            // running one continues. The running operation still reports through its own callback.
             if (state != StateMachine.DoNothing)
             {
-                ReturnReadFailure();
+                resultReadCallback(false, null);
                 return;
             }
+            this.resultReadCallback = resultReadCallback;
             // Must be set before the request is issued, because its completion handler relies on
             // Reading to route the results to the matching *Succeded method.
             state = StateMachine.Reading;
@@ -288,17 +287,17 @@ namespace Simulation.Business
             switch (Int32.Parse(blData.simulationType.Value))
             {
                 case (0):
-                    // Resolve the CommID for AI. Only the value aiTargetMode will be read to verify that the writing process has succeded.
+                    // Resolve the CommID for AI. Only the value aiActualMode will be read to verify that the writing process has succeded.
                     argumentsToRead = new IArgument[] { aiToWrite.aiActualMode };
                     break;
 
                 case (1):
-                    // Resolve the CommID for Tot. Only the value totTargetMode will be read to verify that the writing process has succeded.
+                    // Resolve the CommID for Tot. Only the value totActualMode will be read to verify that the writing process has succeded.
                     argumentsToRead = new IArgument[] { totToWrite.totActualMode };
                     break;
 
                 case (2):
-                    // Resolve the CommID for Ao. Only the value aoTargetMode will be read to verify that the writing process has succeded.
+                    // Resolve the CommID for Ao. Only the value aoActualMode will be read to verify that the writing process has succeded.
                     argumentsToRead = new IArgument[] { aoToWrite.aoActualMode };
                     break;
 
@@ -383,6 +382,10 @@ namespace Simulation.Business
             dcArguments.aiFailSafeMode.Value = GetValueByCommId(readValues, dcArguments.aiFailSafeMode.CommunicationId);
             dcArguments.aiFailSafeValue.Value = GetValueByCommId(readValues, dcArguments.aiFailSafeValue.CommunicationId);
             dcArguments.aiChannel.Value = GetValueByCommId(readValues, dcArguments.aiChannel.CommunicationId);
+            for (int i = 0; i < dcArguments.aiChannelUnits.Length; i++)
+            {
+                dcArguments.aiChannelUnits[i].Value = GetValueByCommId(readValues, dcArguments.aiChannelUnits[i].CommunicationId);
+            }
         }
 
         /// <summary>
@@ -570,9 +573,9 @@ namespace Simulation.Business
                 {
                     case (0):
                         // The comparison is on strings: targetModeToValidate is turned into text
-                        // with ToString() and compared against the stored Value text. A match
-                        // continues to step 2, anything else ends the write as failed.
-                        if (targetModeToValidate.ToString() == aiToWrite.aiTargetMode.Value)
+                        // with ToString() and compared against the mode text read back from the
+                        // device. A match continues to step 2, anything else ends the write as failed.
+                        if (targetModeToValidate.ToString() == GetValueByCommId(argumentsFromRequest, aiToWrite.aiActualMode.CommunicationId))
                         {
                             WriteSimulationValuesStep2();
                         }
@@ -583,7 +586,7 @@ namespace Simulation.Business
                         break;
 
                     case (1):
-                        if (targetModeToValidate.ToString() == totToWrite.totTargetMode.Value)
+                        if (targetModeToValidate.ToString() == GetValueByCommId(argumentsFromRequest, totToWrite.totActualMode.CommunicationId))
                         {
                             WriteSimulationValuesStep2();
                         }
@@ -594,7 +597,7 @@ namespace Simulation.Business
                         break;
 
                     case (2):
-                        if (targetModeToValidate.ToString() == aoToWrite.aoTargetMode.Value)
+                        if (targetModeToValidate.ToString() == GetValueByCommId(argumentsFromRequest, aoToWrite.aoActualMode.CommunicationId))
                         {
                             WriteSimulationValuesStep2();
                         }
@@ -759,7 +762,7 @@ namespace Simulation.Business
                     {
                         argumentsToWrite = new IArgument[] { aiToWrite.aiSimulationValue, aiToWrite.aiSimulationQuality, aiToWrite.aiSimulationStatus, aiToWrite.aiSimulationEnabled };
                     }
-                    if (Int32.Parse(aiToWrite.aiTargetMode.Value) == targetModeManual)
+                    else if (Int32.Parse(aiToWrite.aiTargetMode.Value) == targetModeManual)
                     {
                         argumentsToWrite = new IArgument[] { aiToWrite.aiSimulationValue, aiToWrite.aiSimulationQuality, aiToWrite.aiSimulationStatus, aiToWrite.aiSimulationEnabled, aiToWrite.aiOut, aiToWrite.aiQuality, aiToWrite.aiStatus };
                     }
@@ -767,6 +770,10 @@ namespace Simulation.Business
                     {
                         state = StateMachine.DoNothing;
                         resultWriteCallback(true);
+                    }
+                    else
+                    {
+                        ReturnWriteFailure();
                     }
                     break;
 
@@ -787,6 +794,10 @@ namespace Simulation.Business
                         state = StateMachine.DoNothing;
                         resultWriteCallback(true);
                     }
+                    else
+                    {
+                        ReturnWriteFailure();
+                    }
                     break;
 
                 case (2):
@@ -797,7 +808,7 @@ namespace Simulation.Business
                         state = StateMachine.DoNothing;
                         resultWriteCallback(true);
                     }
-                    if (Int32.Parse(aoToWrite.aoTargetMode.Value) == targetModeManual)
+                    else if (Int32.Parse(aoToWrite.aoTargetMode.Value) == targetModeManual)
                     {
                         argumentsToWrite = new IArgument[] { aoToWrite.aoOutValue, aoToWrite.aoOutQuality, aoToWrite.aoOutStatus };
                     }
@@ -805,6 +816,10 @@ namespace Simulation.Business
                     {
                         state = StateMachine.DoNothing;
                         resultWriteCallback(true);
+                    }
+                    else
+                    {
+                        ReturnWriteFailure();
                     }
                     break;
 
@@ -840,14 +855,14 @@ namespace Simulation.Business
         /// <param name="resultWriteCallback">the callback for transmission of the write result</param>
         public void WriteSimulationValues(ProfibusSimulationValues simulationValues, WriteSimulationValuesResultCallback resultWriteCallback)
         {
-            this.resultWriteCallback = resultWriteCallback;
-            // A busy instance rejects the request through the callback that was just stored, and
-            // the running operation keeps its state.
+            // A busy instance rejects the request through the callback passed in, and the running
+            // operation keeps its state and its callback.
             if (state != StateMachine.DoNothing)
             {
-                ReturnWriteFailure();
+                resultWriteCallback(false);
                 return;
             }
+            this.resultWriteCallback = resultWriteCallback;
 
             switch (Int32.Parse(blData.simulationType.Value))
             {
