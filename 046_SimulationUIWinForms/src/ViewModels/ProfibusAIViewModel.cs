@@ -250,10 +250,11 @@ namespace Simulation.UI.WinForms.ViewModels
             }
             set
             {
-                // Changing the target mode changes which panel is enabled, but no change notice
-                // for the panels is raised here. The panels refresh only when all properties are
-                // re-raised.
+                // Changing the target mode changes which panel is enabled, so the panels are
+                // notified here.
                 simulationData.targetMode = GlobalMethods.GetValueByIndex(value, UIData.modeList);
+                RaisePropertyChanged("SimulationPanelEnabled");
+                RaisePropertyChanged("AnalogInputPanelEnabled");
             }
         }
 

@@ -188,6 +188,7 @@ namespace Simulation.UI.WinForms.ViewModels
 			set
 			{
 				this.simulationData.targetMode = GlobalMethods.GetValueByIndex(value, UIData.modeList);
+				RaisePropertyChanged("TotalizerPanelEnabled");
 			}
 		}
 
