@@ -24,6 +24,8 @@ namespace HmiCore.Tests
 
                 Assert.Equal("1,234.5", converter.CurrentCultureNumberToInvariantNumber("1.234,5"));
                 Assert.Equal("1.234,5", converter.InvariantNumberToCurrentCultureNumber("1,234.5"));
+                Assert.Equal("1,234", converter.CurrentCultureNumberToInvariantNumber("1.234"));
+                Assert.Equal("1.234", converter.InvariantNumberToCurrentCultureNumber("1,234"));
                 Assert.Equal("abc", converter.CurrentCultureNumberToInvariantNumber("abc"));
                 Assert.Equal(1.5, converter.StringToDoubleIgnoreCulture("1,5"));
                 Assert.Equal(0, converter.StringToIntIgnoreCulture("1,5"));
