@@ -65,6 +65,19 @@ namespace ConversionPlugin.Tests
         }
 
         [Fact]
+        public void Reload_OfALockedArgument_TellsTheBindingsTheControlIsDisabled()
+        {
+            var control = new Control(new Argument("1", ArgumentType.Numeric), new Notifier());
+            var changes = new List<string>();
+            control.PropertyChanged += (sender, e) => changes.Add(e.PropertyName);
+
+            control.FromIArgument(new Argument("1", ArgumentType.Numeric) { IsLocked = true });
+
+            Assert.False(control.IsEnabled);
+            Assert.Contains(nameof(control.IsEnabled), changes);
+        }
+
+        [Fact]
         public void BitList_ChecksTheBitsOfTheValue_AndWritesTheCheckedOnes()
         {
             var notifier = new Notifier();
