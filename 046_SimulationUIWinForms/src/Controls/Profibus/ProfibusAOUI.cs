@@ -133,8 +133,8 @@ namespace Simulation.UI.WinForms.Controls.Profibus
             // Analog Output Configuration
             this.cbx_ActualMode.DataSource = viewModel.ModeValues;
             this.cbx_ActualMode.DataBindings.Add("SelectedIndex", viewModel, "ActualMode");
-            // Actual and target use the same ModeValues list. Under one BindingContext they share
-            // its CurrencyManager, so a position change in one combo box moves the other as well.
+            // ModeValues builds a new array on every get, so actual and target each get their own
+            // list and CurrencyManager, and a position change in one does not move the other.
             this.cbx_TargetMode.DataSource = viewModel.ModeValues;
             this.cbx_TargetMode.DataBindings.Add("SelectedIndex", viewModel, "TargetMode");
             this.cbx_FailSafeMode.DataSource = viewModel.FailSafeModeValues;
