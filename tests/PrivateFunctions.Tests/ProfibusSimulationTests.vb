@@ -55,10 +55,12 @@ Public Class ProfibusSimulationTests
             Assert.Equal({1, 8}, {rig.Device.Commands(160)(6), rig.Device.Commands(160)(15)})
             Assert.Equal("42.5", Shows(ai, "tbx_SimValue"))
 
-            ' The fractional simulation value is the function's argument when it opens again.
+            ' The fractional simulation value is the function's argument when it opens again; the channel
+            ' unit (the block's last word), changed to degF since the upload, is read from the device.
             ai.FindForm().Close()
+            rig.Device.Commands(160)(rig.Device.Commands(160).Length - 1) = &HEA
             ai = rig.Open("SIM_AI")
-            Assert.True(FrameRig.WaitFor(Function() Shows(ai, "tbx_SimValue") = "42.5" AndAlso ai.Enabled))
+            Assert.True(FrameRig.WaitFor(Function() Shows(ai, "tbx_SimValue") = "42.5" AndAlso Shows(ai, "lbl_U1") = "degF" AndAlso ai.Enabled))
 
             ' The totalizer and the analog output read their blocks.
             rig.Device.Commands(161) = FrameRig.Float(1300.5F).Concat(rig.Device.Commands(161).Skip(4)).ToArray()
@@ -74,6 +76,24 @@ Public Class ProfibusSimulationTests
             FrameRig.Find(Of Button)(ao, "btn_WriteToDevice").PerformClick()
             Assert.True(FrameRig.WaitFor(Function() rig.Messages.Count = 1))
             Assert.Equal("Simulation: Unable to write the simulation values to the device.", rig.Messages(0))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ProfibusSimulationWriteFailsWhenTheBlockStaysInItsMode()
+        Using rig As New FrameRig("ha45d601_1_00.CDtmMain", "ha45d601")
+            ' The AI block is in manual mode and stays there: its actual mode does not follow the target.
+            rig.Device.Commands(163) = {16, 8, 8}
+            rig.Device.Commands(160)(15) = 16
+            Dim ai As Control = rig.Open("SIM_AI")
+            Assert.True(FrameRig.WaitFor(Function() Shows(ai, "cbx_TargetMode") = "Manual" AndAlso ai.Enabled))
+            FrameRig.Find(Of TextBox)(ai, "tbx_SimValue").Text = "42.5"
+            FrameRig.Find(Of TextBox)(ai, "tbx_SimValue").DataBindings("Text").WriteValue()
+            Choose(ai, "cbx_TargetMode", 0)
+            FrameRig.Find(Of Button)(ai, "btn_WriteToDevice").PerformClick()
+            Assert.True(FrameRig.WaitFor(Function() rig.Messages.Count = 1 AndAlso ai.Enabled))
+            Assert.Equal("Simulation: Unable to write the simulation values to the device.", rig.Messages(0))
+            Assert.NotEqual(FrameRig.Float(42.5), rig.Device.Commands(160).Take(4))
         End Using
     End Sub
 End Class
