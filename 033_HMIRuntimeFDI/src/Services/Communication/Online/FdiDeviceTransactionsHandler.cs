@@ -48,21 +48,24 @@ namespace HMI.Runtime.FDI.Services.Communication.Online
         /// </summary>
         public void CreateReadTransaction(IEnumerable<IArgument> inputArguments, ReadRequestCompleted readOperationCompletedCallback, int maxAge, bool useOffline)
         {
-            _pendingDeviceTransactions.Add(new FdiDeviceReadTransaction(inputArguments, _deviceAccess, readOperationCompletedCallback, maxAge, useOffline));
+            lock (_pendingDeviceTransactions)
+                _pendingDeviceTransactions.Add(new FdiDeviceReadTransaction(inputArguments, _deviceAccess, readOperationCompletedCallback, maxAge, useOffline));
             
             PerformTransaction();
         }
 
         public void CreateWriteTransaction(IEnumerable<IArgument> inputArguments, WriteRequestCompleted writeOperationCompletedCallback, bool useOffline)
         {
-            _pendingDeviceTransactions.Add(new FdiDeviceWriteTransaction(inputArguments, _deviceAccess, writeOperationCompletedCallback, useOffline));
+            lock (_pendingDeviceTransactions)
+                _pendingDeviceTransactions.Add(new FdiDeviceWriteTransaction(inputArguments, _deviceAccess, writeOperationCompletedCallback, useOffline));
 
             PerformTransaction();
         }
 
         public void CreateBrowseTransaction(BrowseRequestCompleted browseOperationCompletedCallback, bool browseAll)
         {
-            _pendingDeviceTransactions.Add(new FdiDeviceBrowseTransaction(_deviceAccess, browseOperationCompletedCallback, browseAll));
+            lock (_pendingDeviceTransactions)
+                _pendingDeviceTransactions.Add(new FdiDeviceBrowseTransaction(_deviceAccess, browseOperationCompletedCallback, browseAll));
        
             PerformTransaction();
         }
@@ -130,22 +133,27 @@ namespace HMI.Runtime.FDI.Services.Communication.Online
         /// </summary>
         private void PerformTransaction()
         {
-            if (_activeDeviceTransaction == null && _pendingDeviceTransactions.Count > 0)
+            FdiDeviceTransaction nextTransaction;
+            lock (_pendingDeviceTransactions)
             {
+                if (_activeDeviceTransaction != null || _pendingDeviceTransactions.Count == 0)
+                    return;
+
                 _activeDeviceTransaction = _pendingDeviceTransactions[0];
 
                 // The transaction leaves the queue before it starts, so a finish raised during
                 // StartTransaction does not see it still queued.
                 _pendingDeviceTransactions.Remove(_activeDeviceTransaction);
-
-                _activeDeviceTransaction.TransactionFinished += TransactionFinishedHandler;
-
-                // Set before StartTransaction, because the transaction may finish and clear this
-                // flag during that call.
-                _communicationProgress.IsActive = true;
-
-                _activeDeviceTransaction.StartTransaction();
+                nextTransaction = _activeDeviceTransaction;
             }
+
+            nextTransaction.TransactionFinished += TransactionFinishedHandler;
+
+            // Set before StartTransaction, because the transaction may finish and clear this
+            // flag during that call.
+            _communicationProgress.IsActive = true;
+
+            nextTransaction.StartTransaction();
         }
 
         private void TransactionFinishedHandler(object sender, EventArgs args)
@@ -159,7 +167,8 @@ namespace HMI.Runtime.FDI.Services.Communication.Online
 
             // Must be cleared before PerformTransaction, or its guard would keep the next request
             // from starting.
-            _activeDeviceTransaction = null;
+            lock (_pendingDeviceTransactions)
+                _activeDeviceTransaction = null;
 
             PerformTransaction();
         }
