@@ -88,8 +88,14 @@ namespace HMI.Runtime.FDI.Services.Communication.Online
                     }
                 }
             }
-            OperationCompletedCallback?.Invoke(resultArguments, hasError ? RequestStatus.Failure : RequestStatus.Success);
-            NotifyTransactionFinished();
+            try
+            {
+                OperationCompletedCallback?.Invoke(resultArguments, hasError ? RequestStatus.Failure : RequestStatus.Success);
+            }
+            finally
+            {
+                NotifyTransactionFinished();
+            }
         }
 
         private void ReadData()

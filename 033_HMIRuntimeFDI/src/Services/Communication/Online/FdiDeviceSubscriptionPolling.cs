@@ -73,11 +73,17 @@ namespace HMI.Runtime.FDI.Services.Communication.Online
         {
             // Failed polls are not reported, but the flag is still cleared so the next tick can
             // read again.
-            if (requestStatus == RequestStatus.Success)
+            try
             {
-                MonitoredDataChangedCallback?.Invoke(readResults, Id);
+                if (requestStatus == RequestStatus.Success)
+                {
+                    MonitoredDataChangedCallback?.Invoke(readResults, Id);
+                }
             }
-            _isRequestInProgress = false;
+            finally
+            {
+                _isRequestInProgress = false;
+            }
         }
     }
 }
