@@ -128,6 +128,14 @@ namespace Fdt1Runtime.Tests
         }
 
         [Fact]
+        public void Plugin_NavigatesNowhereWhileTheDtmDoesNotListen()
+        {
+            IExternGUIControl holder = Fdt1PluginLoader.LoadPlugin(Arguments(), env);
+
+            ((TestPlugin)((FdtPluginHolder)holder).PluginControl).Context.Navigation.Open("Diagnosis", "Node1");
+        }
+
+        [Fact]
         public void Plugin_ChangesTheDtmDataModelThroughTheUpdateCycle()
         {
             var sp = new FunctionArgument("SP", "7", "SP_ITEM");
@@ -188,6 +196,33 @@ namespace Fdt1Runtime.Tests
             Thread.Sleep(200);
             communication.CancelSubscription(subscription);
             Assert.Equal(new[] { "2.5" }, changes);
+        }
+
+        [Fact]
+        public void Subscription_KeepsPollingAfterTheCallbackThrewOnce()
+        {
+            IExternGUIControl holder = Fdt1PluginLoader.LoadPlugin(Arguments(new FunctionArgument("PV", "1.5", "PV_ITEM")), env);
+            IContext context = ((TestPlugin)((FdtPluginHolder)holder).PluginControl).Context;
+            IDeviceCommunication communication = context.DeviceAccess.OnlineAccess.DeviceCommunication;
+
+            var changes = new List<string>();
+            Guid subscription = communication.CreateSubscription(new[] { context.Arguments[0] }, (r, id) =>
+            {
+                lock (changes)
+                {
+                    changes.Add((string)r.Single().Data.Value);
+                    if (changes.Count == 1)
+                    {
+                        throw new InvalidOperationException("The plug-in failed.");
+                    }
+                }
+            }, 20, true);
+            device.Values["PV_ITEM"] = "2.5";
+            WaitFor(() => changes.Count == 1);
+            device.Values["PV_ITEM"] = "3.5";
+            WaitFor(() => changes.Count == 2);
+            communication.CancelSubscription(subscription);
+            Assert.Equal(new[] { "2.5", "3.5" }, changes);
         }
     }
 }
