@@ -253,8 +253,8 @@ namespace HMI.Runtime.FDI
                 if (window != null)
                 {
                     window.SizeToContent = SizeToContent.Manual;
-                    window.MinWidth = 800;
-                    window.MinHeight = 600;
+                    window.MinWidth = ViewMinWidth;
+                    window.MinHeight = ViewMinHeight;
                     window.MaxWidth = System.Double.PositiveInfinity;
                     window.MaxHeight = System.Double.PositiveInfinity;
 
