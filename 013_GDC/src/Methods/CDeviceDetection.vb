@@ -331,7 +331,7 @@ Friend Class CDeviceDetection
                 If (FunctionArguments(V_NO).Value.Length = V_NO_LENGTH) Then
                     'transmitter type
 
-                    Select Case FunctionArguments(V_NO).Value.Chars(6)
+                    Select Case FunctionArguments(V_NO).Value.Chars(V_NO_FEATURE_2)
 
                         Case "1"
                             ' Each Remove/Insert pair replaces one character in place. The C
@@ -355,7 +355,7 @@ Friend Class CDeviceDetection
 
 
                     'output
-                    Select Case FunctionArguments(V_NO).Value.Chars(9)
+                    Select Case FunctionArguments(V_NO).Value.Chars(V_NO_FEATURE_5)
 
                         Case "5"
                             FunctionArguments(C_NO).Value = FunctionArguments(C_NO).Value.Remove(C_NO_FEATURE_2, 1)
