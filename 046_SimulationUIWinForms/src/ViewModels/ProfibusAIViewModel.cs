@@ -60,11 +60,11 @@ namespace Simulation.UI.WinForms.ViewModels
             {
                 switch (simulationData.targetMode)
                 {
-                    case 0008:  //automatic
+                    case GlobalConst.Automatic:
                         return true;
-                    case 0016:  // manual
+                    case GlobalConst.Manual:
                         return false;
-                    case 0128:  // out of service
+                    case GlobalConst.OutOfService:
                         return false;
                     default:
                         return false;
@@ -82,11 +82,11 @@ namespace Simulation.UI.WinForms.ViewModels
             {
                 switch (simulationData.targetMode)
                 {
-                    case 0008:  //automatic
+                    case GlobalConst.Automatic:
                         return false;
-                    case 0016:  // manual
+                    case GlobalConst.Manual:
                         return true;
-                    case 0128:  // out of service
+                    case GlobalConst.OutOfService:
                         return false;
                     default:
                         return false;
