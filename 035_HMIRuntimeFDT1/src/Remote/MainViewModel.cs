@@ -68,7 +68,7 @@ namespace HMI.Runtime.FDT1.Remote
             UserControl pluginControl = this.plugin.PluginView as UserControl;
             if (pluginControl != null)
             {
-                this.ViewContent = pluginControl as UserControl;
+                this.ViewContent = pluginControl;
                 this.ViewTitle = this.plugin.PluginId;
             }
             else

@@ -26,9 +26,7 @@ namespace Simulation.UI.WinForms.ViewModels
         {
             UIData = initData;
 
-            // The cast throws InvalidCastException if the initial data set is not AI simulation
-            // data.
-            simulationData = (ProfibusAISimulationData)initData.initialDataSet;
+            simulationData = initData.initialDataSet;
 
             // Must run after simulationData is set, because the read works on the current data
             // set.

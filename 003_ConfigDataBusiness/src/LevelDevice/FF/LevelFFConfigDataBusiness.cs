@@ -43,7 +43,7 @@ namespace ConfigData.Business.LevelDevice.FF
         {
             var lst = new List<IArgument>();
             var argFF = Arguments as IFFConfigDataArguments;
-            var dependencyFF = argFF.DependencyArguments as IFFConfigDependencyArguments;
+            var dependencyFF = argFF.DependencyArguments;
 
             // Both lookups can return null when a unit code is missing from LengthsUnits, and the
             // conversion below then throws on Factor or Offset.

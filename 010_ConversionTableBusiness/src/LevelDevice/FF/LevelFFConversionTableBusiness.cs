@@ -67,7 +67,7 @@ namespace ConversionTable.Business.LevelDevice.FF
         /// <param name="arguments">Arguments</param>
         public LevelFFConversionTableBusiness(IFFConversionTableArguments arguments, IDeviceAccess deviceAccess)
         {
-            this.Arguments = arguments as IFFConversionTableArguments;
+            this.Arguments = arguments;
             this.deviceAccess = deviceAccess;
             this.StateMachine = new StateMachine();
 

@@ -323,7 +323,7 @@ namespace HMI.Controls.WPF.Containers.DockingGroup
 
 		public static object GetIsContentTaken( DependencyObject obj )
 		{
-			return ( object )obj.GetValue( IsContentTakenProperty );
+			return obj.GetValue( IsContentTakenProperty );
 		}
 
 		public static void SetIsContentTaken( DependencyObject obj, object value )

@@ -208,14 +208,14 @@ namespace HMI.Runtime.FDT1.Services.Environment
                 XmlNode dec = xmldoc.CreateXmlDeclaration("1.0", "UTF-8", null);
                 xmldoc.AppendChild(dec);
 
-                XmlElement xmlSettings = (XmlElement)xmldoc.CreateElement("Settings");
+                XmlElement xmlSettings = xmldoc.CreateElement("Settings");
 
                 foreach (var setting in settings)
                 {
-                    XmlElement xmlSetting = (XmlElement)xmldoc.CreateElement("Setting");
-                    XmlAttribute name = (XmlAttribute)xmldoc.CreateAttribute("Name");
+                    XmlElement xmlSetting = xmldoc.CreateElement("Setting");
+                    XmlAttribute name = xmldoc.CreateAttribute("Name");
                     name.Value = setting.Name;
-                    XmlAttribute value = (XmlAttribute)xmldoc.CreateAttribute("Value");
+                    XmlAttribute value = xmldoc.CreateAttribute("Value");
                     value.Value = setting.Value;
 
                     xmlSetting.Attributes.Append(name);
