@@ -248,7 +248,7 @@ Public Class CMethodTracer
             If Not (m_LeaveMethodDelegate Is Nothing) Then
                 ' The depth is taken after the pop, so it equals the value the enter delegate
                 ' received for the same method.
-                m_LeaveMethodDelegate.Invoke(CType(aMethod, System.Reflection.MethodBase), aThreadMethods.Count)
+                m_LeaveMethodDelegate.Invoke(aMethod, aThreadMethods.Count)
             End If
         End If
     End Sub
@@ -274,7 +274,7 @@ Public Class CMethodTracer
             ' Delegaten aufrufen
             If Not (m_LeaveMethodDelegate Is Nothing) Then
                 ' As in the other overload, this is the same depth that was reported on entry.
-                m_LeaveMethodDelegate.Invoke(CType(aMethod, System.Reflection.MethodBase), aThreadMethods.Count)
+                m_LeaveMethodDelegate.Invoke(aMethod, aThreadMethods.Count)
             End If
         End If
     End Sub

@@ -273,7 +273,7 @@ Friend Class CDeviceDetection
                             CharFound = False
                             For k As Integer = 0 To ArraySplit(1).Length - 1
                                 'if a structure found go out from loop otherwise go on with the next
-                                If (CStr(New String(DetectStr.ToCharArray(), CInt(ArraySplit(0)) - 1 + C_NO_FEATURE_1, 1)) = CStr(New String(ArraySplit(1).ToCharArray(), k, 1))) Then
+                                If (New String(DetectStr.ToCharArray(), CInt(ArraySplit(0)) - 1 + C_NO_FEATURE_1, 1) = New String(ArraySplit(1).ToCharArray(), k, 1)) Then
                                     CharFound = True
                                     Exit For
                                 End If

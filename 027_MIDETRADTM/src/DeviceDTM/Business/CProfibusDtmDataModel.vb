@@ -527,7 +527,7 @@ Public Class CProfibusDtmDataModel
 
                             ' Check that all active IO channels are not protected
                             For Each lModelChannel As CProfibusIOChannel In CType(lPBDefaults.Children, SortedList).Values
-                                Dim lDtmChannel As CDtmChannel = CType(Me.Channels(lModelChannel.ChannelName), CDtmChannel)
+                                Dim lDtmChannel As CDtmChannel = Me.Channels(lModelChannel.ChannelName)
                                 If lDtmChannel IsNot Nothing AndAlso lDtmChannel.Active AndAlso _
                                 lDtmChannel.ChannelParameter.FDTChannelElement.ProtectedByChannelAssignment Then
                                     Me.RTContext.Tracer.ReportMessage(String.Format("Cannot change module type of slot {0} because associated channel '{1}' is protected.", _
@@ -723,7 +723,7 @@ Public Class CProfibusDtmDataModel
                         'If the actual type is contained in the channel than activate it
                         If lModelChannel.IsActiveFor(lModuleTypeId) Then
 
-                            Dim lDTMChannel As CDtmChannel = DirectCast(Me.Channels(lModelChannel.ChannelName), CDtmChannel)
+                            Dim lDTMChannel As CDtmChannel = Me.Channels(lModelChannel.ChannelName)
                             If lDTMChannel IsNot Nothing Then
                                 lDTMChannel.Active = True
                                 Me.RTContext.Tracer.ReportMessage(String.Format("Activate channel {0}.", lModelChannel.ToString), ITracer.RTSeverity.tscNone, False)
@@ -813,7 +813,7 @@ Public Class CProfibusDtmDataModel
                     If Not lLocked Then
                         ' Check that all active IO channels are not protected
                         For Each lModelChannel As CProfibusIOChannel In CType(lPBDefaults.Children, SortedList).Values
-                            Dim lDtmChannel As CDtmChannel = CType(Me.Channels(lModelChannel.ChannelName), CDtmChannel)
+                            Dim lDtmChannel As CDtmChannel = Me.Channels(lModelChannel.ChannelName)
                             If lDtmChannel IsNot Nothing AndAlso lDtmChannel.Active AndAlso _
                             lDtmChannel.ChannelParameter.FDTChannelElement.ProtectedByChannelAssignment Then
                                 lLocked = True
