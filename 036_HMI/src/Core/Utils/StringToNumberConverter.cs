@@ -48,20 +48,16 @@ namespace HMI.Core.Utils {
         /// <returns></returns>
         private bool IsNumber(string input, CultureInfo culture)
         {
-            double _tempVar;
             // NumberStyles.Any accepts group separators, currency symbols, signs and exponents, so
             // text such as "1.234,5" can count as a number under a culture that uses a comma
             // decimal separator.
-            if (double.TryParse(Convert.ToString(input, culture), NumberStyles.Any, culture.NumberFormat, out _tempVar))
+            if (double.TryParse(Convert.ToString(input, culture), NumberStyles.Any, culture.NumberFormat, out _))
                 return true;
-            int _tempVar2;
-            if (int.TryParse(Convert.ToString(input, culture), NumberStyles.Any, culture.NumberFormat, out _tempVar2))
+            if (int.TryParse(Convert.ToString(input, culture), NumberStyles.Any, culture.NumberFormat, out _))
                 return true;
-            decimal _tempVar3;
-            if (decimal.TryParse(Convert.ToString(input, culture), NumberStyles.Any, culture.NumberFormat, out _tempVar3))
+            if (decimal.TryParse(Convert.ToString(input, culture), NumberStyles.Any, culture.NumberFormat, out _))
                 return true;
-            byte _tempVar4;
-            if (byte.TryParse(Convert.ToString(input, culture), NumberStyles.Any, culture.NumberFormat, out _tempVar4))
+            if (byte.TryParse(Convert.ToString(input, culture), NumberStyles.Any, culture.NumberFormat, out _))
                 return true;
             return false;
         }
