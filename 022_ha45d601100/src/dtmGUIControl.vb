@@ -72,9 +72,7 @@ Public Class CDtmMain
             Dim version As Version = Reflection.Assembly.GetAssembly(Me.GetType).GetName().Version
 
             If Not version Is Nothing Then
-                Dim formatstring As String = "{0}.{1}.{2}.{3}"
-                Dim tmp As String = String.Format(formatstring, version.Major, version.Minor, version.Build, version.Revision)
-                info &= tmp
+                info &= String.Format("{0}.{1}.{2}.{3}", version.Major, version.Minor, version.Build, version.Revision)
             Else
                 info &= "not yet accessible"
             End If

@@ -338,8 +338,7 @@ Namespace DtmMainPrototypes
             If RTContext Is Nothing = False Then
                 Dim ver As Version = Reflection.Assembly.GetAssembly(Me.GetType).GetName.Version
                 If ver IsNot Nothing Then
-                    Dim tmp As String = String.Format("{0}.{1}.{2}.{3}", ver.Major, ver.Minor, ver.Build, ver.Revision)
-                    strAboutText += tmp
+                    strAboutText += String.Format("{0}.{1}.{2}.{3}", ver.Major, ver.Minor, ver.Build, ver.Revision)
                 Else
                     strAboutText += "not yet accessible"
                 End If
