@@ -159,20 +159,20 @@ Public Class Form1
                 ' Opening for write needs administrator rights; a refusal ends in the catch.
                 rW = Microsoft.Win32.Registry.ClassesRoot.OpenSubKey("CLSID\" & myID.ToString("B") & "\InprocServer32", True)
                 If Not rW Is Nothing Then
-                    Dim tmp As String
+                    Dim assemblyFolder As String
                     ' A missing CodeBase value throws here and is reported by the catch as a
                     ' failed switch.
-                    tmp = rW.GetValue("CodeBase").ToString()
-                    tmp = tmp.Replace("file:///", "") 'remove file:/// prefix
-                    tmp = tmp.Replace("/", "\") 'replace / with ordinary \ 
-                    tmp = tmp.Substring(0, tmp.LastIndexOf("\")) 'remove last portion of path
+                    assemblyFolder = rW.GetValue("CodeBase").ToString()
+                    assemblyFolder = assemblyFolder.Replace("file:///", "") 'remove file:/// prefix
+                    assemblyFolder = assemblyFolder.Replace("/", "\") 'replace / with ordinary \ 
+                    assemblyFolder = assemblyFolder.Substring(0, assemblyFolder.LastIndexOf("\")) 'remove last portion of path
                     ' These cases follow the item order of cbWrappers, the same order
                     ' DetectCurrentWrapperSetting uses to preselect.
                     Select Case cbWrappers.SelectedIndex
                         Case 0
-                            rW.SetValue("", tmp + "\" + CPP_WRAPPER)
+                            rW.SetValue("", assemblyFolder + "\" + CPP_WRAPPER)
                         Case 1
-                            rW.SetValue("", tmp + "\" + SMALL_WRAPPER)
+                            rW.SetValue("", assemblyFolder + "\" + SMALL_WRAPPER)
                         Case 2
                             ' Only the wrapper DLLs get the assembly folder; mscoree.dll is
                             ' written as a bare file name.
