@@ -80,9 +80,9 @@ namespace HMI.Core.Utils {
                     output = currentCultureStringNumber.Replace(currentCultureNumberGroupSeparator, invariantNumberGroupSeparator);
                     // Only the last occurrence is replaced, and it is located in the original text,
                     // because after the group swap the same character may also stand for a group separator.
-                    int _tempVar = currentCultureStringNumber.LastIndexOf(currentCultureNumberDecimalSeparator);
-                    if (_tempVar >= 0)
-                        output = currentCultureStringNumber.Substring(0, _tempVar).Replace(currentCultureNumberGroupSeparator, invariantNumberGroupSeparator) + invariantDecimalSeparator + currentCultureStringNumber.Substring(_tempVar + currentCultureNumberDecimalSeparator.Length).Replace(currentCultureNumberGroupSeparator, invariantNumberGroupSeparator);
+                    int decimalSeparatorIndex = currentCultureStringNumber.LastIndexOf(currentCultureNumberDecimalSeparator);
+                    if (decimalSeparatorIndex >= 0)
+                        output = currentCultureStringNumber.Substring(0, decimalSeparatorIndex).Replace(currentCultureNumberGroupSeparator, invariantNumberGroupSeparator) + invariantDecimalSeparator + currentCultureStringNumber.Substring(decimalSeparatorIndex + currentCultureNumberDecimalSeparator.Length).Replace(currentCultureNumberGroupSeparator, invariantNumberGroupSeparator);
                 }
                 catch (Exception exc)
                 {
@@ -108,9 +108,9 @@ namespace HMI.Core.Utils {
                     // This mirrors the conversion above. For example, going to a
                     // "," decimal culture, "1,234.5" becomes "1.234" + "," + "5", that is "1.234,5".
                     output = invariantStringNumber.Replace(invariantNumberGroupSeparator, currentCultureNumberGroupSeparator);
-                    int _tempVar = invariantStringNumber.LastIndexOf(invariantDecimalSeparator);
-                    if (_tempVar >= 0)
-                        output = invariantStringNumber.Substring(0, _tempVar).Replace(invariantNumberGroupSeparator, currentCultureNumberGroupSeparator) + currentCultureNumberDecimalSeparator + invariantStringNumber.Substring(_tempVar + invariantDecimalSeparator.Length).Replace(invariantNumberGroupSeparator, currentCultureNumberGroupSeparator);
+                    int decimalSeparatorIndex = invariantStringNumber.LastIndexOf(invariantDecimalSeparator);
+                    if (decimalSeparatorIndex >= 0)
+                        output = invariantStringNumber.Substring(0, decimalSeparatorIndex).Replace(invariantNumberGroupSeparator, currentCultureNumberGroupSeparator) + currentCultureNumberDecimalSeparator + invariantStringNumber.Substring(decimalSeparatorIndex + invariantDecimalSeparator.Length).Replace(invariantNumberGroupSeparator, currentCultureNumberGroupSeparator);
                 }
                 catch (Exception exc)
                 {
