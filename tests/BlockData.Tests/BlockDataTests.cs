@@ -59,6 +59,8 @@ namespace BlockData.Tests
 
             device.Answer = RequestStatus.Failure;
             Assert.Null(Read(ConfigDataBusinessFactory.CreateBusiness(device, contract, true)));
+            // A device that cannot answer online makes the read itself throw.
+            Assert.Null(Read(ConfigDataBusinessFactory.CreateBusiness(new OfflineDevice(), contract, true)));
         }
 
         [Fact]

@@ -28,6 +28,19 @@ namespace ConversionPlugin.Tests
             Assert.Null(ConversionChartTableItem.FromCSVLine("level;volume"));
         }
 
+        [Fact]
+        public void CancelledEdit_RestoresTheRow_AlsoAMissingValue()
+        {
+            var item = new ConversionChartTableItem(5, null);
+
+            item.BeginEdit();
+            item.ConvertedValue = 20;
+            item.CancelEdit();
+
+            Assert.Equal(new double?[] { 5, null }, new[] { item.Unit, item.ConvertedValue });
+            Assert.False(item.IsValidItem);
+        }
+
         [Theory]
         [InlineData(eTableValidatorError.InvalidaPoint, 1, "0;0 5;")]
         [InlineData(eTableValidatorError.ValueTooHigh, 1, "0;0 0;10")]

@@ -27,6 +27,18 @@ namespace HmiCore.Tests
         }
 
         [Fact]
+        public void HartUnits_ConvertConductanceAndPowerThroughTheirBaseUnit()
+        {
+            IUnitService service = UnitServiceFactory.GetUnitService(BusType.HART);
+            double ConvertUnit(double value, string from, string to) => UnitConversion.ConvertActualValueInCustomUnit(value, service.GetUnit(from), service.GetUnit(to));
+
+            Assert.Equal(0.0025, ConvertUnit(2500, "56", "246"), 9);
+            Assert.Equal(2.5, ConvertUnit(2500, "247", "246"), 9);
+            Assert.Equal(2.5, ConvertUnit(2500, "243", "127"), 9);
+            Assert.Equal(1.5, ConvertUnit(1500, "127", "244"), 9);
+        }
+
+        [Fact]
         public void UnitConversion_ConvertsWithFactorAndOffset_AndParsesEitherSeparator()
         {
             Assert.Equal(2000, UnitConversion.ConvertActualValueInCustomUnit(2, 1000, 0, 1, 0));
