@@ -26,9 +26,7 @@ namespace Simulation.UI.WinForms.ViewModels
         {
             UIData = initData;
 
-            // The cast throws InvalidCastException if the initial data set is not AI simulation
-            // data.
-            simulationData = (ProfibusAISimulationData)initData.initialDataSet;
+            simulationData = initData.initialDataSet;
 
             // Must run after simulationData is set, because the read works on the current data
             // set.
@@ -60,11 +58,11 @@ namespace Simulation.UI.WinForms.ViewModels
             {
                 switch (simulationData.targetMode)
                 {
-                    case 0008:  //automatic
+                    case GlobalConst.Automatic:
                         return true;
-                    case 0016:  // manual
+                    case GlobalConst.Manual:
                         return false;
-                    case 0128:  // out of service
+                    case GlobalConst.OutOfService:
                         return false;
                     default:
                         return false;
@@ -82,11 +80,11 @@ namespace Simulation.UI.WinForms.ViewModels
             {
                 switch (simulationData.targetMode)
                 {
-                    case 0008:  //automatic
+                    case GlobalConst.Automatic:
                         return false;
-                    case 0016:  // manual
+                    case GlobalConst.Manual:
                         return true;
-                    case 0128:  // out of service
+                    case GlobalConst.OutOfService:
                         return false;
                     default:
                         return false;
@@ -250,10 +248,11 @@ namespace Simulation.UI.WinForms.ViewModels
             }
             set
             {
-                // Changing the target mode changes which panel is enabled, but no change notice
-                // for the panels is raised here. The panels refresh only when all properties are
-                // re-raised.
+                // Changing the target mode changes which panel is enabled, so the panels are
+                // notified here.
                 simulationData.targetMode = GlobalMethods.GetValueByIndex(value, UIData.modeList);
+                RaisePropertyChanged("SimulationPanelEnabled");
+                RaisePropertyChanged("AnalogInputPanelEnabled");
             }
         }
 

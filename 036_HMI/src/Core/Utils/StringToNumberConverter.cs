@@ -48,20 +48,16 @@ namespace HMI.Core.Utils {
         /// <returns></returns>
         private bool IsNumber(string input, CultureInfo culture)
         {
-            double _tempVar;
             // NumberStyles.Any accepts group separators, currency symbols, signs and exponents, so
             // text such as "1.234,5" can count as a number under a culture that uses a comma
             // decimal separator.
-            if (double.TryParse(Convert.ToString(input, culture), NumberStyles.Any, culture.NumberFormat, out _tempVar))
+            if (double.TryParse(Convert.ToString(input, culture), NumberStyles.Any, culture.NumberFormat, out _))
                 return true;
-            int _tempVar2;
-            if (int.TryParse(Convert.ToString(input, culture), NumberStyles.Any, culture.NumberFormat, out _tempVar2))
+            if (int.TryParse(Convert.ToString(input, culture), NumberStyles.Any, culture.NumberFormat, out _))
                 return true;
-            decimal _tempVar3;
-            if (decimal.TryParse(Convert.ToString(input, culture), NumberStyles.Any, culture.NumberFormat, out _tempVar3))
+            if (decimal.TryParse(Convert.ToString(input, culture), NumberStyles.Any, culture.NumberFormat, out _))
                 return true;
-            byte _tempVar4;
-            if (byte.TryParse(Convert.ToString(input, culture), NumberStyles.Any, culture.NumberFormat, out _tempVar4))
+            if (byte.TryParse(Convert.ToString(input, culture), NumberStyles.Any, culture.NumberFormat, out _))
                 return true;
             return false;
         }
@@ -78,15 +74,15 @@ namespace HMI.Core.Utils {
             {
                 try
                 {
-                    // Group separators are swapped before the decimal one. For example, with
-                    // current "." group and "," decimal, "1.234,5" first becomes "1,234,5" and
-                    // then "1,234.5".
+                    // Group separators are swapped on each side of the decimal one. For example, with
+                    // current "." group and "," decimal, "1.234,5" becomes "1,234" + "." + "5",
+                    // that is "1,234.5".
                     output = currentCultureStringNumber.Replace(currentCultureNumberGroupSeparator, invariantNumberGroupSeparator);
-                    // Only the last occurrence is replaced, because after the group swap the same
-                    // character may also stand for a group separator earlier in the string.
-                    int _tempVar = output.LastIndexOf(currentCultureNumberDecimalSeparator);
-                    if (_tempVar >= 0)
-                        output = output.Remove(_tempVar, currentCultureNumberDecimalSeparator.Length).Insert(_tempVar, invariantDecimalSeparator);
+                    // Only the last occurrence is replaced, and it is located in the original text,
+                    // because after the group swap the same character may also stand for a group separator.
+                    int decimalSeparatorIndex = currentCultureStringNumber.LastIndexOf(currentCultureNumberDecimalSeparator);
+                    if (decimalSeparatorIndex >= 0)
+                        output = currentCultureStringNumber.Substring(0, decimalSeparatorIndex).Replace(currentCultureNumberGroupSeparator, invariantNumberGroupSeparator) + invariantDecimalSeparator + currentCultureStringNumber.Substring(decimalSeparatorIndex + currentCultureNumberDecimalSeparator.Length).Replace(currentCultureNumberGroupSeparator, invariantNumberGroupSeparator);
                 }
                 catch (Exception exc)
                 {
@@ -109,12 +105,12 @@ namespace HMI.Core.Utils {
             {
                 try
                 {
-                    // This is the reverse order of the conversion above. For example, going to a
-                    // "," decimal culture, "1,234.5" becomes "1.234.5" and then "1.234,5".
+                    // This mirrors the conversion above. For example, going to a
+                    // "," decimal culture, "1,234.5" becomes "1.234" + "," + "5", that is "1.234,5".
                     output = invariantStringNumber.Replace(invariantNumberGroupSeparator, currentCultureNumberGroupSeparator);
-                    int _tempVar = output.LastIndexOf(invariantDecimalSeparator);
-                    if (_tempVar >= 0)
-                        output = output.Remove(_tempVar, invariantDecimalSeparator.Length).Insert(_tempVar, currentCultureNumberDecimalSeparator);
+                    int decimalSeparatorIndex = invariantStringNumber.LastIndexOf(invariantDecimalSeparator);
+                    if (decimalSeparatorIndex >= 0)
+                        output = invariantStringNumber.Substring(0, decimalSeparatorIndex).Replace(invariantNumberGroupSeparator, currentCultureNumberGroupSeparator) + currentCultureNumberDecimalSeparator + invariantStringNumber.Substring(decimalSeparatorIndex + invariantDecimalSeparator.Length).Replace(invariantNumberGroupSeparator, currentCultureNumberGroupSeparator);
                 }
                 catch (Exception exc)
                 {
