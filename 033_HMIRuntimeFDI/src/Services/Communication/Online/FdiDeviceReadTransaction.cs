@@ -41,21 +41,11 @@ namespace HMI.Runtime.FDI.Services.Communication.Online
 
         protected override void FinishTransaction()
         {
-            var hasError = false;
+            // A null result means either no device model or a failed read.
+            var hasError = _readResults == null;
             IList<ArgumentResult> resultArguments = new List<ArgumentResult>();
             
-            // A null result means either no device model or a failed read. Every argument is then
-            // reported as failed with a communication error status.
-            if (_readResults == null)
-            {
-                hasError = true;
-                foreach (var identifier in TransactionArguments)
-                {
-                    ArgumentResult readResult = new ArgumentResult(identifier.Identifier.CommunicationId, null, false, "Device communication error", null);
-                    resultArguments.Add(readResult);
-                }
-            }
-            else
+            if (!hasError)
             {
                 try
                 {
@@ -80,12 +70,17 @@ namespace HMI.Runtime.FDI.Services.Communication.Online
                 catch (Exception)
                 {
                     hasError = true;
-                    resultArguments.Clear();
-                    foreach (var identifier in TransactionArguments)
-                    {
-                        ArgumentResult readResult = new ArgumentResult(identifier.Identifier.CommunicationId, null, false, "Device communication error", null);
-                        resultArguments.Add(readResult);
-                    }
+                }
+            }
+            // After a failed read, or results that cannot be processed, every argument is reported
+            // as failed with a communication error status.
+            if (hasError)
+            {
+                resultArguments.Clear();
+                foreach (var identifier in TransactionArguments)
+                {
+                    ArgumentResult readResult = new ArgumentResult(identifier.Identifier.CommunicationId, null, false, "Device communication error", null);
+                    resultArguments.Add(readResult);
                 }
             }
             try
