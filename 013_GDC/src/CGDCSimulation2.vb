@@ -426,7 +426,8 @@ Partial Friend Class CGDCSimulation2
                     ' Moves past SIM_VALUE_START so that NewSimValue receives the index of the
                     ' block's first argument.
                     i = i + 1
-                    SV_Values.Add(NewSimValue(i, a_args))
+                    Dim simValue As ParamType = NewSimValue(i, a_args)
+                    If simValue.ArgsID <> 0 Then SV_Values.Add(simValue)
                 End If
                 ' Advances to the next entry. The outer loop stops once i reaches SIMULATION_END.
                 While Not ((a_args(i).Value = "DEPENDENCY_START") Or (a_args(i).Value = "SIMULATION_END"))
@@ -437,7 +438,8 @@ Partial Friend Class CGDCSimulation2
             ' Without a SIMULATION_START list, the arguments hold exactly one value block, right
             ' after SIM_VALUE_START.
             i = ArgIndex(a_args, "SIM_VALUE_START") + 1
-            SV_Values.Add(NewSimValue(i, a_args))
+            Dim simValue As ParamType = NewSimValue(i, a_args)
+            If simValue.ArgsID <> 0 Then SV_Values.Add(simValue)
         End If
         Return SV_Values
     End Function
@@ -549,6 +551,9 @@ Partial Friend Class CGDCSimulation2
         ' inputs are rebuilt from the arguments last passed to UpdateDataToExternalControl.
         If SelectorChanged(m_SelectorArray, m_Selectors) Then
             ParamPanel.Controls.Clear()
+            For Each oldCtrl As CSimulationParamControl In m_SimulationCtrls
+                oldCtrl.Dispose()
+            Next
             ' Erzeuge neue Kontrollelemente
             m_SimulationValues = DependentSimValues(m_parameters, m_env)
             Call InitializeGUI(m_SimulationValues)
