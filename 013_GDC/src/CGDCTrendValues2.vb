@@ -217,6 +217,8 @@ Public Class CGDCTrendValues2
             ' The old viewer is removed before the new one is added, so only one viewer fills
             ' the panel.
             MyBase.Controls.Remove(m_JALDETOTrendValues)
+            RemoveHandler m_JALDETOTrendValues.updateDataEvent, AddressOf Me.OnUpdateDataEvent
+            m_JALDETOTrendValues.Dispose()
 
             m_JALDETOTrendValues = New JALDETO.TrendViewer.CTrendViewer(m_ValidArgs, m_env)
             AddHandler m_JALDETOTrendValues.updateDataEvent, AddressOf Me.OnUpdateDataEvent
