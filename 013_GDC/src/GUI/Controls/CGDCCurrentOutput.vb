@@ -105,6 +105,26 @@ Public Class CGDCCurrentOutput
         '*** get series lists for current chart ***
         Dim tmpSeriesLists As C1.Win.C1Chart.ChartDataSeries() = GetSeriesLists()
 
+        'set the correct x-axis range from -x% to +y%
+        Dim tmpSpan As Double = Me.Value100Percent - Me.Value0Percent
+        ' The axis runs 10% beyond RangeMin and RangeMax. With the defaults that is -5 + 0.1 *
+        ' -130 = -18 to -5 + 0.1 * 130 = 8.
+        Dim tmpValue0Percent As Double = Me.Value0Percent + tmpSpan / 100.0 * (Me.RangeMin - 10.0)
+        Dim tmpValue100Percent As Double = Me.Value0Percent + tmpSpan / 100.0 * (Me.RangeMax + 10.0)
+
+        ' The bounds are assigned here, before the reference lines and markers below read
+        ' AxisX.Min and Max, so those span the current bounds. In AbsoluteValue mode the axis is
+        ' mirrored, giving -8 to 8 with the defaults.
+        If (Me.Polarity = ePolarity.AbsoluteValue) Then
+            Me.C1Chart1.ChartArea.AxisX.Max = tmpValue100Percent
+            Me.C1Chart1.ChartArea.AxisX.Min = (-1.0) * tmpValue100Percent
+
+        Else
+            Me.C1Chart1.ChartArea.AxisX.Max = tmpValue100Percent
+            Me.C1Chart1.ChartArea.AxisX.Min = tmpValue0Percent
+
+        End If
+
         ' *** set current range series ***
         SetCurrentRangeSeries()
 
@@ -116,26 +136,6 @@ Public Class CGDCCurrentOutput
         ' Series order in the list is the 0% line, the 100% line, the error line, then the two
         ' transfer curves.
         C1Chart1.ChartGroups(0).ChartData.SeriesList.Add(tmpSeriesLists(1))
-
-        'set the correct x-axis range from -x% to +y%
-        Dim tmpSpan As Double = Me.Value100Percent - Me.Value0Percent
-        ' The axis runs 10% beyond RangeMin and RangeMax. With the defaults that is -5 + 0.1 *
-        ' -130 = -18 to -5 + 0.1 * 130 = 8.
-        Dim tmpValue0Percent As Double = Me.Value0Percent + tmpSpan / 100.0 * (Me.RangeMin - 10.0)
-        Dim tmpValue100Percent As Double = Me.Value0Percent + tmpSpan / 100.0 * (Me.RangeMax + 10.0)
-
-        ' The bounds are assigned only here, after the reference lines and markers above read
-        ' AxisX.Min and Max, so those span the bounds left by the previous call. In AbsoluteValue
-        ' mode the axis is mirrored, giving -8 to 8 with the defaults.
-        If (Me.Polarity = ePolarity.AbsoluteValue) Then
-            Me.C1Chart1.ChartArea.AxisX.Max = tmpValue100Percent
-            Me.C1Chart1.ChartArea.AxisX.Min = (-1.0) * tmpValue100Percent
-
-        Else
-            Me.C1Chart1.ChartArea.AxisX.Max = tmpValue100Percent
-            Me.C1Chart1.ChartArea.AxisX.Min = tmpValue0Percent
-
-        End If
 
     End Sub
     ''' <summary>
@@ -542,6 +542,8 @@ Public Class CGDCCurrentOutput
 
         'draw image
         tmpDev.FillPolygon(tmpBrush, tmpPoints)
+        tmpBrush.Dispose()
+        tmpDev.Dispose()
 
         'return image
         Return tmpBmp
@@ -566,6 +568,8 @@ Public Class CGDCCurrentOutput
 
         'draw image
         tmpDev.FillPolygon(tmpBrush, tmpPoints)
+        tmpBrush.Dispose()
+        tmpDev.Dispose()
 
         'return image
         Return tmpBmp
