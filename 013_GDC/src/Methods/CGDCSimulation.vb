@@ -543,6 +543,7 @@ Friend Class CGDCSimulation
             ICommunication.abortAllAsync()
             ICommunication.closeConnection()
         End If
+        ResetSimulationControls()
 
         ' show a message to the user
         AppEnvironment.ShowMessage("Error reading/writing " & a_args.Item & vbNewLine &
@@ -613,8 +614,31 @@ Friend Class CGDCSimulation
                     End If
                 End If
             Catch ex As Exception
+                ResetSimulationControls()
+                Try
+                    ICommunication.abortAllAsync()
+                    ICommunication.closeConnection()
+                Catch
+                End Try
+                AppEnvironment.ShowMessage(ex.Message, "Communication Error",
+                                           MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1)
             End Try
         End If
+    End Sub
+
+    ''' <summary>
+    ''' Ends a running simulation in the GUI: restores the Start button and re-enables the controls.
+    ''' </summary>
+    Private Sub ResetSimulationControls()
+        m_simulation_Continuously = False
+        If Not m_SimValue Is Nothing Then
+            m_SimValue.SimulationButton.TranslatorKey = "CAP_BtnStart"
+            m_SimValue.ParamCtr.Enabled = True
+        End If
+        SetLanguage(AppEnvironment.Language)
+        For Each SimParameter As CSimulationParamControl In m_SimulationCtrls
+            SimParameter.Enabled = True
+        Next
     End Sub
 
     ''' <summary>
