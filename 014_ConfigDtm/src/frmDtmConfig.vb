@@ -127,49 +127,55 @@ Partial Public Class frmDtmConfig
 	Private Sub RegisterWrapper(ByVal aClassId As Guid)
 		Dim regKey As RegistryKey = OpenControlRegKey(aClassId, True)
 		If (Not regKey Is Nothing) Then
-			Dim sInstallPath As String = regKey.GetValue("CodeBase").ToString()
-			sInstallPath = sInstallPath.Replace("file:///", "").Replace("/", "\")
-			sInstallPath = sInstallPath.Substring(0, sInstallPath.LastIndexOf("\"))
-			sInstallPath = Path.Combine(sInstallPath, CPPWRAPPER_NAME)
-			If (File.Exists(sInstallPath)) Then
-				regKey.SetValue("", sInstallPath)
+			Try
+				Dim sInstallPath As String = regKey.GetValue("CodeBase").ToString()
+				sInstallPath = sInstallPath.Replace("file:///", "").Replace("/", "\")
+				sInstallPath = sInstallPath.Substring(0, sInstallPath.LastIndexOf("\"))
+				sInstallPath = Path.Combine(sInstallPath, CPPWRAPPER_NAME)
+				If (File.Exists(sInstallPath)) Then
+					regKey.SetValue("", sInstallPath)
 
 
-				Dim asSubKeys() As String = regKey.GetSubKeyNames()
-				If (Not asSubKeys Is Nothing) Then
-					For Each sSubKey As String In asSubKeys
-						If (sSubKey Like "#*.#*.#*.#*") Then
-							RenameRegistrySubKey(regKey, sSubKey, "_" & sSubKey)
-						End If
-					Next
+					Dim asSubKeys() As String = regKey.GetSubKeyNames()
+					If (Not asSubKeys Is Nothing) Then
+						For Each sSubKey As String In asSubKeys
+							If (sSubKey Like "#*.#*.#*.#*") Then
+								RenameRegistrySubKey(regKey, sSubKey, "_" & sSubKey)
+							End If
+						Next
+					End If
+				Else
+					MessageBox.Show( _
+						String.Format("Cannot register ActiveX wrapper for control {0}: File {1} is missing.", aClassId.ToString(), CPPWRAPPER_NAME), _
+						Me.Text, _
+						MessageBoxButtons.OK, _
+						MessageBoxIcon.Error)
 				End If
-			Else
-				MessageBox.Show( _
-					String.Format("Cannot register ActiveX wrapper for control {0}: File {1} is missing.", aClassId.ToString(), CPPWRAPPER_NAME), _
-					Me.Text, _
-					MessageBoxButtons.OK, _
-					MessageBoxIcon.Error)
-			End If
-			regKey.Close()
+			Finally
+				regKey.Close()
+			End Try
 		End If
 	End Sub
 
 	Private Sub UnregisterWrapper(ByVal aClassId As Guid)
 		Dim regKey As RegistryKey = OpenControlRegKey(aClassId, True)
 		If (Not regKey Is Nothing) Then
-			' Points the server back at the standard .NET COM host.
-			regKey.SetValue("", CLR_SERVER_NAME)
+			Try
+				' Points the server back at the standard .NET COM host.
+				regKey.SetValue("", CLR_SERVER_NAME)
 
-			Dim asSubKeys() As String = regKey.GetSubKeyNames()
-			If (Not asSubKeys Is Nothing) Then
-				For Each sSubKey As String In asSubKeys
-					' Reverses the "_" prefix that RegisterWrapper adds to version subkeys.
-					If (sSubKey Like "_#*.#*.#*.#*") Then
-						RenameRegistrySubKey(regKey, sSubKey, sSubKey.Substring(1))
-					End If
-				Next
-			End If
-			regKey.Close()
+				Dim asSubKeys() As String = regKey.GetSubKeyNames()
+				If (Not asSubKeys Is Nothing) Then
+					For Each sSubKey As String In asSubKeys
+						' Reverses the "_" prefix that RegisterWrapper adds to version subkeys.
+						If (sSubKey Like "_#*.#*.#*.#*") Then
+							RenameRegistrySubKey(regKey, sSubKey, sSubKey.Substring(1))
+						End If
+					Next
+				End If
+			Finally
+				regKey.Close()
+			End Try
 
 		End If
 	End Sub
