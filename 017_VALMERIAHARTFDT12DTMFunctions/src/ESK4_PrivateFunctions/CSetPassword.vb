@@ -167,9 +167,10 @@ Partial Friend Class CSetPassword
                     If ICommunication Is Nothing Then
                         lbl_ProgressBarNext.Visible = False
                         AppEnvironment.ShowMessage(Translator.GetEntry("MsgConnectionNotEstablished"), Translator.GetEntry("CaptionNoConnection"), MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1)
-                        ' NewState is passed ByVal, so this only changes the value stored in
-                        ' m_PreviousState. MyBase.State is not changed here.
+                        ' Return to step 0. NewState is passed ByVal; it keeps m_PreviousState in
+                        ' step with the state set here.
                         NewState = 0
+                        MyBase.State = 0
                     Else
                         lbl_ProgressBarNext.Visible = True
 
@@ -207,13 +208,13 @@ Partial Friend Class CSetPassword
                             Me.message1 = Translator.GetEntry("msg_WriteProtectionChooseAction")
                             Me.caption1 = Translator.GetEntry("cap_WriteProtectionChooseAction")
                             AppEnvironment.ShowMessage(Me.message1, Me.caption1, MessageBoxButtons.OK, MessageBoxIcon.Information, MessageBoxDefaultButton.Button1)
-                            ' As with the no-connection case, this only changes the locally
-                            ' recorded state.
-                            NewState = 1
+                            ' Return to step 1 so an action can be chosen. That pass records the
+                            ' state.
+                            MyBase.State = 1
+                            Exit Sub
                         End If
 
-                        ' Next stays disabled until the reporting pass enables it on success. This
-                        ' also runs when no action was chosen.
+                        ' Next stays disabled until the reporting pass enables it on success.
                         CJaldetoProgressBar1.NextButtonEnabled = False
 
                     End If
@@ -393,7 +394,7 @@ Partial Friend Class CSetPassword
 
 
         ' Only the first byte of the response code is checked. Codes not listed here show no
-        ' message and leave m_SuccessfulOperation as it is.
+        ' message but still mark the operation as failed.
         If a_args.ResponseCode(0) = 9 And m_InvalidPasswordDlgShown = False Then
             'invalid password
 
@@ -416,6 +417,9 @@ Partial Friend Class CSetPassword
         ElseIf a_args.ResponseCode(0) = 74 Then
             'new password mismatch
             AppEnvironment.ShowMessage(Translator.GetEntry("msg_NewPasswordMismatch"), "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, MessageBoxDefaultButton.Button1)
+            m_SuccessfulOperation = False
+
+        Else
             m_SuccessfulOperation = False
 
         End If
