@@ -504,7 +504,7 @@ Namespace PrFunc_ha45B900
             readArgList(0) = m_CommunicationHeader.functionScope
             readArgList(1) = m_CommunicationHeader.functionChannel
             readArgList(2) = m_CommunicationHeader.functionCode
-            readArgList(3) = m_CommunicationHeader.functionTime
+            readArgList(3) = m_CommunicationHeader.functionStep
             readArgList(4) = m_CommunicationHeader.functionState
             readArgList(5) = m_CommunicationHeader.functionTime
 
