@@ -146,9 +146,12 @@ Namespace PrFunc_ha45B900
         End Sub
 
         ''' <summary>
-        ''' A failed write returns to the waiting state; the button is left as it is.
+        ''' A failed write returns to the waiting state and re-enables the button.
         ''' </summary>
         Private Sub OnCommTransactionsFinishedWithError(ByVal a_args As MIDETRA.DTM.PrivateFunctions.ICommunicationItemEventArgs) Handles MyBase.CommTransactionsFinishedWithError
+            If Me.m_MyState = MyState.PerformingReset Then
+                EnableButton()
+            End If
             Me.m_MyState = MyState.WaitingForUserInput
         End Sub
 
