@@ -152,6 +152,9 @@ Namespace DtmMainPrototypes
             Else
                 MainTable = m_MainTable
             End If
+            If MainTable Is Nothing Then
+                Return Nothing
+            End If
             For i As Integer = 0 To MainTable.getRowCount - 1
                 If MainTable.getItem("Type", i) = aKey Then
                     Return MainTable.getItem("Name", i)
@@ -471,6 +474,8 @@ Namespace DtmMainPrototypes
 
             If m_MaintWdwId = String.Empty Then
                 RTContext.Tracer.ReportMessage("Cannot find parameter ID for the maintenance window in the _MAIN table, maybe it has been forgotten!", ITracer.RTSeverity.Warning)
+            ElseIf GetDbValue(m_MaintWdwId) Is Nothing Then
+                RTContext.Tracer.ReportMessage("Cannot find the maintenance window parameter in the parameter list.", ITracer.RTSeverity.Warning)
             Else
                 Select Case CInt(GetDbValue(m_MaintWdwId).Value)
                     Case 1
