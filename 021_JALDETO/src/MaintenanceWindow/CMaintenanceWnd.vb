@@ -211,6 +211,8 @@ Public Class CMaintenanceWnd
             ' Lines are split on ';' after CrLf is replaced, so a ';' inside the output also
             ' starts a new entry.
             allLines = objProcess.StandardOutput.ReadToEnd.Replace(ControlChars.Tab, "").Replace(ControlChars.CrLf, ";").Split(CChar(";"))
+            objProcess.WaitForExit()
+            objProcess.Dispose()
 
             ActionString = "Remove blank spaces"
             For iLoop = 0 To allLines.Length - 1
