@@ -26,6 +26,8 @@ Public Class CBargraphMeasurementValueViewNoStatus
     ''' </summary>
     Public Overrides Sub UpdateValues(ByVal a_FuncArgs() As MIDETRA.DTM.PrivateFunctions.IFunctionArgument)
         MyBase.UpdateValues(a_FuncArgs)
+        ' From another thread the base class has run this override on the UI thread already.
+        If Me.InvokeRequired Then Exit Sub
         ' Range and value are scaled by the same factor, so the bar's relative position is
         ' unchanged. For example, LRV 0, URV 10 and value 5 with factor 100 give a 0..1000 scale
         ' at 500.
