@@ -64,7 +64,9 @@ Public Class CStandardMeasurementValueView
         ' After SetCommError, the next update restores the normal icon instead of rotating the
         ' error icon. The error icon therefore stays until data arrives again.
         If m_CommDisturbed = True Then
+            Dim oldImage As System.Drawing.Image = pbx_StateIcon.Image
             pbx_StateIcon.Image = My.Resources.dynamic_value.ToBitmap()
+            If oldImage IsNot Nothing Then oldImage.Dispose()
             m_CommDisturbed = False
         Else
             ' Rotates the bitmap in place by 90 degrees, so four updates complete one turn.
@@ -76,7 +78,9 @@ Public Class CStandardMeasurementValueView
 
 
     Public Sub SetCommError() Implements MeasurementValueView.IMeasuredValueControl.SetCommError
+        Dim oldImage As System.Drawing.Image = pbx_StateIcon.Image
         pbx_StateIcon.Image = My.Resources.Connection_Disturbed.ToBitmap()
+        If oldImage IsNot Nothing Then oldImage.Dispose()
         m_CommDisturbed = True
     End Sub
 
