@@ -89,11 +89,13 @@ Public Class CMethodTracer
         Dim aThreadID = CurrentThreadId()
         ' One stack is created lazily per thread id, so nesting on one thread never mixes with
         ' another. Stacks stay in the table for the life of the instance.
-        GetMethods = CType(m_ThreadMethods(aThreadID), Stack)
-        If (GetMethods Is Nothing) Then
-            GetMethods = New Stack
-            m_ThreadMethods.Add(aThreadID, GetMethods)
-        End If
+        SyncLock m_ThreadMethods
+            GetMethods = CType(m_ThreadMethods(aThreadID), Stack)
+            If (GetMethods Is Nothing) Then
+                GetMethods = New Stack
+                m_ThreadMethods.Add(aThreadID, GetMethods)
+            End If
+        End SyncLock
     End Function
 
     ''' <summary>
@@ -336,7 +338,9 @@ Public Class CMethodTracer
                         BuildMethodName(aMethod), aEx.GetType.Name, aEx.Source, GetStringRepresentation(aEx.Message, preserveNewLines))
             PrintOutput(GetAssemblyTitle(aMethod.DeclaringType.Assembly), sMessage, ITracer.RTSeverity.Critical, preserveNewLines)
         Else
-            ReportException(aEx, False)
+            Dim sMessage As String = String.Format("ERROR: Exception of type {0} in {1}. Message: {2}", _
+                        aEx.GetType.Name, aEx.Source, GetStringRepresentation(aEx.Message, preserveNewLines))
+            PrintOutput(GetAssemblyTitle(Assembly.GetCallingAssembly), sMessage, ITracer.RTSeverity.Critical, preserveNewLines)
         End If
     End Sub
 
