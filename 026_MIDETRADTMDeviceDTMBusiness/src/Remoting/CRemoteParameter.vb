@@ -173,12 +173,13 @@ Namespace Remoting
     End Property
 
     ''' <summary>
-    ''' The node is forwarded unchanged here, whereas PersistentValue and ToolTipText first map it
-    ''' through CRemoteNavigationNode.GetProxyInterface.
+    ''' The node is mapped through CRemoteNavigationNode.GetProxyInterface here, as in
+    ''' PersistentValue and ToolTipText.
     ''' </summary>
     Public ReadOnly Property UiLabel(ByVal aNode As GUI.Interface.Remoting.IGUINavigationNode) As String Implements GUI.Interface.Remoting.IGUIParameter.UiLabel
       Get
-        Return m_Parameter.UiLabel(aNode)
+        Dim lcNode As GUI.Interface.Remoting.IGUINavigationNode = CRemoteNavigationNode.GetProxyInterface(aNode)
+        Return m_Parameter.UiLabel(lcNode)
       End Get
     End Property
 
@@ -275,7 +276,7 @@ Namespace Remoting
 
     Public ReadOnly Property ToolTipText(ByVal aNode As GUI.Interface.Remoting.IGUINavigationNode) As String Implements GUI.Interface.Remoting.IGUIElement.ToolTipText
       Get
-        ' Same node mapping as PersistentValue. UiLabel passes its node without it.
+        ' Same node mapping as PersistentValue and UiLabel.
         Dim lcNode As GUI.Interface.Remoting.IGUINavigationNode = CRemoteNavigationNode.GetProxyInterface(aNode)
         Return m_Parameter.ToolTipText(lcNode)
       End Get

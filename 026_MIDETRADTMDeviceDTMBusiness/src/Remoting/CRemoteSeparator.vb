@@ -48,12 +48,11 @@ Namespace Remoting
     End Property
 
     ''' <summary>
-    ''' The node is passed through unmapped, unlike CRemoteParameter.ToolTipText and
-    ''' PersistentValue.
+    ''' The node is mapped through CRemoteNavigationNode.GetProxyInterface, as in CRemoteParameter.
     ''' </summary>
     Public ReadOnly Property UiLabel(ByVal aNode As GUI.Interface.Remoting.IGUINavigationNode) As String Implements GUI.Interface.Remoting.IGUISeparator.UiLabel
       Get
-        Return m_Separator.UiLabel(aNode)
+        Return m_Separator.UiLabel(CRemoteNavigationNode.GetProxyInterface(aNode))
       End Get
     End Property
 
@@ -64,11 +63,11 @@ Namespace Remoting
     End Property
 
     ''' <summary>
-    ''' Same as UiLabel: the node goes to the wrapped separator unchanged.
+    ''' Same node mapping as UiLabel.
     ''' </summary>
     Public ReadOnly Property ToolTipText(ByVal aNode As GUI.Interface.Remoting.IGUINavigationNode) As String Implements GUI.Interface.Remoting.IGUISeparator.ToolTipText
       Get
-        Return m_Separator.ToolTipText(aNode)
+        Return m_Separator.ToolTipText(CRemoteNavigationNode.GetProxyInterface(aNode))
       End Get
     End Property
 #End Region
