@@ -78,6 +78,9 @@ Friend Class SystemInformationSummary
 
     ' Runs after the Try even when a section failed, so the next call re-queries WMI and can add
     ' its handlers again.
+    For Each cached As ManagementObject In managementObjects.Values
+      If cached IsNot Nothing Then cached.Dispose()
+    Next
     managementObjects.Clear()
     propertyResolver.Clear()
 
@@ -157,7 +160,7 @@ Friend Class SystemInformationSummary
 
     AppendSystemProperty("Win32_VideoController", "<CurrentNumberOfColors>", "Color Table Entries")
     ' Each placeholder is a separate property read from the same cached first controller.
-    AppendSystemProperty("Win32_VideoController", "<CurrentHorizontalResolution> x <CurrentVerticalResolution> @ <CurrentRefreshRate> MHz", "Resolution")
+    AppendSystemProperty("Win32_VideoController", "<CurrentHorizontalResolution> x <CurrentVerticalResolution> @ <CurrentRefreshRate> Hz", "Resolution")
     AppendSystemProperty("Win32_VideoController", "<CurrentBitsPerPixel>", "Bits/Pixel")
   End Sub
 
@@ -186,6 +189,7 @@ Friend Class SystemInformationSummary
           Append(versionKeyName)
           ' ?. turns a missing subkey into Nothing, which String.Format prints as empty text.
           AppendLine(String.Format(" Full Version : {0}", key?.GetValue("Version")))
+          key?.Close()
           key = Registry.LocalMachine.OpenSubKey(regLocation & "\" & versionKeyName & "\Client")
           Append(versionKeyName)
           AppendLine(String.Format(" Client Version : {0}", key?.GetValue("Version")))
@@ -202,8 +206,10 @@ Friend Class SystemInformationSummary
           Append(versionKeyName)
           AppendLine(String.Format(" Version : {0}", key.GetValue("Version")))
         End If
+        key?.Close()
 
       Next
+      ndpKey.Close()
     End If
   End Sub
 
@@ -326,11 +332,14 @@ Friend Class SystemInformationSummary
   Private Function GetManagementObject(ByVal container As String) As ManagementObject
     Dim mo As ManagementObject = Nothing
     If Not managementObjects.TryGetValue(container, mo) Then
-      Dim searcher = New ManagementObjectSearcher("select * from " & container)
-      For Each managementObject As ManagementObject In searcher.Get()
-        mo = managementObject
-        Exit For
-      Next
+      Using searcher = New ManagementObjectSearcher("select * from " & container)
+        Using results = searcher.Get()
+          For Each managementObject As ManagementObject In results
+            mo = managementObject
+            Exit For
+          Next
+        End Using
+      End Using
 
       managementObjects(container) = mo
     End If
