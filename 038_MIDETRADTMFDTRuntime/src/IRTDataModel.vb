@@ -123,6 +123,7 @@ Public Class CRTChannelElement
         eDTSTRING
         eDTTIME
         eDTBYTESTRING
+        eDTUNSIGNED8
     End Enum
 
     Public Enum eSignalType

@@ -339,7 +339,7 @@ Public Class CProfibusDtmDataModel
                 Case CCommandDataType.eDataType.eDTWord
                     lDataType = CRTChannelElement.eDataType.eDTUNSIGNED16
                 Case CCommandDataType.eDataType.eDTByte
-                    lDataType = CRTChannelElement.eDataType.eDTUNSIGNED32
+                    lDataType = CRTChannelElement.eDataType.eDTUNSIGNED8
                 Case CCommandDataType.eDataType.eDTInt8, CCommandDataType.eDataType.eDTInt16, CCommandDataType.eDataType.eDTInt32
                     lDataType = CRTChannelElement.eDataType.eDTINTEGER
                 Case CCommandDataType.eDataType.eDTFloat32, CCommandDataType.eDataType.eDTFloat64
