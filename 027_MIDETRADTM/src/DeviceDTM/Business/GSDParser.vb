@@ -4,7 +4,7 @@ Namespace DeviceDTM.Business
 
         Public Sub New(ByVal gsdFile As String)
             ' Lines are split on line feed only, so with CRLF files each line keeps a trailing
-            ' carriage return, which then stays in the module type ID.
+            ' carriage return, which the module's hex code and type ID drop.
             Dim fileLines() As String = gsdFile.Split(Chr(&HA))
             ' Index 0 is never examined, so a module block on the very first line is skipped.
             For i As Integer = 1 To fileLines.Length - 1
@@ -61,8 +61,8 @@ Namespace DeviceDTM.Business
         End Function
 
         Private Function GetModuleTypeId(ByVal moduleInfo() As String) As String
-            ' The type ID is the raw second line of the block.
-            Return moduleInfo(1)
+            ' The type ID is the second line of the block.
+            Return moduleInfo(1).TrimEnd(Chr(&HD))
         End Function
 
         Private Function GetHexValue(ByVal moduleInfo() As String) As String
@@ -72,7 +72,7 @@ Namespace DeviceDTM.Business
                 ' comma removed, so 0x20,0x21 gives 2021. Without such a token the value is
                 ' Nothing.
                 If parts(i).IndexOf("0x") = 0 Then
-                    Return parts(i).Replace("0x", "").Replace(",", "")
+                    Return parts(i).Replace("0x", "").Replace(",", "").TrimEnd(Chr(&HD))
                 End If
             Next
             Return Nothing
