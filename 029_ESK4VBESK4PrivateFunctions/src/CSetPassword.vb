@@ -164,6 +164,7 @@ Class CSetPassword
 
                     ' back to previous state
                     NewState = 0
+                    Me.State = 0
                 Else
                     lbl_ProgressBarNext.Visible = True
 
@@ -198,11 +199,12 @@ Class CSetPassword
 
                         ' back to previous state
                         NewState = 1
+                        Me.State = 1
                     End If
-                    ' This runs after an action is started and also when no option was chosen. The
-                    ' CommTransactionsFinished handler re-enables Next only after a confirmed
-                    ' result.
-                    CJaldetoProgressBar1.NextButtonEnabled = False
+                    ' Next is disabled after an action is started and stays enabled when no option
+                    ' was chosen. The CommTransactionsFinished handler re-enables Next only after a
+                    ' confirmed result.
+                    CJaldetoProgressBar1.NextButtonEnabled = (NewState <> 2)
                 End If
 
             Case 3  ' restart interface
