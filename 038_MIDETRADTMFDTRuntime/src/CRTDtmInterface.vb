@@ -485,15 +485,21 @@ Partial Public MustInherit Class CRTDtmInterface
                     ' The function list is only refreshed in Configured, CommunicationSet and
                     ' Online.
                     Case RTDtmFdtState.dfsConfigured, RTDtmFdtState.dfsCommunicationSet, RTDtmFdtState.dfsOnline
-                        RTContext.FunctionMan.OnFunctionChanged()
+                        If RTContext.FunctionMan IsNot Nothing Then
+                            RTContext.FunctionMan.OnFunctionChanged()
+                        End If
                 End Select
             ' A lock or unlock refreshes the functions and then passes the event on as the
             ' matching GUI event.
             Case RTDtmEventType.FdtLock
-                RTContext.FunctionMan.OnFunctionChanged()
+                If RTContext.FunctionMan IsNot Nothing Then
+                    RTContext.FunctionMan.OnFunctionChanged()
+                End If
                 DtmEvent(RTDtmEventType.GuiLock)
             Case RTDtmEventType.FdtUnlock
-                RTContext.FunctionMan.OnFunctionChanged()
+                If RTContext.FunctionMan IsNot Nothing Then
+                    RTContext.FunctionMan.OnFunctionChanged()
+                End If
                 DtmEvent(RTDtmEventType.GuiUnlock)
             Case RTDtmEventType.DtmLanguageChanged
                 ' Refreshes the active device information, and the result is ignored. A failed
