@@ -130,6 +130,7 @@ Public Class Form1
                         txtBox.Text = "Error: Unable to detect a wrapper setting in the registry!"
                         ' Leaving here keeps the wrapper group hidden, so an unrecognised
                         ' entry can't be changed.
+                        clsKey.Close()
                         Exit Sub
                     End If
                     clsKey.Close()
