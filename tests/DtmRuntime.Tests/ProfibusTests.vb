@@ -48,9 +48,12 @@ Public Class ProfibusTests
         server.GetParameter("BMCP").Value = bmcp
         Assert.Equal("AI 32", server.GetParameter("MOD2").GetClassDisplayValue())
 
-        Dim modules As CRTModuleElement() = model.GetInternalChannelModules(";GSD" & vbLf & "Module = ""AI 16"" 0x41" & vbLf & "AI16-GSD" & vbLf & "EndModule" & vbLf & _
-                                                                           "Module = ""AI 32"" 0x43" & vbLf & "AI32-GSD" & vbLf & "EndModule" & vbLf)
+        Dim gsd As String = ";GSD" & vbLf & "Module = ""AI 16"" 0x41" & vbLf & "AI16-GSD" & vbLf & "EndModule" & vbLf & _
+                            "Module = ""AI 32"" 0x43" & vbLf & "AI32-GSD" & vbLf & "EndModule" & vbLf
+        Dim modules As CRTModuleElement() = model.GetInternalChannelModules(gsd)
         Assert.Equal(New String() {"AI16-GSD", "AI32-GSD"}, Array.ConvertAll(modules, Function(m As CRTModuleElement) m.TypeId))
+        ' A GSD file with CRLF line ends gives the same modules.
+        Assert.Equal(New String() {"AI16-GSD", "AI32-GSD"}, Array.ConvertAll(model.GetInternalChannelModules(gsd.Replace(vbLf, vbCrLf)), Function(m As CRTModuleElement) m.TypeId))
         Assert.Equal("Pressure32", modules(1).CrtChannelRefElements(0).IdRef)
     End Sub
 

@@ -101,6 +101,19 @@ Public Class FrameTests
     End Sub
 
     <Fact>
+    Public Sub SimulationRefusedByTheDeviceCanBeStartedAgain()
+        Using rig As New FrameRig("ha45d601_1_00.CDtmMain", "ha45d601")
+            rig.Device.ResponseCodes(143) = &H10
+            Dim simulation As Control = rig.Open("GDC_SIM")
+            Dim start As Button = FrameRig.Find(Of Button)(simulation, "SimulationButton")
+            start.PerformClick()
+            Assert.True(FrameRig.WaitFor(Function() rig.Messages.Count = 2))
+            Assert.StartsWith("Communication Error: ", rig.Messages(1))
+            Assert.True(FrameRig.WaitFor(Function() start.Text = "Start" AndAlso FrameRig.Find(Of Control)(simulation, "CParameterControl").Enabled))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub Trend2FollowsTheSensorTypeOfTheDevice()
         Using rig As New FrameRig("ha45d601_1_00.CDtmMain", "ha45d601")
             rig.Device.Commands(150) = {1}
@@ -257,6 +270,14 @@ Public Class FrameTests
             RunWizard(wizard, "rbt_DisableWP", "4321")
             Assert.True(FrameRig.WaitFor(Function() rig.Messages.Count = 3))
             Assert.Equal({"Information: The password is wrong.", "Information: The write protection is not disabled."}, rig.Messages.Skip(1))
+
+            ' Next without an action goes back to the choice of one.
+            Dim bar As CJaldetoProgressBar = FrameRig.Find(Of CJaldetoProgressBar)(wizard, "CJaldetoProgressBar1")
+            bar.State = 0
+            [Next](wizard)
+            FrameRig.Find(Of RadioButton)(wizard, "rbt_DisableWP").Checked = False
+            [Next](wizard)
+            Assert.Equal({"1", "True"}, {bar.State.ToString(), bar.NextButtonEnabled.ToString()})
         End Using
     End Sub
 
@@ -283,6 +304,12 @@ Public Class FrameTests
             FrameRig.Find(Of Button)(session, "Button1PerformReset").PerformClick()
             Assert.True(FrameRig.WaitFor(Function() rig.Device.Commands.ContainsKey(161)))
             Assert.Equal({1}, rig.Device.Commands(161).Select(Function(b) CInt(b)))
+            ' A refused reset can be tried again.
+            Dim resetButton As Button = FrameRig.Find(Of Button)(session, "Button1PerformReset")
+            Assert.True(FrameRig.WaitFor(Function() resetButton.Enabled))
+            rig.Device.ResponseCodes(161) = &H10
+            resetButton.PerformClick()
+            Assert.True(FrameRig.WaitFor(Function() resetButton.Enabled))
 
             ' The write protection of the ha45B900 is enabled with action 1.
             rig.AnswerButton = "OK"

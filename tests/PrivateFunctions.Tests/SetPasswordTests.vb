@@ -42,6 +42,17 @@ Public Class SetPasswordTests
         Assert.Equal({"secret", "new"}, {m_Device.Store("WP_CURRENT"), m_Device.Store("WP_NEW")})
         Assert.Equal({"Information: The new password and its confirmation differ.", "Information: The password is not changed."}, m_Env.Messages.Skip(m_Env.Messages.Count - 2))
         Assert.False(CType(wizard, IExternGUIControl).Close())
+        m_Device.Failing("WP_CONFIRM") = 32
+        Run(wizard, "rbt_ChangePassword", "secret")
+        Assert.Equal("Information: The password is not changed.", m_Env.Messages.Last())
+
+        ' Next without an action goes back to the choice of one.
+        Dim bar As CJaldetoProgressBar = Find(Of CJaldetoProgressBar)(wizard, "CJaldetoProgressBar1")
+        bar.State = 0
+        bar.NextButton.PerformClick()
+        Find(Of RadioButton)(wizard, "rbt_ChangePassword").Checked = False
+        bar.NextButton.PerformClick()
+        Assert.Equal({"1", "True"}, {bar.State.ToString(), bar.NextButtonEnabled.ToString()})
 
         m_Device.Failing("WP_PASSWORD") = 9
         Run(wizard, "rbt_DisableWP", "wrong")
