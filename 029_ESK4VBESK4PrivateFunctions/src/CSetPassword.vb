@@ -198,13 +198,12 @@ Class CSetPassword
                                   Windows.Forms.MessageBoxDefaultButton.Button1)
 
                         ' back to previous state
-                        NewState = 1
                         Me.State = 1
+                        Exit Sub
                     End If
-                    ' Next is disabled after an action is started and stays enabled when no option
-                    ' was chosen. The CommTransactionsFinished handler re-enables Next only after a
-                    ' confirmed result.
-                    CJaldetoProgressBar1.NextButtonEnabled = (NewState <> 2)
+                    ' Next stays disabled after an action is started. The CommTransactionsFinished
+                    ' handler re-enables it only after a confirmed result.
+                    CJaldetoProgressBar1.NextButtonEnabled = False
                 End If
 
             Case 3  ' restart interface

@@ -601,12 +601,7 @@ Friend Class CGDCSimulation
                     If m_simulation_Continuously = True Then
                         ICommunication.writeAsync(m_SimValue.SimCmd.CommunicationItem, m_SimValue.ParamCtr.Value)
                     Else
-                        m_SimValue.SimulationButton.TranslatorKey = "CAP_BtnStart"
-                        m_SimValue.ParamCtr.Enabled = True
-                        SetLanguage(AppEnvironment.Language)
-                        For Each SimParameter As CSimulationParamControl In m_SimulationCtrls
-                            SimParameter.Enabled = True
-                        Next
+                        ResetSimulationControls()
                         ' A single-shot simulation ends here: the connection opened on Start is
                         ' closed after its one write completes.
                         ICommunication.abortAllAsync()
