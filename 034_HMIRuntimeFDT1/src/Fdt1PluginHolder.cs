@@ -90,6 +90,11 @@ namespace HMI.Runtime.FDT1
 
         private ICommunicationPeer communicationPeer;
 
+        /// <summary>
+        /// How long, in ms, a remote load waits for the helper to become active before it fails.
+        /// </summary>
+        private const int remoteStartTimeOut = 30000;
+
         private enum ConnectionState
         {
             Offline,
@@ -164,9 +169,10 @@ namespace HMI.Runtime.FDT1
                         // we can't start the plugin immediately since the remotepeers are created asynchronously and
                         var comPeer = communicationPeer;
                         // The remote peer is created asynchronously, so this waits in 10 ms steps
-                        // until it is active or has exited. It blocks the calling thread with no
-                        // timeout.
-                        while (!comPeer.IsRemoteExited)
+                        // until it is active or has exited, blocking the calling thread for at most
+                        // remoteStartTimeOut; a peer that is still not active then fails the load.
+                        int started = Environment.TickCount;
+                        while (!comPeer.IsRemoteExited && Environment.TickCount - started < remoteStartTimeOut)
                         {
                             comPeer = communicationPeer;
                             if (comPeer.RemoteCommunicationActive)

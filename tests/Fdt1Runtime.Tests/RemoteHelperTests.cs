@@ -4,6 +4,7 @@ using System.Collections.Generic;
 using System.IO;
 using System.Runtime.Remoting.Channels;
 using System.Runtime.Remoting.Channels.Ipc;
+using System.Threading.Tasks;
 using HMI.Core.Infrastructure.Enumerations;
 using HMI.Runtime.FDT1;
 using HMI.Runtime.FDT1.Remoting;
@@ -24,7 +25,7 @@ namespace Fdt1Runtime.Tests
         private class Peer : ICommunicationPeer
         {
             public bool IsRemoteExited => false;
-            public bool RemoteCommunicationActive => true;
+            public bool RemoteCommunicationActive { get; set; } = true;
             public RemoteControl RemoteControl { get; set; }
         }
 
@@ -50,6 +51,11 @@ namespace Fdt1Runtime.Tests
             };
             var holder = new Fdt1PluginHolder(true, env.AppDataPath);
             holder.Initialize(FdtPluginIdentifierBuilder.Build(arguments, env, HostType.FDT1, holder.DataModelBackend));
+            // A helper that runs but never answers: the load gives up instead of waiting for ever.
+            holder.SetCommunicationPeer(new Peer { RemoteCommunicationActive = false });
+            Task<bool> stalled = Task.Run(() => holder.LoadPlugin());
+            Assert.True(stalled.Wait(TimeSpan.FromMinutes(1)));
+            Assert.False(stalled.Result);
             holder.SetCommunicationPeer(new Peer { RemoteControl = (RemoteControl)Activator.GetObject(typeof(RemoteControl), "ipc://" + env.SystemTag + "/" + Fdt1PluginLoader.MarshalObjectUri) });
             Assert.True(holder.LoadPlugin());
 
