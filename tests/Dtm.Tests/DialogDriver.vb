@@ -4,9 +4,9 @@
 Friend Module DialogDriver
 
     ''' <summary>
-    ''' Runs a_Action on the next modal dialog that opens.
+    ''' Runs a_Action on the next modal dialog that opens; disposing the timer that it returns stops waiting.
     ''' </summary>
-    Public Sub WhenDialogOpens(ByVal a_Action As Action(Of Form))
+    Public Function WhenDialogOpens(ByVal a_Action As Action(Of Form)) As Timer
         Dim timer As New Timer With {.Interval = 50}
         AddHandler timer.Tick, Sub()
                                    Dim dialog As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.Modal)
@@ -15,7 +15,8 @@ Friend Module DialogDriver
                                    a_Action(dialog)
                                End Sub
         timer.Start()
-    End Sub
+        Return timer
+    End Function
 
     ''' <summary>
     ''' Answers the next file dialog with the file.

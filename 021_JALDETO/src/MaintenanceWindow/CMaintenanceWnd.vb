@@ -223,9 +223,12 @@ Public Class CMaintenanceWnd
 
             ActionString = "Remove ngen cache files"
             ' Keeps only the entries listed before the ngen cache header. The -2 also drops the
-            ' line just above the header: with the header at index 10, the upper bound becomes 8
-            ' and index 9 is discarded. The header text must match the gacutil output exactly.
-            ReDim Preserve allLines(Array.IndexOf(allLines, "The cache of ngen files contains the following entries:") - 2)
+            ' blank line just above the header: with the header at index 10, the upper bound becomes 8
+            ' and index 9 is discarded. Output without that exact header (newer or localized versions
+            ' of the tool) ends the entries at its first blank line instead.
+            Dim iNgenHeader As Integer = Array.IndexOf(allLines, "The cache of ngen files contains the following entries:")
+            If iNgenHeader = -1 Then iNgenHeader = Array.IndexOf(allLines, "", 1) + 1
+            ReDim Preserve allLines(iNgenHeader - 2)
 
             Dim strName As String
             Dim strVers As String
