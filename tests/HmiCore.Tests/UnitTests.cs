@@ -20,6 +20,8 @@ namespace HmiCore.Tests
 
             Assert.Same(service, UnitServiceFactory.GetUnitService(BusType.HART));
             Assert.Equal("mm", service.GetUnit("49").Name);
+            Assert.Equal("kPa", service.GetUnit("12").Name);
+            Assert.Equal("ft³", service.GetUnit("112").Name);
             IMeasurementUnitClass length = service.GetUnitClass("Length");
             Assert.Contains(length.Units, u => u.Name == "ft" && u.Value == "44" && u.Factor == 0.3048);
             Assert.Null(service.GetUnit("9999"));

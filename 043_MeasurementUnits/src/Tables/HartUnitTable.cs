@@ -665,7 +665,7 @@ namespace MeasurementUnits.Tables
                         new MeasurementUnit()
                         {
                             Name = "kPa",
-                            Value = "112",
+                            Value = "12",
                             Offset = 0.0,
                             Factor = 1000,
                             NegativeValuesAllowed = false,
