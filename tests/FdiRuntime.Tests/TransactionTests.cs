@@ -79,15 +79,19 @@ namespace FdiRuntime.Tests
             array.Value = "01";
             IArgument scalar = Parameter("P2", 1f, 4);
             scalar.Value = "5";
+            IArgument text = Parameter("P3", "", 9);
+            text.Value = "TAG1";
             var done = new ManualResetEvent(false);
             List<ArgumentResult> results = null;
 
-            handler.CreateWriteTransaction(new[] { array, scalar }, (r, s) => { results = r.ToList(); done.Set(); }, true);
+            handler.CreateWriteTransaction(new[] { array, scalar, text }, (r, s) => { results = r.ToList(); done.Set(); }, true);
 
             Assert.True(done.WaitOne(5000));
             Assert.False(results[0].IsValid);
             Assert.True(results[1].IsValid);
             Assert.Equal(5f, device.GetAttribute("/ParameterSet/P2", AttributeType.Value));
+            Assert.True(results[2].IsValid);
+            Assert.Equal("TAG1", device.GetAttribute("/ParameterSet/P3", AttributeType.Value));
         }
     }
 }

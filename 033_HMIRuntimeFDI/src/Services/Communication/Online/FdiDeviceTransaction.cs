@@ -309,11 +309,11 @@ namespace HMI.Runtime.FDI.Services.Communication.Online
                     break;
 
                 case NodeType.ASCII:
-                    dataType = Fdi.DataTypes.DataType.None;
+                    dataType = Fdi.DataTypes.DataType.String;
                     break;
 
                 case NodeType.PACKED_ASCII:
-                    dataType = Fdi.DataTypes.DataType.None;
+                    dataType = Fdi.DataTypes.DataType.String;
                     break;
 
                 case NodeType.DATE:
