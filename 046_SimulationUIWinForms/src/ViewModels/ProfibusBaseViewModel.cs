@@ -233,14 +233,15 @@ namespace Simulation.UI.WinForms.ViewModels
         protected void ReadSimulationData()
         {
             // OnReadDone handles an answer only through the control's window, so a read asked
-            // for before the host has shown the control starts when the control loads.
+            // for before the host has shown the control starts once the control has loaded (Mono
+            // raises Load while the window is still being created, when InvokeRequired is false).
             if (!this.Control.IsHandleCreated)
             {
                 EventHandler loaded = null;
                 loaded = delegate
                 {
                     this.Control.Load -= loaded;
-                    this.ReadSimulationData();
+                    this.Control.BeginInvoke((MethodInvoker)this.ReadSimulationData);
                 };
                 this.Control.Load += loaded;
                 return;
